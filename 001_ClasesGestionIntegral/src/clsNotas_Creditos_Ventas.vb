@@ -1,0 +1,112 @@
+Imports ClasesConexionGestionIntegral
+''' <summary>
+''' Reads credit notes on sales vouchers. Rows and navigation work as in clsNotas_Creditos_Compras,
+''' reading the conPostgreSQL left by the last query.
+''' </summary>
+Public Class clsNotas_Creditos_Ventas
+    Dim query As String
+    Dim util As New clsUtilidades
+
+    Public Function MaximoValor() As String
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
+        query = "SELECT MAX(id_nota_credito_venta) AS id_nota_credito_venta FROM Notas_Creditos_Ventas"
+        conPostgreSQL.consultas(query)
+        conPostgreSQL.closeConection()
+        Return conPostgreSQL.getCampo("id_nota_credito_venta")
+    End Function
+
+    Public Sub getNotas_Creditos_Ventas()
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
+
+        query = "SELECT id_nota_credito_venta, "
+        query &= "fk_id_comprobante_venta, "
+        query &= "fk_id_comprobante_nota_credito_venta "
+        query &= "FROM Notas_Creditos_Ventas "
+        conPostgreSQL.consultas(query)
+        conPostgreSQL.closeConection()
+    End Sub
+
+    ''' <summary>
+    ''' The item total T is computed as for purchases. The result is T + T ×
+    ''' porc_desc_comprobante_venta / 100, plus perceptions. For example, T of 1000 with header
+    ''' discount 10 gives 1100 before perceptions.
+    ''' </summary>
+    Public Function getSumaImporte_Notas_Creditos_Ventas_x_ComprobanteVenta(ByVal idComprobante As Long) As Double
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
+
+        query = "SELECT Coalesce(SUM( "
+        query &= "(icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) "
+        query &= "+ "
+        query &= "((icv.porc_iva_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
+        query &= "+ "
+        query &= "((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
+        query &= "+ "
+        query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
+        query &= "),0) "
+        query &= " + "
+        query &= "Coalesce(SUM( "
+        query &= "(icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) "
+        query &= "+ "
+        query &= "((icv.porc_iva_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
+        query &= "+ "
+        query &= "((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
+        query &= "+ "
+        query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
+        query &= "),0) "
+        query &= "* cv.porc_desc_comprobante_venta /100 "
+        query &= "+ "
+        ' The perception subquery runs once per item row, so a voucher with 3 items and perception
+        ' 50 adds 150. It must return at most one row per voucher, or PostgreSQL rejects the
+        ' query.
+        query &= "SUM(Coalesce( "
+        query &= "(SELECT pcv.imp_percepcion "
+        query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
+        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= ", 0 )) "
+        query &= " AS ""Importe"" "
+        query &= "FROM Items_Comprobantes_Ventas AS icv, "
+        query &= "Comprobantes_Ventas AS cv, "
+        query &= "Notas_Creditos_Ventas AS ncv "
+        query &= "WHERE icv.fk_id_comprobante_venta = ncv.fk_id_comprobante_nota_credito_venta "
+        query &= "AND ncv.fk_id_comprobante_venta = " & idComprobante & " "
+        query &= "AND icv.fk_id_comprobante_venta = cv.id_comprobante_venta "
+        query &= "AND cv.estado_comprobante_venta = 'activo' "
+        ' There is one result row per distinct header discount across the matching notes, and only
+        ' the row getCampo reads is returned. With no matching items GROUP BY gives no row at all,
+        ' so Coalesce does not apply and the value is whatever obtenerNumeroNoNulo makes of the
+        ' missing field.
+        query &= "GROUP BY cv.porc_desc_comprobante_venta "
+        conPostgreSQL.consultas(query)
+        Dim valor As Double = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe"))
+        conPostgreSQL.closeConection()
+        Return valor
+    End Function
+
+    Public Function getid_nota_credito_venta() As Long
+        Return conPostgreSQL.getCampo("id_nota_credito_venta")
+    End Function
+    Public Function getfk_id_comprobante_venta() As Long
+        Return conPostgreSQL.getCampo("fk_id_comprobante_venta")
+    End Function
+    Public Function getfk_id_comprobante_nota_credito_venta() As Long
+        Return conPostgreSQL.getCampo("fk_id_comprobante_nota_credito_venta")
+    End Function
+    Public Function siguiente() As Boolean
+        Return conPostgreSQL.Siguiente
+    End Function
+
+    Public Function estaVacio() As Boolean
+        Return conPostgreSQL.estaVacio
+    End Function
+
+    Public Sub primero()
+        conPostgreSQL.Primero()
+    End Sub
+
+    Public Function CantidadRegistros() As Long
+        Return conPostgreSQL.TotalFilas
+    End Function
+End Class
