@@ -80,8 +80,8 @@ Public Class frmAltaPedido
                 ' Integer throws.
                 intCantidadPedidosAlGuardar = Fix((GrillaPedidosPendientes.RowCount - 1) / intTotalItemsPorPedido) + 1
                 If MessageBox.Show("Esta seguro que CONFIRMAR el pedido.", "Confirmar", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                    openConection("")
-                    Begin()
+                    clsUtilidades.openConection("")
+                    clsUtilidades.Begin()
                     Dim int_limite_total_items_por_pedido As Integer = GrillaPedidosPendientes.RowCount - 1
                     Dim int_limite_total_items_guardado As Integer = 0
                     For j = 1 To intCantidadPedidosAlGuardar
@@ -166,16 +166,16 @@ Public Class frmAltaPedido
                         Cursor = Cursors.Default
                         Exit Sub
                     End If
-                    Commint()
-                    closeConection()
+                    clsUtilidades.Commint()
+                    clsUtilidades.closeConection()
                     MessageBox.Show("El pedido ha sido agregado con éxito!. Se eliminarán los items del Carrito", "Confirmación", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Me.Close()
                 End If
             End If
             Cursor = Cursors.Default
         Catch ex As Exception
-            Rollback()
-            closeConection()
+            clsUtilidades.Rollback()
+            clsUtilidades.closeConection()
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "btnAceptar_Click")
         End Try
@@ -187,15 +187,15 @@ Public Class frmAltaPedido
     Private Sub btnEliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEliminar.Click
         Try
             If MessageBox.Show("Esta seguro que ELIMINAR los items del pedido.", "Confirmar", MessageBoxButtons.YesNo, MessageBoxIcon.Stop) = Windows.Forms.DialogResult.Yes Then
-                openConection("")
-                Begin()
+                clsUtilidades.openConection("")
+                clsUtilidades.Begin()
                 If clsPedido_Carrito.eliminarPedidosCarrito_x_IDCliente(Global_idCliente) = False Then
                     MessageBox.Show(Global_MensajeErrorTransaccion, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Cursor = Cursors.Default
                     Exit Sub
                 End If
-                Commint()
-                closeConection()
+                clsUtilidades.Commint()
+                clsUtilidades.closeConection()
                 Me.Close()
             End If
         Catch ex As Exception
@@ -231,8 +231,8 @@ Public Class frmAltaPedido
             ' header count always matches the data.
             llenarGrillaPedidos()
         Catch ex As Exception
-            Rollback()
-            closeConection()
+            clsUtilidades.Rollback()
+            clsUtilidades.closeConection()
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "GrillaPedidosPendientes_DoubleClick")
         End Try
@@ -251,8 +251,8 @@ Public Class frmAltaPedido
                 llenarGrillaPedidos()
             End If
         Catch ex As Exception
-            Rollback()
-            closeConection()
+            clsUtilidades.Rollback()
+            clsUtilidades.closeConection()
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "GrillaPedidosPendientes_DoubleClick")
         End Try

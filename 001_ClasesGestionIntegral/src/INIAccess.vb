@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 Imports System.Security.Cryptography
 Imports System.IO
 
-Module INIAccess
+Public Module INIAccess
 
     ''' <summary>
     ''' The ANSI entry points are used, so paths, keys and values pass through the system code page.

@@ -1,0 +1,1 @@
+-- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.

@@ -1,0 +1,1 @@
+-- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.

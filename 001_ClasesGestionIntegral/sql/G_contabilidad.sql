@@ -1,0 +1,1 @@
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
