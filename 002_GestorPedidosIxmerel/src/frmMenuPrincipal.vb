@@ -391,8 +391,8 @@ CheckConexion:
             Dim idListaPrecio As Int64 = clsLista_Precio.getIDListaPrecioPredeterminada
             Dim utiliza_porc_producto As Boolean = clsLista_Precio.getutiliza_porc_producto
             Dim utiliza_porc_iva As Boolean = clsLista_Precio.getutiliza_porc_iva
-            Dim redondear_precios_productos As Boolean = clsLista_Precio.getredondear_precios_productos
-            Dim tipo_redondeo As String = clsLista_Precio.gettipo_redondeo
+            Dim redondear_precios_productos As Boolean = clsConfiguracionSistema.getredondear_precios_productos
+            Dim tipo_redondeo As String = clsConfiguracionSistema.getTipoRedondeo
 
             Grilla.DataSource = clsProductos.getProductosRemotoIxmerel_DataSet(Busqueda, idRubro, idMarca, utiliza_porc_producto, redondear_precios_productos, tipo_redondeo, utiliza_porc_iva)
             Grilla.DataMember = "TablaMultiple"

@@ -1,0 +1,3 @@
+Public Class frmCambiarContrasena
+
+End Class

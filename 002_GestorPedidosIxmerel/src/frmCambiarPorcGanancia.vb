@@ -1,0 +1,3 @@
+Public Class frmCambiarPorcGanancia
+
+End Class

@@ -1,0 +1,5 @@
+Public Class frmImagen
+
+    Public strNombreImagen As String = ""
+
+End Class

@@ -1,0 +1,3 @@
+Public Class frmListadoPedidos
+
+End Class
