@@ -272,7 +272,7 @@ Public Class clsCuenta_Imputacion_Items_Compras
     End Function
 
     ''' <summary>
-    ''' Deletes without looking at Items_Comprobantes. existeItem_en_Cuenta_Imputacion_Item_Compra
+    ''' Deletes without looking at Items_Comprobantes_Compras. existeItem_en_Cuenta_Imputacion_Item_Compra
     ''' reports whether rows there still use this account.
     ''' </summary>
     Public Sub eliminarCuenta_Imputacion_Item_Compra(id_cuenta_imputacion_item_compra As Long)
@@ -295,7 +295,7 @@ Public Class clsCuenta_Imputacion_Items_Compras
     End Sub
 
     ''' <summary>
-    ''' True when any Items_Comprobantes row still points to this account. The error message is set
+    ''' True when any Items_Comprobantes_Compras row still points to this account. The error message is set
     ''' only in that case.
     ''' </summary>
     Public Function existeItem_en_Cuenta_Imputacion_Item_Compra(fk_id_cuenta_imputacion_item_compra As Long) As Boolean
@@ -307,7 +307,7 @@ Public Class clsCuenta_Imputacion_Items_Compras
 
         ' Armado del query de busqueda
         query = "SELECT * "
-        query &= "FROM Items_Comprobantes "
+        query &= "FROM Items_Comprobantes_Compras "
         query &= "WHERE (fk_id_cuenta_imputacion_item_compra = " & fk_id_cuenta_imputacion_item_compra & ") "
 
         ' Ejecucion del query de busqueda

@@ -164,10 +164,10 @@ Public Class clsItem_Comprobante_Compra
         query &= "icc.fk_id_tipo_no_gravado_compra, "
         query &= "tngc.des_tipo_no_gravado_compra, "
         query &= "icc.fk_id_cuenta_imputacion_item_compra, "
-        query &= "ciic.des_cuenta_imputacion_item_compra "
+        query &= "ciic.des_cuenta_imputacion_item_compra, "
+        query &= "pc.des_plan_de_cuenta, "
+        query &= "pc.cod_plan_de_cuenta "
         query &= "FROM Items_Comprobantes_Compras AS icc, "
-        ' planes_de_cuentas is joined only through the WHERE filter. None of its columns are in
-        ' the SELECT list.
         query &= "planes_de_cuentas AS pc, "
         query &= "Cuentas_Imputacion_Items_Compras AS ciic, "
         query &= "Tipos_No_Gravados_Compras AS tngc "

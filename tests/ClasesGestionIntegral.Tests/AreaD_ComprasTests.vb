@@ -1,0 +1,216 @@
+''' <summary>
+''' Area D: purchase vouchers, credit notes, purchase orders, supplier payments and income tax
+''' withholdings, through the library as a caller uses it. Rows of other areas that the joins need
+''' are set up with ids from 4001 and removed afterwards, with everything area D wrote.
+''' </summary>
+Public Class AreaD_ComprasTests
+    Implements IDisposable
+
+    Private Shared ReadOnly TablasD As String() = {
+        "ajustes_cuenta_corriente_proveedores", "cheques_en_pagos", "cheques_propios_en_pagos", "comprobantes_compras",
+        "conceptos_compras", "conceptos_ordenes_de_compras_proveedores", "conceptos_x_items_comprobantes_compras",
+        "conceptos_x_items_ordenes_de_compras_proveedores", "cuentas_imputacion_items_compras", "cuentas_imputacion_pagos_x_pagos",
+        "efectivo_deposito_bancario_en_pagos", "efectivo_medio_de_pago_en_pagos", "impuestos_compras", "items_comprobantes_compras",
+        "items_ordenes_de_compras_proveedores", "movimientos_cuenta_bancaria_en_pagos", "notas_creditos_compras",
+        "notas_creditos_compras_en_pagos", "ordenes_de_compras_proveedores", "otro_medio_de_pago_en_pagos", "pagos",
+        "pagos_en_ajustes_cuenta_corriente_proveedores", "pagos_en_comprobantes_compras", "pagos_saldos_sin_imputar_en_pago",
+        "productos_x_items_comprobantes_compras", "productos_x_items_ordenes_de_compras_proveedores", "regimenes_especiales",
+        "regimenes_especiales_x_comprobantes_compras", "retenciones_ganancias", "retenciones_ganancias_alicuotas",
+        "tarjetas_creditos_propias_en_pagos", "tipos_comprobantes_compras", "tipos_no_gravados_compras", "tipos_pagos",
+        "tipos_regimenes_compras"}
+
+    Private Shared ReadOnly Referencias As String() = {
+        "proveedores|id_proveedor", "operarios|id_operario", "productos_depositos|id_producto_deposito",
+        "condiciones_compra|id_condicion_compra", "monedas|id_moneda", "planes_de_cuentas|id_plan_de_cuenta",
+        "productos|id_producto", "transportes|id_transporte", "cajas|id_caja", "efectivo_medio_de_pago|id_efectivo_medio_de_pago",
+        "cheques|id_cheque", "cheques_propios|id_cheque_propio", "movimientos_cuentas_bancarias|id_movimiento_cuenta_bancaria",
+        "cuentas_bancarias|id_cuenta_bancaria", "bancos|id_banco", "otro_medio_de_pago|id_otro_medio_de_pago",
+        "efectivo_deposito_bancario|id_efectivo_deposito_bancario", "tarjeta_credito_propia|id_tarjeta_credito_propia"}
+
+    Public Sub New()
+        Limpiar()
+        Ejecutar("INSERT INTO proveedores (id_proveedor, raz_soc_proveedor, nom_fan_proveedor, cuit_proveedor, mail1_proveedor, mail2_proveedor) VALUES (4001, 'PROVEEDOR UNO', 'UNO', '20-1', 'a@b', 'c@d')")
+        Ejecutar("INSERT INTO operarios (id_operario, des_operario) VALUES (4001, 'OPERARIO')")
+        Ejecutar("INSERT INTO productos_depositos (id_producto_deposito, des_producto_deposito) VALUES (4001, 'CENTRAL')")
+        Ejecutar("INSERT INTO condiciones_compra (id_condicion_compra, des_condicion_compra) VALUES (4001, 'CONTADO')")
+        Ejecutar("INSERT INTO monedas (id_moneda, des_moneda) VALUES (4001, 'PESO')")
+        Ejecutar("INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta, cod_plan_de_cuenta) VALUES (4001, 'COMPRAS', '5.1')")
+        Ejecutar("INSERT INTO productos (id_producto, cod_producto, des_producto) VALUES (4001, 'P1', 'TORNILLO'), (4002, 'P2', 'TUERCA')")
+        Ejecutar("INSERT INTO tipos_comprobantes_compras (id_tipo_comprobante_compra, des_tipo_comprobante_compra, letra, es_nc, es_ctacte, stock, en_cuenta_corriente_suma, discrimina_iva, se_incluye_en_libro_iva) " &
+                 "VALUES (4001, 'FACTURA A', 'A', false, true, true, true, true, true), (4002, 'NOTA CREDITO A', 'A', true, true, true, false, true, true)")
+        Ejecutar("INSERT INTO tipos_pagos (id_tipo_pago, des_tipo_pago, es_ctacte) VALUES (4001, 'ORDEN DE PAGO', true), (4002, 'PAGO CONTADO', false)")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Limpiar()
+    End Sub
+
+    Private Shared Sub Limpiar()
+        For Each t In TablasD
+            Ejecutar("DELETE FROM " & t)
+        Next
+        For Each r In Referencias
+            Dim p = r.Split("|"c)
+            Ejecutar("DELETE FROM " & p(0) & " WHERE " & p(1) & " >= 4001")
+        Next
+    End Sub
+
+    Private Shared Function Num(ByVal sql As String) As Double
+        Return CDbl(Valor(sql))
+    End Function
+
+    ''' <summary>Saves a voucher of the type given with its number and returns its id.</summary>
+    Private Function GuardarComprobante(ByVal idTipo As Long, ByVal nro As Long, ByVal porcDesc As String) As Long
+        Dim cc As New clsComprobante_Compra
+        cc.nuevoComprobante_Compra()
+        cc.setfec_comprobante_compra("2024-03-05")
+        cc.setfec_contab_comprobante_compra("2024-03-06")
+        cc.setfec_venc_comprobante_compra("2024-04-05")
+        cc.setnro_suc_comprobante_compra("3")
+        cc.setnro_comprobante_compra(CStr(nro))
+        cc.setestado_comprobante_compra_a_activo()
+        cc.setnro_remito_comprobante_compra("R-1")
+        cc.setobs_comprobante_compra("O'Brien")
+        cc.setporc_desc_comprobante_compra(porcDesc)
+        cc.setporcentaje_descuento_pago_termino("0")
+        cc.setstock("True")
+        cc.setgenera_cta_cte("True")
+        cc.setfk_id_moneda("4001")
+        cc.setimp_moneda("1")
+        cc.setfk_id_operario("4001")
+        cc.setfk_id_producto_deposito("4001")
+        cc.setfk_id_tipo_comprobante_compra(CStr(idTipo))
+        cc.setfk_id_proveedor("4001")
+        cc.setfk_id_condicion_compra("4001")
+        Assert.True(cc.guardarComprobante_Compra())
+        Return CLng(New clsComprobantes_Compras().MaximoValor())
+    End Function
+
+    ''' <summary>Saves one item of a voucher and returns its id.</summary>
+    Private Function GuardarItem(ByVal idCC As Long, ByVal can As String, ByVal neto As String, ByVal iva As String, ByVal interno As String, ByVal desc As String, ByVal idCuenta As Long, ByVal idNoGravado As String) As Long
+        Dim it As New clsItem_Comprobante_Compra
+        it.nuevoItem_Comprobante_Compra()
+        it.setcan_item_comprobante_compra(can)
+        it.setimp_neto_item_comprobante_compra(neto)
+        it.setporc_iva_item_comprobante_compra(iva)
+        it.setimp_int_item_comprobante_compra(interno)
+        it.setporc_desc_item_comprobante_compra(desc)
+        it.setfk_id_comprobante_compra(CStr(idCC))
+        it.setfk_id_tipo_no_gravado_compra(idNoGravado)
+        it.setfk_id_plan_de_cuenta("4001")
+        it.setfk_id_cuenta_imputacion_item_compra(CStr(idCuenta))
+        Assert.True(it.guardarItem_Comprobante_Compra())
+        Return CLng(New clsItems_Comprobantes_Compras().MaximoValor())
+    End Function
+
+    Private Function GuardarCuentaImputacion(ByVal des As String) As Long
+        Dim ci As New clsCuenta_Imputacion_Items_Compras
+        ci.nuevaCuenta_Imputacion_Item_Compra()
+        ci.setdes_cuenta_imputacion_item_compra(des)
+        ci.setdes_grupo_estado_resultado("GASTOS")
+        ci.setorden_grupo_estado_resultado("1")
+        ci.guardarCuenta_Imputacion_Item_Compra()
+        Return CLng(Valor("SELECT MAX(id_cuenta_imputacion_item_compra) AS valor FROM cuentas_imputacion_items_compras"))
+    End Function
+
+    <Fact>
+    Public Sub ComprobanteCompraConItemsProductosConceptosRegimenYTotal()
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        Dim ngc As New clsTipo_No_Gravado_Compra
+        ngc.nuevoTipo_No_Gravado_Compra()
+        ngc.setdes_tipo_no_gravado_compra("EXENTO")
+        ngc.setfk_id_plan_de_cuenta("4001")
+        ngc.guardarTipo_No_Gravado_Compra()
+        Dim idNG = Valor("SELECT MAX(id_tipo_no_gravado_compra) AS valor FROM tipos_no_gravados_compras")
+
+        Dim idCC = GuardarComprobante(4001, 12, "5")
+        ' The example of getImporteTotalComprobante: 2 x 100, item -10 %, voucher 5 %, IVA 21 %,
+        ' internal tax 3 a unit: 189 + 39.69 + 6 = 234.69; a second item 1 x 50 with IVA 10.5 %.
+        Dim idItem1 = GuardarItem(idCC, "2", "100", "21", "3", "-10", idCuenta, idNG)
+        Dim idItem2 = GuardarItem(idCC, "1", "50", "10.5", "0", "0", idCuenta, "")
+        Assert.Equal("", Valor("SELECT fk_id_tipo_no_gravado_compra AS valor FROM items_comprobantes_compras WHERE id_item_comprobante_compra = " & idItem2))
+
+        Dim pxi As New clsProducto_x_Item_Comprobante_Compra
+        pxi.nuevoProducto_x_Item_Comprobante_Compra()
+        pxi.setfk_id_producto("4001")
+        pxi.setfk_id_item_comprobante_compra(CStr(idItem1))
+        Assert.True(pxi.guardarProducto_x_Item_Comprobante_Compra())
+        Assert.True(pxi.existeProducto_en_Item_Comprobante_Compra(4001))
+        Assert.False(pxi.existeProducto_en_Item_Comprobante_Compra(4002))
+
+        Dim concepto As New clsConcepto_Compra
+        concepto.nuevoConcepto_Compra()
+        concepto.setdes_concepto_compra("FLETE")
+        Assert.True(concepto.guardarConcepto_Compra())
+        Dim idConcepto = CLng(New clsConceptos_Compras().MaximoValor())
+        Dim cxi As New clsConcepto_x_Item_Comprobante_Compra
+        cxi.nuevoConcepto_x_Item_Comprobante_Compra()
+        cxi.setfk_id_concepto_compra(CStr(idConcepto))
+        cxi.setfk_id_item_comprobante_compra(CStr(idItem2))
+        Assert.True(cxi.guardarConcepto_x_Item_Comprobante_Compra())
+        Assert.True(cxi.existeConcepto_x_Item_Comprobante_Compra(idItem2))
+        Assert.Equal("FLETE", concepto.getdes_concepto(idConcepto))
+
+        Dim imp As New clsImpuesto_Compra
+        imp.nuevoImpuesto_Compra()
+        imp.setdes_impuesto_compra("INGRESOS BRUTOS")
+        imp.guardarImpuesto_Compra()
+        Dim trc As New clsTipo_Regimen_Compra
+        trc.nuevoTipo_Regimen_Compra()
+        trc.setdes_tipo_regimen_compra("PERCEPCION")
+        trc.guardarTipo_Regimen_Compra()
+        Dim re As New clsRegimen_Especial
+        re.nuevoRegimenEspecial()
+        re.setcod_regimen_especial("IB1")
+        re.setdes_regimen_especial("PERCEPCION IB")
+        re.setfk_id_plan_de_cuenta("4001")
+        re.setfk_id_impuesto_compra(Valor("SELECT MAX(id_impuesto_compra) AS valor FROM impuestos_compras"))
+        re.setfk_id_tipo_regimen_compra(Valor("SELECT MAX(id_tipo_regimen_compra) AS valor FROM tipos_regimenes_compras"))
+        re.guardarRegimenEspecial()
+        Dim idRE = Valor("SELECT MAX(id_regimen_especial) AS valor FROM regimenes_especiales")
+        Dim rxc As New clsRegimen_Especial_x_Comprobante_Compra
+        rxc.nuevoregimen_especial_x_comprobante_compra()
+        rxc.setfk_id_comprobante_compra(CStr(idCC))
+        rxc.setfk_id_regimen_especial(idRE)
+        rxc.setimp_regimen_especial_x_comprobante_compra("10")
+        rxc.guardarRegimen_Especial_x_Comprobante_Compra()
+
+        ' 234.69 + (50 + 2.5 voucher %) * 1.105 = 292.7025, plus the special regime 10 once.
+        Dim items As New clsItems_Comprobantes_Compras
+        Assert.Equal(302.7025, items.getImporteTotalComprobante(idCC), 4)
+        Assert.Equal(2, items.getItems_Comprobantes_Compras_DataSet(idCC).Tables("TablaMultiple").Rows.Count)
+
+        Dim cc As New clsComprobante_Compra
+        cc.getComprobante_Compra(idCC)
+        Assert.Equal("PROVEEDOR UNO", cc.getraz_soc_proveedor())
+        Assert.Equal("O'Brien", cc.getobs_comprobante_compra())
+        Assert.Equal("activo", cc.getestado_comprobante_compra())
+        Assert.False(cc.esNC(idCC))
+
+        Dim item As New clsItem_Comprobante_Compra
+        item.getItem_Comprobante_Compra(idItem1)
+        Assert.Equal(2.0, item.getcan_item_comprobante_compra())
+        Assert.Equal("MERCADERIA", item.getdes_cuenta_imputacion_item_compra())
+        Assert.Equal("COMPRAS", item.getdes_plan_de_cuenta())
+        Assert.True(item.existeCuentaImputacion_en_Item(idCuenta))
+
+        ' The voucher is listed for its supplier, updated, then voided: a voided voucher has no total.
+        Dim lista = New clsComprobantes_Compras().getComprobantes_Compras_DataSet("True")
+        Assert.Equal(1, lista.Tables(0).Rows.Count)
+        cc.setnro_comprobante_compra("13")
+        cc.setfec_comprobante_compra("2024-03-05")
+        cc.setfec_contab_comprobante_compra("2024-03-06")
+        cc.setfec_venc_comprobante_compra("2024-04-05")
+        Assert.True(cc.actualizarComprobante_Compra(idCC))
+        Assert.Equal("13", Valor("SELECT nro_comprobante_compra AS valor FROM comprobantes_compras"))
+        Assert.True(cc.esPosible_Anular_Comprobante_Compra(idCC))
+        cc.anularComprobante_Compra(idCC)
+        Assert.False(cc.esPosible_Anular_Comprobante_Compra(idCC))
+        Assert.Equal(0.0, items.getImporteTotalComprobante(idCC))
+
+        Assert.True(item.eliminarItem_Comprobante_Compra_x_idComprobanteCompra(idCC))
+        Assert.True(cc.eliminarComprobante_Compra(idCC))
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM comprobantes_compras"))
+    End Sub
+
+End Class
