@@ -213,4 +213,177 @@ Public Class AreaD_ComprasTests
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM comprobantes_compras"))
     End Sub
 
+    <Fact>
+    Public Sub ComprobanteRepetidoCuentaYTiposRepetidos()
+        Dim idCuenta = GuardarCuentaImputacion("SERVICIOS")
+        Dim ci As New clsCuenta_Imputacion_Items_Compras
+        Assert.True(ci.esCuenta_Imputacion_Item_CompraRepetida("SERVICIOS"))
+        Assert.False(ci.esCuenta_Imputacion_Item_CompraRepetida("OTRA"))
+        Assert.False(ci.existeItem_en_Cuenta_Imputacion_Item_Compra(idCuenta))
+
+        Dim idCC = GuardarComprobante(4001, 50, "0")
+        GuardarItem(idCC, "1", "10", "21", "0", "0", idCuenta, "")
+        ' The account is now used by an item, so the check reports it.
+        Assert.True(ci.existeItem_en_Cuenta_Imputacion_Item_Compra(idCuenta))
+
+        ' Same number, branch, type, letter and supplier is a duplicate; the voucher itself is not
+        ' a duplicate of itself when it is edited.
+        Dim cc As New clsComprobante_Compra
+        Assert.True(cc.existeComprobante_Compra(3, 50, "A", 4001, 4001))
+        Assert.Equal("El comprobante con este número ya ha sido cargado !", cc.getMensajedeError())
+        Assert.False(cc.existeComprobante_Compra(3, 51, "A", 4001, 4001))
+        Assert.False(cc.existeComprobante_Compra(3, 50, "B", 4001, 4001))
+        Assert.False(cc.existeComprobante_Compra_Actualizar(3, 50, "A", 4001, 4001, idCC))
+        Assert.True(cc.existeComprobante_Compra_x_Proveedor(3, 50, 4001, 4001))
+        GuardarComprobante(4001, 40, "0")
+        Assert.Equal(50L, cc.getMayor_Nro_Comprobante(3, "A"))
+        Assert.Equal(0L, cc.getMayor_Nro_Comprobante(9, "A"))
+
+        Dim ngc As New clsTipo_No_Gravado_Compra
+        ngc.nuevoTipo_No_Gravado_Compra()
+        ngc.setdes_tipo_no_gravado_compra("EXENTO")
+        ngc.setfk_id_plan_de_cuenta("4001")
+        ngc.guardarTipo_No_Gravado_Compra()
+        Assert.True(ngc.esTipoRepetido("EXENTO"))
+        Assert.False(ngc.esTipoRepetido("NO GRAVADO"))
+        Dim imp As New clsImpuesto_Compra
+        imp.nuevoImpuesto_Compra()
+        imp.setdes_impuesto_compra("IVA")
+        imp.guardarImpuesto_Compra()
+        Assert.True(imp.esTipoRepetido("IVA"))
+        Dim re As New clsRegimen_Especial
+        re.nuevoRegimenEspecial()
+        re.setcod_regimen_especial("R1")
+        re.setdes_regimen_especial("RETENCION IVA")
+        re.setfk_id_plan_de_cuenta("4001")
+        re.setfk_id_impuesto_compra(Valor("SELECT MAX(id_impuesto_compra) AS valor FROM impuestos_compras"))
+        re.setfk_id_tipo_regimen_compra("0")
+        re.guardarRegimenEspecial()
+        Assert.True(re.existeRegimen_Especial("R1", "OTRO"))
+        Assert.False(re.existeRegimen_Especial("R2", "OTRO"))
+        ' Types listed for current account, then only the credit-note ones.
+        Dim tipos As New clsTipos_Comprobantes_Compras
+        Assert.Equal(2, tipos.getTipos_Comprobantes_Compras_DataSet("True").Tables(0).Rows.Count)
+        Assert.Equal("NOTA CREDITO A", tipos.getTipos_Comprobantes_Compras_DataSet("", "True").Tables(0).Rows(0).Item("Comprobante"))
+    End Sub
+
+    <Fact>
+    Public Sub NotaCreditoCompraSobreUnComprobante()
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        Dim idOriginal = GuardarComprobante(4001, 70, "0")
+        GuardarItem(idOriginal, "3", "100", "21", "0", "0", idCuenta, "")
+        Dim idNC = GuardarComprobante(4002, 1, "0")
+        ' The example of getSumaImporte: 2 x 100, IVA 21, 10 %, internal 5 = 272; a second item 1 x 10.
+        GuardarItem(idNC, "2", "100", "21", "5", "10", idCuenta, "")
+        GuardarItem(idNC, "1", "10", "0", "0", "0", idCuenta, "")
+
+        Dim nc As New clsNota_Credito_Compra
+        nc.nuevaNota_Credito_Compra()
+        nc.setfk_id_comprobante_compra(CStr(idOriginal))
+        nc.setfk_id_comprobante_nota_credito_compra(CStr(idNC))
+        Assert.True(nc.guardarNota_Credito_Compra())
+        Assert.True(nc.existeNotaCredito_x_Comprobante_Compras(idOriginal))
+        Assert.True(nc.existeNota_Credito_Activa_x_Comprobante_Compras(idOriginal))
+        Assert.Equal(idOriginal, nc.traer_idComprobanteOriginal_x_id_comprobante_nota_credito(idNC))
+        Assert.True(New clsComprobante_Compra().esNC(idNC))
+        Dim notas As New clsNotas_Creditos_Compras
+        Assert.Equal(282.0, notas.getSumaImporte_Notas_Creditos_Compras_x_ComprobanteCompra(idOriginal), 6)
+        Assert.Equal(0.0, notas.getSumaImporte_Notas_Creditos_Compras_x_ComprobanteCompraEditar(idOriginal, idNC), 6)
+        Assert.Equal(1, New clsComprobantes_Compras().getNotas_Creditos_Compras_x_Proveedor_DataSet("True", 4001).Tables(0).Rows.Count)
+
+        ' A note marked as used in a payment but in none is set back to free.
+        Assert.True(nc.actualizarNotaCreditoCompra_en_Pago_TRUE(idNC))
+        Assert.Equal("True", Valor("SELECT en_pago AS valor FROM notas_creditos_compras"))
+        nc.actualizarNotasCreditosCompras_Sueltas()
+        Assert.Equal("False", Valor("SELECT en_pago AS valor FROM notas_creditos_compras"))
+
+        ' A voided note no longer counts against the voucher.
+        Dim cc As New clsComprobante_Compra
+        cc.anularComprobante_Compra(idNC)
+        Assert.False(nc.existeNota_Credito_Activa_x_Comprobante_Compras(idOriginal))
+        Assert.Equal(0.0, notas.getSumaImporte_Notas_Creditos_Compras_x_ComprobanteCompra(idOriginal))
+        Assert.True(nc.eliminarNota_Credito_Compra(idNC))
+        Assert.False(nc.existeNotaCredito_x_Comprobante_Compras(idOriginal))
+    End Sub
+
+    <Fact>
+    Public Sub OrdenDeCompraConItemsProductosConceptosYTotal()
+        Ejecutar("INSERT INTO transportes (id_transporte, des_transporte) VALUES (4001, 'EXPRESO')")
+        Dim oc As New clsOrden_de_Compra_Proveedor
+        oc.nuevoOrden_de_Compra()
+        oc.setfec_orden_de_compra_proveedor("2024-05-02")
+        oc.setfec_ent_orden_de_compra_proveedor("2024-05-20")
+        oc.setnro_orden_de_compra_proveedor("77")
+        oc.setporc_desc_orden_de_compra_proveedor("5")
+        oc.setestado_orden_de_compra_proveedor("PENDIENTE")
+        oc.setobs_orden_de_compra_proveedor("urgente")
+        oc.setreferencia_orden_de_compra_proveedor("REF")
+        oc.setdestino_orden_de_compra_proveedor("DEPOSITO")
+        oc.setnota_orden_de_compra_proveedor("NOTA")
+        oc.setlugar_entrega_orden_de_compra_proveedor("PLANTA")
+        oc.setimp_moneda("1")
+        oc.setfk_id_moneda("4001")
+        oc.setfk_id_operario("4001")
+        oc.setfk_id_transporte("4001")
+        oc.setfk_id_proveedor("4001")
+        oc.setfk_id_condicion_compra("4001")
+        Assert.True(oc.guardarOrden_de_Compra_Proveedor())
+        Dim idOC = CLng(New clsOrdenes_de_Compras_Proveedores().MaximoValor())
+        Assert.True(oc.existeOCP(77))
+        Assert.False(oc.existeOCP(78))
+
+        Dim concepto As New clsConcepto_Orden_de_Compra_Proveedor
+        concepto.nuevoConcepto_Orden_de_compra_proveedor()
+        concepto.setdes_Concepto_Orden_de_Compra_Proveedor("ARMADO")
+        concepto.guardarConcepto_Orden_de_Compra_Proveedor()
+        Dim idConcepto = Valor("SELECT MAX(id_concepto_orden_de_compra_proveedor) AS valor FROM conceptos_ordenes_de_compras_proveedores")
+        ' The example of getImporteTotalOrdenDeCompraProveedor: 2 x 100 + 10 % = 220, order 5 %
+        ' = 231, IVA 21 % = 279.51; a second line 1 x 100 without IVA = 105.
+        Dim ids As New List(Of Long)
+        For Each linea In {({"2", "100", "21", "10"}), ({"1", "100", "0", "0"})}
+            Dim it As New clsItem_Orden_de_Compra_Proveedor
+            it.nuevoItem_Orden_de_Compra()
+            it.setcan_item_orden_de_compra_proveedor(linea(0))
+            it.setimp_neto_item_orden_de_compra_proveedor(linea(1))
+            it.setporc_iva_item_orden_de_compra_proveedor(linea(2))
+            it.setporc_desc_item_orden_de_compra_proveedor(linea(3))
+            it.setfk_id_orden_de_compra_proveedor(CStr(idOC))
+            Assert.True(it.guardarItem_Orden_de_Compra_Proveedor())
+            ids.Add(CLng(New clsItems_Ordenes_de_Compras_Proveedores().MaximoValor()))
+        Next
+        Dim pxi As New clsProducto_x_Item_Orden_de_Compra_Proveedor
+        pxi.nuevoProducto_x_Item_Orden_de_Compra_Proveedor()
+        pxi.setfk_id_producto("4001")
+        pxi.setfk_id_item_orden_de_compra_proveedor(CStr(ids(0)))
+        Assert.True(pxi.guardarProducto_x_Item_Orden_de_Compra_Proveedor())
+        Assert.True(pxi.existeProducto_x_Item_Orden_de_Compra(ids(0)))
+        Assert.False(pxi.existeProducto_x_Item_Orden_de_Compra(ids(1)))
+        Dim cxi As New clsConcepto_x_Item_Orden_de_Compra_Proveedor
+        cxi.nuevoConcepto_x_Item_orden_de_compra_proveedor()
+        cxi.setfk_id_concepto_orden_de_compra_proveedor(idConcepto)
+        cxi.setfk_id_item_orden_de_compra_proveedor(CStr(ids(1)))
+        Assert.True(cxi.guardarConcepto_x_Item_orden_de_compra_proveedor())
+        Assert.True(cxi.existeConcepto_x_Item_orden_de_compra_proveedor(ids(1)))
+
+        Dim items As New clsItems_Ordenes_de_Compras_Proveedores
+        Assert.Equal(384.51, items.getImporteTotalOrdenDeCompraProveedor(idOC), 6)
+        Assert.Equal(2, items.getItems_Ordenes_de_Compras_Proveedores_DataSet(idOC).Tables(0).Rows.Count)
+
+        oc.getOrden_de_Compra_Proveedor(idOC)
+        Assert.Equal("PROVEEDOR UNO", oc.getraz_soc_proveedor())
+        Assert.Equal("EXPRESO", oc.getdes_transporte())
+        Assert.Equal("a@b", oc.getmail1_proveedor())
+        Assert.True(oc.actualizarEstadoOrden_de_Compra_Proveedor(idOC, "CUMPLIDA"))
+        Assert.Equal(1, New clsOrdenes_de_Compras_Proveedores().getOrdenes_de_Compras_Proveedores_DataSet(strEstado:="CUMPLIDA").Tables(0).Rows.Count)
+        Assert.Equal(0, New clsOrdenes_de_Compras_Proveedores().getOrdenes_de_Compras_Proveedores_DataSet(strEstado:="PENDIENTE").Tables(0).Rows.Count)
+
+        Dim item As New clsItem_Orden_de_Compra_Proveedor
+        Assert.True(item.actualizarEstado(ids(0), "RECIBIDO", "ok"))
+        item.getItem_Orden_de_Compra_Proveedor(ids(0))
+        Assert.Equal("RECIBIDO", item.getestado_item_orden_de_compra_proveedor())
+        Assert.True(item.eliminarItem_Orden_de_Compra_x_idOrdenDeCompraProveedor(idOC))
+        Assert.True(oc.eliminarOrden_de_Compra(idOC))
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM ordenes_de_compras_proveedores"))
+    End Sub
+
 End Class
