@@ -386,4 +386,193 @@ Public Class AreaD_ComprasTests
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM ordenes_de_compras_proveedores"))
     End Sub
 
+    Private Function GuardarPago(ByVal nro As String) As Long
+        Dim pago As New clsPago
+        pago.nuevoPago()
+        pago.setfec_pago("2024-06-10")
+        pago.setnro_suc_pago("1")
+        pago.setnro_pago(nro)
+        pago.setobs_pago("pago d'prueba")
+        pago.setfk_id_proveedor("4001")
+        pago.setfk_id_operario("4001")
+        pago.setfk_id_tipo_pago("4001")
+        Assert.True(pago.guardarPago())
+        Return CLng(New clsPagos().MaximoValor())
+    End Function
+
+    Private Function GuardarRetencion(ByVal idPago As Long, ByVal nro As String, ByVal importe As String) As Boolean
+        Dim rg As New clsRetencion_Ganancia
+        rg.nuevoRetencionGanancia()
+        rg.setfec_retencion_ganancia("2024-06-10")
+        rg.setimp_retencion(importe)
+        rg.setimp_presente_pago("1000")
+        rg.setimp_neto_presente_pago("826.45")
+        rg.setimp_pagos_anteriores("0")
+        rg.setimp_minimo_imponible("224000")
+        rg.setimp_base_calculo("0")
+        rg.setporc_retencion_ganancia("2")
+        rg.setimp_retenciones_anteriores("0")
+        rg.setimp_a_retener(importe)
+        rg.setnro_retencion_ganancia(nro)
+        rg.setfk_id_pago(CStr(idPago))
+        rg.setfk_id_proveedor("4001")
+        Return rg.guardarRetencionGanancia()
+    End Function
+
+    <Fact>
+    Public Sub PagoConSusMediosImputadoAComprobanteYAjuste()
+        Ejecutar("INSERT INTO cajas (id_caja, des_caja) VALUES (4001, 'CAJA')")
+        Ejecutar("INSERT INTO efectivo_medio_de_pago (id_efectivo_medio_de_pago, imp_efectivo_medio_de_pago, imp_equivalente_peso) VALUES (4001, 50, 2)")
+        Ejecutar("INSERT INTO cheques (id_cheque, imp_cheque, estado_cheque) VALUES (4001, 200, 'entregado')")
+        Ejecutar("INSERT INTO cheques_propios (id_cheque_propio, imp_cheque_propio, estado_cheque_propio) VALUES (4001, 300, 'emitido')")
+        Ejecutar("INSERT INTO movimientos_cuentas_bancarias (id_movimiento_cuenta_bancaria, imp_movimiento_cuenta_bancaria) VALUES (4001, 400)")
+        Ejecutar("INSERT INTO otro_medio_de_pago (id_otro_medio_de_pago, imp_otro_medio_de_pago, des_otro_medio_de_pago) VALUES (4001, 50, 'COMPENSACION')")
+        Ejecutar("INSERT INTO efectivo_deposito_bancario (id_efectivo_deposito_bancario, imp_efectivo_deposito_bancario, imp_equivalente_peso) VALUES (4001, 60, 1)")
+        Ejecutar("INSERT INTO tarjeta_credito_propia (id_tarjeta_credito_propia) VALUES (4001)")
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        Dim idCC = GuardarComprobante(4001, 90, "0")
+        GuardarItem(idCC, "1", "1000", "21", "0", "0", idCuenta, "")
+        Dim idNC = GuardarComprobante(4002, 2, "0")
+        GuardarItem(idNC, "1", "20", "0", "0", "0", idCuenta, "")
+
+        Dim idPago = GuardarPago("15")
+        Dim e As New clsEfectivo_Medio_De_Pago_en_Pago
+        e.nuevoEfectivo_Medio_de_Pago_en_Pago() : e.setfk_id_pago(CStr(idPago)) : e.setfk_id_caja("4001") : e.setfk_id_efectivo_medio_de_pago("4001")
+        Assert.True(e.guardarEfectivo_Medio_de_Pago_en_Pago())
+        Dim ch As New clsCheque_en_Pago
+        ch.nuevoCheque_en_Pago() : ch.setfk_id_pago(CStr(idPago)) : ch.setfk_id_caja("4001") : ch.setfk_id_cheque("4001")
+        Assert.True(ch.guardarCheque_en_Pago())
+        Dim cp As New clsCheque_Propio_en_Pago
+        cp.nuevoCheque_Propio_en_Pago() : cp.setfk_id_pago(CStr(idPago)) : cp.setfk_id_caja("4001") : cp.setfk_id_cheque_propio("4001")
+        Assert.True(cp.guardarCheque_Propio_en_Pago())
+        Dim mcb As New clsMovimiento_Cuenta_Bancaria_en_Pago
+        mcb.nuevoMovimiento_Cuenta_Bancaria_en_Pago() : mcb.setfk_id_pago(CStr(idPago)) : mcb.setfk_id_caja("4001") : mcb.setfk_id_movimiento_cuenta_bancaria("4001")
+        Assert.True(mcb.guardarMovimiento_Cuenta_Bancaria_en_Pago())
+        Dim omp As New clsOtro_Medio_De_Pago_en_Pago
+        omp.nuevoOtro_Medio_de_Pago_en_Pago() : omp.setfk_id_pago(CStr(idPago)) : omp.setfk_id_caja("4001") : omp.setfk_id_otro_medio_de_pago("4001")
+        Assert.True(omp.guardarOtro_Medio_de_Pago_en_Pago())
+        Dim edb As New clsEfectivo_Deposito_Bancario_en_Pagos
+        edb.nuevoEfectivo_Deposito_Bancario_en_Pago() : edb.setfk_id_pago(CStr(idPago)) : edb.setfk_id_caja("4001") : edb.setfk_id_efectivo_deposito_bancario("4001")
+        Assert.True(edb.guardarEfectivo_Deposito_Bancario_en_Pago())
+        Dim tc As New clsTarjeta_Credito_Propia_en_Pago
+        tc.nuevotarjeta_credito_propia_en_pago() : tc.setfk_id_pago(CStr(idPago)) : tc.setfk_id_caja("4001") : tc.setfk_id_tarjeta_credito_propia("4001")
+        tc.setimp_tarjeta_credito_propia_en_pago("70") : tc.setcbte_tarjeta_credito_propia_en_pago("C-1") : tc.setobs_tarjeta_credito_propia_en_pago("")
+        Assert.True(tc.guardarTarjeta_Credito_Propia_en_Pago())
+        Dim ncp As New clsNota_Credito_Compra_en_Pago
+        ncp.nuevoNotaCreditoCompra_en_Pago() : ncp.setfk_id_pago(CStr(idPago)) : ncp.setfk_id_caja("4001") : ncp.setfk_id_comprobante_compra(CStr(idNC))
+        Assert.True(ncp.guardarNotaCreditoCompra_en_Pago())
+        Assert.True(GuardarRetencion(idPago, "501", "30"))
+
+        ' Withholding 30 + cash 50 x 2 + other 50 + transfer 400 + cheque 200 + own cheque 300 - credit note 20.
+        Dim pago As New clsPago
+        Assert.Equal(1060.0, pago.traerImportePago(idPago), 6)
+
+        Dim pcc As New clsPago_en_Comprobante_Compra
+        pcc.nuevoPago_en_Comprobante_Compra()
+        pcc.setfk_id_pago(CStr(idPago)) : pcc.setfk_id_comprobante_compra(CStr(idCC))
+        pcc.setimp_pago_en_comprobante_compra("500") : pcc.setimp_neto_pago_en_comprobante_compra("413.22") : pcc.setes_saldo_pago_anterior("False")
+        Assert.True(pcc.guardarPago_en_Comprobante_Compra())
+        Dim aj As New clsAjuste_Cuenta_Corriente_Proveedores
+        aj.nuevoAjuste_Cuenta_Corriente_Proveedor()
+        aj.setdes_ajuste_cuenta_corriente_proveedor("DIFERENCIA")
+        aj.setfec_ajuste_cuenta_corriente_proveedor("2024-06-01")
+        aj.setfk_id_proveedor("4001")
+        aj.setes_ctacte("True")
+        aj.setimp_ajuste_cuenta_corriente_proveedor("100")
+        Assert.True(aj.guardarAjuste_Cuenta_Corriente_Proveedor())
+        Dim idAjuste = CLng(Valor("SELECT MAX(id_ajuste_cuenta_corriente_proveedor) AS valor FROM ajustes_cuenta_corriente_proveedores"))
+        Dim paj As New clsPago_en_Ajuste_Cuenta_Corriente_Proveedor
+        paj.nuevoPago_en_Ajuste_Cuenta_Corriente_Proveedor()
+        paj.setfk_id_pago(CStr(idPago)) : paj.setfk_id_ajuste_cuenta_corriente_proveedor(CStr(idAjuste))
+        paj.setimp_pago_en_ajuste_cuenta_corriente_proveedor("100") : paj.setes_saldo_pago_anterior("False")
+        Assert.True(paj.guardarPago_en_Ajuste_Cuenta_Corriente_Proveedor())
+
+        ' Unapplied: the amount plus bank deposit 60 and own card 70, less 500 and 100 applied.
+        Assert.Equal(590.0, pago.traerImportePagoSinImputar(idPago), 6)
+        Assert.True(pcc.existeImputaciones_en_Pago(idPago))
+        Assert.True(paj.existeImputaciones_en_Ajuste(idAjuste))
+        ' The voucher (1210) keeps 710 to pay.
+        Dim impagos = New clsComprobantes_Compras().getComprobantes_Compras_Impagos_DataSet("True", 4001)
+        Assert.Equal(1, impagos.Tables(0).Rows.Count)
+        Assert.Equal(710.0, CDbl(impagos.Tables(0).Rows(0).Item("Saldo")), 6)
+
+        pago.getPago(idPago)
+        Assert.Equal("PROVEEDOR UNO", pago.getraz_soc_proveedor())
+        Assert.Equal("ORDEN DE PAGO", pago.getdes_tipo_pago())
+        Assert.Equal(1, New clsPagos().getPagos_DataSet("True").Tables(0).Rows.Count)
+        Assert.Equal(0, New clsPagos().getPagos_DataSet("False").Tables(0).Rows.Count)
+
+        ' Unapplying frees the payment again.
+        Assert.True(pcc.eliminarPago_en_Comprobante_Compra_x_idPago(idPago))
+        Assert.True(paj.eliminarPago_en_Ajuste_Cuenta_Corriente_proveedor_x_idPago(idPago))
+        Assert.Equal(1190.0, pago.traerImportePagoSinImputar(idPago), 6)
+        Assert.True(pago.eliminarPago(idPago))
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM pagos"))
+    End Sub
+
+    <Fact>
+    Public Sub PagoRepetidoNumeroMayorYSaldoSinImputar()
+        Dim idPago = GuardarPago("15")
+        GuardarPago("8")
+        Dim pago As New clsPago
+        Assert.True(pago.existePago("1", "15", 4001))
+        Assert.Equal("El pago con este número ya ha sido cargado !", pago.getMensajedeError())
+        Assert.False(pago.existePago("1", "15", 4002))
+        Assert.False(pago.existePago("", "", 4001))
+        Assert.False(pago.existePago_Actualizar("1", "15", 4001, idPago))
+        Assert.Equal(15L, pago.getMayor_Nro_Pago(1, 4001))
+        ' A payment with no means has nothing to apply.
+        Assert.Equal(0.0, pago.traerImportePagoSinImputar(idPago))
+
+        ' A balance carried from an earlier payment is stored against the new one.
+        Dim idNuevo = GuardarPago("16")
+        Dim s As New clsPago_Saldo_Sin_Imputar_En_Pago
+        s.nuevoPago_Saldo_Sin_Imputar_En_Pago()
+        s.setfk_id_pago(CStr(idNuevo)) : s.setfk_id_pago_con_saldo(CStr(idPago))
+        s.setimp_pago_saldo_sin_imputar_en_pago("25") : s.setdes_pago_saldo_sin_imputar_en_pago("saldo anterior")
+        Assert.True(s.guardarPago_Saldo_Sin_Imputar_En_Pago())
+        Assert.Equal("25", Valor("SELECT imp_pago_saldo_sin_imputar_en_pago AS valor FROM pagos_saldos_sin_imputar_en_pago WHERE fk_id_pago_con_saldo = " & idPago))
+
+        pago.getPago(idNuevo)
+        pago.setnro_pago("17")
+        pago.setfec_pago("2024-06-11")
+        Assert.True(pago.actualizarPago(idNuevo))
+        Assert.True(pago.existePago("1", "17", 4001))
+    End Sub
+
+    <Fact>
+    Public Sub RetencionGananciaNumeroRepetidoImporteDelMesYAlicuotas()
+        Dim idPago = GuardarPago("20")
+        Assert.True(GuardarRetencion(idPago, "700", "45.5"))
+        Assert.True(GuardarRetencion(idPago, "701", "4.5"))
+        Dim rg As New clsRetencion_Ganancia
+        Assert.True(rg.esNumeroRetencionGanancia_Repetido(700))
+        Assert.False(rg.esNumeroRetencionGanancia_Repetido(702))
+        Assert.True(rg.existeRetenciones_Ganancias_en_Pago(idPago))
+        Assert.True(rg.existeRetenciones_Ganancias_x_MesAno(2024, 6))
+        Assert.False(rg.existeRetenciones_Ganancias_x_MesAno(2024, 7))
+
+        Dim rgs As New clsRetenciones_Ganancias
+        Assert.Equal(50.0, rgs.traerImporteRetencionesGanancias_x_Proveedor_PorMes(4001, 6, 2024), 6)
+        Assert.Equal(0.0, rgs.traerImporteRetencionesGanancias_x_Proveedor_PorMes(4001, 5, 2024))
+        Assert.Equal(2, rgs.getComprobantes_Retenciones_Ganancias_DataSet().Tables(0).Rows.Count)
+        ' The withholdings count in the payment's amount.
+        Assert.Equal(50.0, New clsPago().traerImportePago(idPago), 6)
+
+        Dim idRG = CLng(rgs.MaximoValor())
+        rg.getRetencion_Ganancia(idRG)
+        Assert.Equal(4.5, CDbl(rg.getimp_retencion()), 6)
+        Assert.True(rg.eliminarRetencion_Ganancia(idRG))
+        Assert.True(rg.eliminarRetencion_Ganancia_x_idPago(idPago))
+        Assert.False(rg.existeRetenciones_Ganancias_en_Pago(idPago))
+
+        Ejecutar("INSERT INTO retenciones_ganancias_alicuotas (cod_retencion_ganancia_alicuota, des_retencion_ganancia_alicuota, porc_insc_retencion_ganancia_alicuota, porc_no_insc_retencion_ganancia_alicuota, imp_minimo_retencion_ganancia_alicuota, habilitada) " &
+                 "VALUES ('78', 'ENAJENACION', 2, 10, 224000, true), ('94', 'LOCACIONES', 6, 28, 0, false)")
+        Dim al As New clsRetenciones_Ganancias_Alicuotas
+        Assert.Equal(2, al.getRetenciones_Ganancias_Alicuotas_DataSet().Tables(0).Rows.Count)
+        Dim habilitadas = al.getRetenciones_Ganancias_Alicuotas_DataSet("True").Tables(0)
+        Assert.Equal(1, habilitadas.Rows.Count)
+        Assert.Equal("78", habilitadas.Rows(0).Item("Código"))
+    End Sub
+
 End Class
