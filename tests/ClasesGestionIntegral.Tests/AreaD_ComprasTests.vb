@@ -533,6 +533,20 @@ Public Class AreaD_ComprasTests
         Assert.True(s.guardarPago_Saldo_Sin_Imputar_En_Pago())
         Assert.Equal("25", Valor("SELECT imp_pago_saldo_sin_imputar_en_pago AS valor FROM pagos_saldos_sin_imputar_en_pago WHERE fk_id_pago_con_saldo = " & idPago))
 
+        ' A payment without vouchers is imputed to purchase accounts instead.
+        Dim idCuenta = GuardarCuentaImputacion("ALQUILER")
+        Dim cip As New clsCuenta_Imputacion_Pago_x_Pago
+        For Each importe In {"100", "40"}
+            cip.nuevaCuentaImputacionPago_x_Pago()
+            cip.setfk_id_pago(CStr(idNuevo)) : cip.setfk_id_cuenta_imputacion_item_compra(CStr(idCuenta))
+            cip.setimp_cuenta_imputacion_pago_x_pago(importe)
+            Assert.True(cip.guardarCuentaImputacionPago_x_Pago())
+        Next
+        Assert.True(cip.existeCuentaImputacionPago_x_Pago(idNuevo))
+        Assert.Equal(2, New clsCuentas_Imputacion_Pagos_x_Pagos().getCuentasImputacionPagos_x_idPago_DataSet(idNuevo).Tables(0).Rows.Count)
+        Assert.True(cip.eliminarCuentaImputacionPago_x_Pago(idNuevo))
+        Assert.False(cip.existeCuentaImputacionPago_x_Pago(idNuevo))
+
         pago.getPago(idNuevo)
         pago.setnro_pago("17")
         pago.setfec_pago("2024-06-11")
