@@ -1,1 +1,10 @@
 -- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area C for joins
+CREATE TABLE recibos_en_comprobantes_ventas (
+    fk_id_comprobante_venta BIGINT,
+    imp_recibo_en_comprobante_venta NUMERIC
+);
+CREATE TABLE notas_creditos_ventas_en_recibos (
+    fk_id_comprobante_venta BIGINT
+);

@@ -161,8 +161,7 @@ Public Class clsComprobante_Venta_Relacionado
     End Function
 
     ''' <summary>
-    ''' Counts only related vouchers whose state is exactly 'ACTIVO'. PostgreSQL compares this text
-    ''' case-sensitively.
+    ''' Counts only related vouchers whose state is 'activo'.
     ''' </summary>
     Public Function existeComprobanteRelacionado_Activo_x_Comprobante_Ventas(ByVal idComprobanteVenta As Long) As Boolean
 
@@ -174,7 +173,7 @@ Public Class clsComprobante_Venta_Relacionado
         query &= "Comprobantes_Ventas As cv "
         query &= "WHERE ncv.fk_id_comprobante_relacionado = cv.id_comprobante_venta "
         query &= "And ncv.fk_id_comprobante_venta = " & idComprobanteVenta & " "
-        query &= "And cv.estado_comprobante_venta = 'ACTIVO' "
+        query &= "And cv.estado_comprobante_venta = 'activo' "
 
         conPostgreSQL.consultas(query)
 

@@ -13,7 +13,7 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "FROM Comprobantes_Ventas AS cv, "
         query = query & "Tipos_Comprobantes_Ventas tcv "
         query = query & "WHERE cv.fk_id_tipo_comprobante_venta = tcv.id_tipo_comprobante_venta "
-        query = query & "AND tcv.es_nota_credito = false "
+        query = query & "AND tcv.es_nc = false "
         query = query & "AND cv.genera_cta_cte = True "
         ' If the given document is missing or belongs to another customer, the subquery yields
         ' NULL, no row matches and the function returns False. Documents on the same date are not

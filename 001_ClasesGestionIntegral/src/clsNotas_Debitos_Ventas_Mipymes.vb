@@ -93,8 +93,7 @@ Public Class clsNotas_Debitos_Ventas_Mipymes
         query &= "WHERE icv.fk_id_comprobante_venta = ncv.fk_id_comprobante_nota_debito_venta "
         query &= "AND ncv.fk_id_comprobante_venta = " & idComprobante & " "
         query &= "AND icv.fk_id_comprobante_venta = cv.id_comprobante_venta "
-        ' Matches the state 'activo' in lowercase. This is case-sensitive, unlike the 'ACTIVO'
-        ' check in clsComprobante_Venta_Relacionado.
+        ' Matches the state 'activo' in lowercase.
         query &= "AND cv.estado_comprobante_venta = 'activo' "
         ' Notes with different voucher discount percentages give separate result rows.
         query &= "GROUP BY cv.porc_desc_comprobante_venta "

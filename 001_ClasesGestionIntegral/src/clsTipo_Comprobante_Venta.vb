@@ -92,7 +92,7 @@ Public Class clsTipo_Comprobante_Venta
             ' CBool accepts "True", "False" or numeric text and throws InvalidCastException on
             ' anything else. The Boolean then concatenates as True or False, which PostgreSQL
             ' reads as a boolean literal.
-            query = query & "AND tcv.es_nota_credito = " & CBool(strEsNC) & " "
+            query = query & "AND tcv.es_nc = " & CBool(strEsNC) & " "
         End If
 
         If strEsFCE <> "" Then
