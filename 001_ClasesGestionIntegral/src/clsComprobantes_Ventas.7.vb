@@ -461,7 +461,7 @@ Partial Public Class clsComprobantes_Ventas
         query += ",'JUNE','JUNIO')"
         query += ",'JULY','JULIO')"
         query += ",'AUGUST','AGOSTO')"
-        query += ",'SEPTEMBER','SPTIEMBRE')"
+        query += ",'SEPTEMBER','SEPTIEMBRE')"
         query += ",'OCTOBER','OCTUBRE')"
         query += ",'NOVEMBER','NOVIEMBRE')"
         query += ",'DECEMBER','DICIEMBRE')"

@@ -18,6 +18,8 @@ Public Class AreaC_VentasTests
             "INSERT INTO tipos_documentos (id_tipo_documento, des_tipo_documento, cod_tipo_documento, en_uso, can_caracteres_tipo_documento) VALUES (9001, 'CUIT C', '80', True, 11)",
             "DELETE FROM clientes WHERE id_cliente = 9001",
             "INSERT INTO clientes (id_cliente, raz_soc_cliente, doc_cliente, loc_cliente, fk_id_tipo_iva, fk_id_tipo_documento, fk_id_operario, fk_id_provincia) VALUES (9001, 'CLIENTE AREA C', '20111111112', 'CORDOBA', 9001, 9001, 9001, 9001)",
+            "DELETE FROM clientes_domicilios WHERE id_cliente_domicilio = 9001",
+            "INSERT INTO clientes_domicilios (id_cliente_domicilio, des_cliente_domicilio, calle_cliente, nro_casa_cliente, loc_cliente, fk_id_provincia) VALUES (9001, 'CENTRAL', 'SAN MARTIN', '100', 'CORDOBA', 9001)",
             "DELETE FROM operarios WHERE id_operario = 9001",
             "INSERT INTO operarios (id_operario, des_operario) VALUES (9001, 'VENDEDOR C')",
             "DELETE FROM productos_depositos WHERE id_producto_deposito = 9001",
@@ -79,7 +81,7 @@ Public Class AreaC_VentasTests
         cv.setfk_id_producto_deposito("9001")
         cv.setfk_id_operario("9001")
         cv.setfk_id_tipo_comprobante_venta(tipo)
-        cv.setfk_id_cliente_domicilio("0")
+        cv.setfk_id_cliente_domicilio("9001")
         cv.setfk_id_cliente("9001")
         cv.setfk_id_condicion_venta("9001")
         Assert.True(cv.guardarComprobante_Venta())
@@ -156,6 +158,13 @@ Public Class AreaC_VentasTests
         Assert.Equal(296.36, items.getImporteTotalComprobante(idCV), 6)
         Assert.Equal(30.0, New clsPercepciones_x_Comprobantes_Ventas().traerImporteTotalPercepciones(idCV), 6)
         Assert.Equal(1, New clsPercepciones_x_Comprobantes_Ventas().getPercepciones_x_Comprobantes_Ventas_DataSet(idCV).Tables(0).Rows.Count)
+        Dim lista As DataTable = New clsComprobantes_Ventas().getComprobantes_Ventas_DataSet("True", FiltroNroComprobanteVenta:="101").Tables(0)
+        Assert.Equal(1, lista.Rows.Count)
+        Assert.Equal("Factura Z 0009-00000101", lista.Rows(0).Item("Comprobante"))
+        Assert.Equal(2L, CLng(lista.Rows(0).Item("Items")))
+        Assert.Equal(296.36, CDbl(lista.Rows(0).Item("Total")), 6)
+        Assert.Equal("CENTRAL SAN MARTIN 100 CORDOBA PROVINCIA C", lista.Rows(0).Item("Domicilio"))
+        Assert.Equal(0, New clsComprobantes_Ventas().getComprobantes_Ventas_DataSet("True", MostrarSoloAnulados:=True).Tables(0).Rows.Count)
 
         Dim cv As New clsComprobante_Venta
         cv.getComprobante_Venta(idCV)
@@ -446,6 +455,9 @@ Public Class AreaC_VentasTests
         Call New clsComprobante_Venta().anularComprobante_Venta(id2)
         NuevoItem(NuevoComprobante("53", fecha:="2024-04-02"), "1", "100")
         NuevoItem(NuevoComprobante("54", tipo:="9002"), "1", "10")
+        NuevoComprobante("55", fecha:="2024-09-02")
+        Dim meses As DataTable = New clsComprobantes_Ventas().getMeses_Contabilizacion_Comprobantes_Ventas_DataSet().Tables(0)
+        Assert.Equal({"MARZO", "ABRIL", "SEPTIEMBRE"}, meses.Rows.Cast(Of DataRow).Select(Function(r) CStr(r.Item("NombreMes")).Trim()).ToArray())
         Dim filas As DataTable = New clsComprobantes_Ventas().getComprobantes_Ventas_LibroIVA_DataSet(3, 2024).Tables(0)
         Assert.Equal(3, filas.Rows.Count)
         Dim fila As DataRow = filas.Select("ID = " & id1)(0)
