@@ -268,6 +268,10 @@ Public Class AreaC_VentasTests
         Dim cvs As New clsComprobantes_Ventas
         Assert.Equal(81.0, cvs.traerImporteVencidoComprobantes_Ventas_x_Cliente_HastaFecha(9001, "2024-05-01"), 6)
         Assert.Equal(0.0, cvs.traerImporteVencidoComprobantes_Ventas_x_Cliente_HastaFecha(9001, "2024-04-01"), 6)
+        Dim impagos As DataTable = cvs.getComprobantes_Ventas_Impagos_DataSet("True", 9001).Tables(0)
+        Assert.Equal(1, impagos.Rows.Count)
+        Assert.Equal(81.0, CDbl(impagos.Rows(0).Item("Saldo")), 6)
+        Assert.Equal(131.0, New clsItems_Comprobantes_Ventas().traerImporteComprobantes_Ventas_x_Cliente_HastaFecha(9001, False, "True", "2024-03-31"), 6)
         Dim idAnterior As Long = NuevoComprobante("22", fecha:="2024-03-01")
         Dim idPosterior As Long = NuevoComprobante("23", fecha:="2024-03-20")
         Assert.True(cvs.existenComprobantesImpagosAnteriores(idPosterior, 9001))
