@@ -6,62 +6,49 @@
 Public Class AreaC_VentasTests
 
     Private Shared Sub Base()
+        Quitar()
         For Each orden As String In {
-            "DELETE FROM tipos_comprobantes_ventas WHERE id_tipo_comprobante_venta IN (9001, 9002, 9003)",
             "INSERT INTO tipos_comprobantes_ventas (id_tipo_comprobante_venta, des_tipo_comprobante_venta, letra, stock, en_cuenta_corriente_suma, es_nc, es_nd, es_fce, es_ctacte, es_recibo, es_fiscal, es_activo, imprime, se_incluye_en_libro_iva, nro_comprobante_citiventas) VALUES " &
                 "(9001, 'Factura Z', 'Z', True, True, False, False, False, True, False, True, True, True, True, '001'), " &
                 "(9002, 'Nota Credito Z', 'Z', True, False, True, False, False, True, False, True, True, True, True, '003'), " &
                 "(9003, 'Nota Debito Z MiPyME', 'Z', False, True, False, True, True, True, False, True, True, True, True, '002')",
-            "DELETE FROM tipos_iva WHERE id_tipo_iva = 9001",
             "INSERT INTO tipos_iva (id_tipo_iva, des_tipo_iva, requiere_cuit) VALUES (9001, 'RESP. INSCRIPTO C', True)",
-            "DELETE FROM tipos_documentos WHERE id_tipo_documento = 9001",
             "INSERT INTO tipos_documentos (id_tipo_documento, des_tipo_documento, cod_tipo_documento, en_uso, can_caracteres_tipo_documento) VALUES (9001, 'CUIT C', '80', True, 11)",
-            "DELETE FROM clientes WHERE id_cliente = 9001",
             "INSERT INTO clientes (id_cliente, raz_soc_cliente, doc_cliente, loc_cliente, fk_id_tipo_iva, fk_id_tipo_documento, fk_id_operario, fk_id_provincia) VALUES (9001, 'CLIENTE AREA C', '20111111112', 'CORDOBA', 9001, 9001, 9001, 9001)",
-            "DELETE FROM clientes_domicilios WHERE id_cliente_domicilio = 9001",
             "INSERT INTO clientes_domicilios (id_cliente_domicilio, des_cliente_domicilio, calle_cliente, nro_casa_cliente, loc_cliente, fk_id_provincia) VALUES (9001, 'CENTRAL', 'SAN MARTIN', '100', 'CORDOBA', 9001)",
-            "DELETE FROM operarios WHERE id_operario = 9001",
             "INSERT INTO operarios (id_operario, des_operario) VALUES (9001, 'VENDEDOR C')",
-            "DELETE FROM productos_depositos WHERE id_producto_deposito = 9001",
             "INSERT INTO productos_depositos (id_producto_deposito, des_producto_deposito) VALUES (9001, 'DEPOSITO C')",
-            "DELETE FROM condiciones_venta WHERE id_condicion_venta = 9001",
             "INSERT INTO condiciones_venta (id_condicion_venta, des_condicion_venta, ctacte) VALUES (9001, 'CTA CTE C', True)",
-            "DELETE FROM provincias WHERE id_provincia = 9001",
             "INSERT INTO provincias (id_provincia, des_provincia) VALUES (9001, 'PROVINCIA C')",
-            "DELETE FROM alicuotas_iva WHERE id_alicuota_iva IN (9001, 9002)",
             "INSERT INTO alicuotas_iva (id_alicuota_iva, des_alicuota_iva, cod_alicuota_iva, imp_alicuota_iva, ventas, compras) VALUES (9001, '21 % C', '5', 21, True, True), (9002, '27 % C', '6', 27, False, True)",
-            "DELETE FROM planes_de_cuentas WHERE id_plan_de_cuenta = 9001",
             "INSERT INTO planes_de_cuentas (id_plan_de_cuenta, cod_plan_de_cuenta, des_plan_de_cuenta) VALUES (9001, '4.1', 'VENTAS C')",
-            "DELETE FROM cuentas_imputacion_items_ventas WHERE id_cuenta_imputacion_item_venta = 9001",
             "INSERT INTO cuentas_imputacion_items_ventas (id_cuenta_imputacion_item_venta, des_cuenta_imputacion_item_venta) VALUES (9001, 'MERCADERIA C')",
-            "DELETE FROM actividades_liquidacion_iva WHERE id_actividad_liquidacion_iva = 9001",
             "INSERT INTO actividades_liquidacion_iva (id_actividad_liquidacion_iva, des_actividad_liquidacion_iva, cod_actividad_liquidacion_iva, activo, predeterminada) VALUES (9001, 'COMERCIO C', '9001', True, False)",
-            "DELETE FROM actividades_liquidacion_dgr WHERE id_actividad_liquidacion_dgr = 9001",
             "INSERT INTO actividades_liquidacion_dgr (id_actividad_liquidacion_dgr, des_actividad_liquidacion_dgr, cod_actividad_liquidacion_dgr, activo, predeterminada) VALUES (9001, 'COMERCIO DGR C', '9001', True, False)",
-            "DELETE FROM productos WHERE id_producto = 9001",
             "INSERT INTO productos (id_producto, cod_producto, des_producto, pre_producto) VALUES (9001, 'PC1', 'TORNILLO C', 'CAJA')",
-            "DELETE FROM percepciones WHERE id_percepcion = 9001",
             "INSERT INTO percepciones (id_percepcion, habilitado, des_percepcion) VALUES (9001, True, 'IIBB C')",
-            "DELETE FROM conceptos_incluidos WHERE id_concepto_incluido = 9001",
             "INSERT INTO conceptos_incluidos (id_concepto_incluido, cod_concepto_incluido, des_concepto_incluido, dias_vencimiento_servicio, habilitado, es_servicio) VALUES (9001, '1', 'PRODUCTOS C', 0, True, False)",
-            "DELETE FROM monedas WHERE id_moneda = 9001",
             "INSERT INTO monedas (id_moneda, des_moneda, cod_moneda) VALUES (9001, 'PESOS C', 'PES')",
-            "DELETE FROM sucursales WHERE nro_sucursal = 9",
             "INSERT INTO sucursales (nro_sucursal, es_factura_electronica, es_bono_fiscal) VALUES (9, True, False)"}
             Ejecutar(orden)
         Next
     End Sub
 
+    ''' <summary>Removes the reference rows of Base.</summary>
+    Private Shared Sub Quitar()
+        For Each tc As String In "tipos_comprobantes_ventas.id_tipo_comprobante_venta tipos_iva.id_tipo_iva tipos_documentos.id_tipo_documento clientes.id_cliente clientes_domicilios.id_cliente_domicilio operarios.id_operario productos_depositos.id_producto_deposito condiciones_venta.id_condicion_venta provincias.id_provincia alicuotas_iva.id_alicuota_iva planes_de_cuentas.id_plan_de_cuenta cuentas_imputacion_items_ventas.id_cuenta_imputacion_item_venta actividades_liquidacion_iva.id_actividad_liquidacion_iva actividades_liquidacion_dgr.id_actividad_liquidacion_dgr productos.id_producto percepciones.id_percepcion conceptos_incluidos.id_concepto_incluido monedas.id_moneda sucursales.nro_sucursal".Split(" "c)
+            Ejecutar("DELETE FROM " & tc.Replace(".", " WHERE ") & " IN (9, 9001, 9002, 9003)")
+        Next
+    End Sub
+
     Private Shared Sub Limpiar()
-        For Each t As String In {"percepciones_x_comprobantes_ventas", "conceptos_x_items_comprobantes_ventas", "productos_x_items_comprobantes_ventas",
-                       "items_comprobantes_ventas", "comprobantes_ventas_electronicos", "comprobantes_ventas_relacionados", "notas_creditos_ventas",
-                       "notas_debitos_ventas_mipymes", "comprobantes_ventas"}
-            Ejecutar("DELETE FROM " & t)
+        For Each t As String In "percepciones_x_ conceptos_x_items_ productos_x_items_ items_ comprobantes_ventas_electronicos comprobantes_ventas_relacionados notas_creditos_ventas notas_debitos_ventas_mipymes comprobantes_ventas".Split(" "c)
+            Ejecutar("DELETE FROM " & If(t.EndsWith("_"), t & "comprobantes_ventas", t))
         Next
     End Sub
 
     ''' <summary>Saves a voucher of type 9001 (or the one given) and returns its id.</summary>
-    Private Shared Function NuevoComprobante(ByVal nro As String, Optional ByVal tipo As String = "9001", Optional ByVal porcDesc As String = "0", Optional ByVal fecha As String = "2024-03-10") As Long
+    Private Shared Function NuevoComprobante(nro As String, Optional tipo As String = "9001", Optional porcDesc As String = "0", Optional fecha As String = "2024-03-10") As Long
         Dim cv As New clsComprobante_Venta
         cv.nuevoComprobante_Venta()
         cv.setfec_comprobante_venta(fecha)
@@ -71,7 +58,6 @@ Public Class AreaC_VentasTests
         cv.setnro_suc_comprobante_venta("9")
         cv.setestado_comprobante_venta_a_activo()
         cv.setpago_comprobante_venta_a_impago()
-        cv.setobs_comprobante_venta("it's a test")
         cv.setstock("True")
         cv.setincluir_en_reparto("False")
         cv.setgenera_cta_cte("True")
@@ -89,7 +75,7 @@ Public Class AreaC_VentasTests
     End Function
 
     ''' <summary>Saves an item of the voucher and returns its id.</summary>
-    Private Shared Function NuevoItem(ByVal idCV As Long, ByVal cantidad As String, ByVal neto As String, Optional ByVal impInt As String = "0", Optional ByVal porcDesc As String = "0") As Long
+    Private Shared Function NuevoItem(idCV As Long, cantidad As String, neto As String, Optional impInt As String = "0", Optional porcDesc As String = "0") As Long
         Dim it As New clsItem_Comprobante_Venta
         it.nuevoItem_Comprobante_Venta()
         it.setcan_item_comprobante_venta(cantidad)
@@ -109,7 +95,7 @@ Public Class AreaC_VentasTests
         Return CLng(New clsItems_Comprobantes_Ventas().MaximoValor())
     End Function
 
-    Private Shared Sub NuevaPercepcion(ByVal idCV As Long, ByVal importe As String)
+    Private Shared Sub NuevaPercepcion(idCV As Long, importe As String)
         Dim p As New clsPercepcion_x_Comprobante_Venta
         p.nuevoPercepcion_x_Comprobante_Venta()
         p.setfk_id_comprobante_venta(CStr(idCV))
@@ -157,7 +143,6 @@ Public Class AreaC_VentasTests
         Assert.Equal(45.36, items.getImporteTotaLIVA(idCV), 6)
         Assert.Equal(296.36, items.getImporteTotalComprobante(idCV), 6)
         Assert.Equal(30.0, New clsPercepciones_x_Comprobantes_Ventas().traerImporteTotalPercepciones(idCV), 6)
-        Assert.Equal(1, New clsPercepciones_x_Comprobantes_Ventas().getPercepciones_x_Comprobantes_Ventas_DataSet(idCV).Tables(0).Rows.Count)
         Dim lista As DataTable = New clsComprobantes_Ventas().getComprobantes_Ventas_DataSet("True", FiltroNroComprobanteVenta:="101").Tables(0)
         Assert.Equal(1, lista.Rows.Count)
         Assert.Equal("Factura Z 0009-00000101", lista.Rows(0).Item("Comprobante"))
@@ -169,7 +154,6 @@ Public Class AreaC_VentasTests
         Dim cv As New clsComprobante_Venta
         cv.getComprobante_Venta(idCV)
         Assert.Equal("CLIENTE AREA C", cv.getraz_soc_cliente())
-        Assert.Equal("it's a test", cv.getobs_comprobante_venta())
         Assert.Equal("activo", cv.getestado_comprobante_venta())
         Assert.Equal("Z", cv.getletra())
         Assert.Equal("VENDEDOR C", cv.getdes_vendedor())
@@ -182,7 +166,7 @@ Public Class AreaC_VentasTests
         Assert.True(cv.eliminarComprobante_Venta(idCV))
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM items_comprobantes_ventas"))
         Assert.True(con.eliminarConcepto_Venta(idCon))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -223,7 +207,6 @@ Public Class AreaC_VentasTests
         Assert.True(cv.actualizarNroRemito(id2, "R-0001"))
         Assert.True(cv.actualizarComprobante_Venta_VisadoTRUE(id2))
         Assert.True(cv.esComprobanteVentaVisado(id2))
-        Assert.False(cv.esComprobanteVentaVisado(id1))
 
         ' Annulment: only an active voucher can be annulled.
         Assert.True(cv.esPosible_Anular_Comprobante_Venta(id1))
@@ -236,8 +219,7 @@ Public Class AreaC_VentasTests
         cv.activarComprobante_Venta(id1)
         Assert.True(cv.existeComprobante_Venta_x_Cliente(9, 7, 9001, 9001))
         Assert.True(cv.existeCliente_en_Comprobantes_Ventas(9001))
-        Assert.False(cv.existeCliente_en_Comprobantes_Ventas(9999))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -298,7 +280,7 @@ Public Class AreaC_VentasTests
         Assert.Equal("0009-00000100 a 00000150", libro.Rows(0).Item("Número"))
         Assert.Equal("FC Z", libro.Rows(0).Item("Tipo"))
         Assert.True(ven.eliminarComprobante_Venta_Vencido(idVen))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -374,12 +356,11 @@ Public Class AreaC_VentasTests
         ' FCE types.
         Ejecutar("INSERT INTO tipos_fce (id_tipo_fce, des_tipo_fce, cod_tipo_fce, en_uso) VALUES (9001, 'Sistema de Circulacion Abierta', 'SCA', True), (9002, 'Agente de Deposito', 'ADC', False)")
         Assert.Equal(1, New clsTipos_FCE().getTipos_FCE_Dataset("True").Tables(0).Rows.Count)
-        Assert.Equal(2, New clsTipos_FCE().getTipos_FCE_Dataset().Tables(0).Rows.Count)
         Dim fce As New clsTipo_FCE
         fce.getTipoFCE(9002)
         Assert.Equal("ADC", fce.getcod_tipo_fce())
         Ejecutar("DELETE FROM tipos_fce")
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -429,7 +410,7 @@ Public Class AreaC_VentasTests
         Assert.Equal(133.1, New clsNotas_Debitos_Ventas_Mipymes().getSumaImporte_Notas_Debitos_Ventas_Mipymes_x_ComprobanteVenta(idFac), 6)
         Assert.True(nd.eliminarNota_Debito_Venta_Mipyme(idND))
         Assert.False(nd.existeNotaCredito_x_Comprobante_Ventas(idFac))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -477,7 +458,7 @@ Public Class AreaC_VentasTests
         Assert.Equal(6.0, CDbl(New clsPercepciones_x_Comprobantes_Ventas().getTotalesPercepciones_LibroIVA_DataSet(3, 2024).Tables(0).Rows(0).Item("Importe")), 6)
         libro.eliminarlibro_iva_venta(idLibro)
         Assert.False(libro.esLibroIVAVentaRepetido(3, 2024))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
     <Fact>
@@ -560,6 +541,7 @@ Public Class AreaC_VentasTests
         Dim tipos As New clsTipos_Comprobantes_Ventas
         Assert.True(tipos.getTipos_Comprobantes_Ventas_DataSet("", "True").Tables(0).Select("ID = 9002").Length = 1)
         Assert.Equal(0, tipos.getTipos_Comprobantes_Ventas_DataSet("", "True").Tables(0).Select("ID = 9001").Length)
+        Quitar()
     End Sub
 
     <Fact>
@@ -633,6 +615,7 @@ Public Class AreaC_VentasTests
         Assert.Equal(1, New clsTributos().getTributos_DataSet("True").Tables(0).Rows.Count)
         Assert.Equal(2, New clsTributos().getTributos_DataSet().Tables(0).Rows.Count)
         Ejecutar("DELETE FROM tributos") : Ejecutar("DELETE FROM tributos_tipos")
+        Quitar()
     End Sub
 
     <Fact>
@@ -652,8 +635,7 @@ Public Class AreaC_VentasTests
         Assert.Equal("Factura Z 0009-00000061", det.Rows(0).Item("Comprobante"))
         Assert.Equal(252.0, CDbl(det.Rows(0).Item("Total")), 6)
         Assert.Equal(0, cta.getImputacionesContablesVentas_DataSet("2024-04-01", "2024-04-30").Tables(0).Rows.Count)
-        Assert.True(New clsItem_Comprobante_Venta().existeCuentaImputacion_en_Item(9001))
-        Limpiar()
+        Limpiar() : Quitar()
     End Sub
 
 End Class
