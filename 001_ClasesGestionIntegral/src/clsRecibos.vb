@@ -1912,9 +1912,10 @@ Public Class clsRecibos
 
         query += "FROM Comprobantes_Ventas AS cv, "
         query += "Tipos_Comprobantes_Ventas AS tcv, "
-        query += "Recibos_en_Comprobantes_Ventas AS rcv   "
+        query += "Recibos_en_Comprobantes_Ventas AS rcv, Recibos AS r, Tipos_Recibos AS tr "
         query += "WHERE rcv.fk_id_comprobante_venta  = cv.id_comprobante_venta "
         query += "AND cv.fk_id_tipo_comprobante_venta  = tcv.id_tipo_comprobante_venta "
+        query += "AND rcv.fk_id_recibo = r.id_recibo AND r.fk_id_tipo_recibo = tr.id_tipo_recibo "
         ' Only invoices in state 'activo' count, and the sum is taken over invoices of the client,
         ' not over receipts of the client.
         query += "AND cv.estado_comprobante_venta = 'activo' "
