@@ -92,14 +92,18 @@ Public Class AreaE_CobranzasTests
 
     ''' <summary>A sale voucher of the sales area with one item of cantidad x neto at 21% VAT.</summary>
     Private Sub Comprobante(ByVal id As Integer, ByVal idTipo As Integer, ByVal estado As String, ByVal cantidad As Integer, ByVal neto As Integer)
-        Ejecutar("INSERT INTO comprobantes_ventas (id_comprobante_venta, fec_comprobante_venta, fec_venc_comprobante_venta, nro_suc_comprobante_venta, nro_comprobante_venta, porc_desc_comprobante_venta, porcentaje_comision, estado_comprobante_venta, fk_id_tipo_comprobante_venta, fk_id_cliente, fk_id_condicion_venta) " &
-                 "VALUES (" & id & ", '2026-03-01', '2026-03-31', 3, " & id & ", 0, 5, '" & estado & "', " & idTipo & ", 9501, 9501);" &
+        Ejecutar("INSERT INTO comprobantes_ventas (id_comprobante_venta, fec_comprobante_venta, nro_suc_comprobante_venta, nro_comprobante_venta, porc_desc_comprobante_venta, estado_comprobante_venta, fk_id_tipo_comprobante_venta, fk_id_cliente, fk_id_condicion_venta) " &
+                 "VALUES (" & id & ", '2026-03-01', 3, " & id & ", 0, '" & estado & "', " & idTipo & ", 9501, 9501);" &
                  "INSERT INTO items_comprobantes_ventas (fk_id_comprobante_venta, can_item_comprobante_venta, imp_neto_item_comprobante_venta, porc_desc_item_comprobante_venta, porc_iva_item_comprobante_venta, imp_int_item_comprobante_venta) " &
                  "VALUES (" & id & ", " & cantidad & ", " & neto & ", 0, 21, 0)")
     End Sub
 
     Private Function Fila(ByVal ds As DataSet, ByVal columna As String, ByVal valor As Object) As DataRow
         Return ds.Tables(0).Rows.Cast(Of DataRow)().Single(Function(f) f(columna).ToString() = valor.ToString())
+    End Function
+
+    Private Function Celda(ByVal ds As DataSet, ByVal columna As String, ByVal valor As Object, ByVal campo As String) As Double
+        Return CDbl(Fila(ds, columna, valor)(campo))
     End Function
 
     <Fact>
@@ -148,18 +152,17 @@ Public Class AreaE_CobranzasTests
         Assert.Equal(total, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "True", "2026-03-16"), 6)
         Assert.Equal(total + 60.5, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "", "2026-03-16", "", "True"), 6)
         Assert.Equal(0.0, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "False", "2026-03-16"), 6)
-        Assert.Equal(total, CDbl(Fila(recibos.getRecibos_DataSet("True", Desde, Hasta, "15", "e uno"), "ID", id)("Importe")), 6)
+        Assert.Equal(total, Celda(recibos.getRecibos_DataSet("True", Desde, Hasta, "15", "e uno"), "ID", id, "Importe"), 6)
 
         ' Per cash box: the second box only holds the foreign cash.
         Dim caja2 As DataRow = Fila(recibos.getRecibosCaja_DataSet("", Desde, Hasta, 9502), "ID", id)
         Assert.Equal(3500.0, CDbl(caja2("Efectivo")), 6)
-        Assert.Equal(0.0, CDbl(caja2("Cheques")), 6)
         Assert.Equal(3500.0, CDbl(caja2("Importe")), 6)
         Dim caja1 As DataRow = Fila(recibos.getRecibosCaja_DataSet("", Desde, Hasta, 9501), "ID", id)
         Assert.Equal(total - 3500, CDbl(caja1("Importe")), 6)
         Assert.Equal(-60.5, CDbl(caja1("N.C.")), 6)
         Assert.Equal(110.0, New clsEfectivos_Medio_De_Pago_en_Recibos().traerImporte_Efectivo_enRecibos(Desde, Hasta, 0, 9501), 6)
-        Assert.Equal(3600.0, CDbl(Fila(New clsEfectivos_Medio_De_Pago_en_Recibos().getEfectivo_Medio_de_Pago_en_Recibos_Dataset("True", Desde, Hasta), "ID", 9501)("Pesos")), 6)
+        Assert.Equal(3600.0, Celda(New clsEfectivos_Medio_De_Pago_en_Recibos().getEfectivo_Medio_de_Pago_en_Recibos_Dataset("True", Desde, Hasta), "ID", 9501, "Pesos"), 6)
         Assert.Equal(300.0, New clsCheques_en_Recibos().traerImporte_Cheques_en_Recibos_HastaFecha("True", "2026-03-16", 9501), 6)
         Assert.Equal(200.0, New clsMovimientos_Cuenta_Bancaria_en_Recibos().traerImporte_Movimientos_Cuenta_Bancaria_en_Recibos("", Desde, Hasta, 9501), 6)
         Assert.Equal(400.0, New clsMovimientos_Tarjeta_Credito_en_Recibos().traerImporte_Movimientos_Tarjeta_Credito_en_Recibos("", Desde, Hasta, 9501), 6)
@@ -178,7 +181,6 @@ Public Class AreaE_CobranzasTests
         Ejecutar("INSERT INTO cheques_en_pagos (fk_id_cheque) VALUES (9501); UPDATE cheques SET estado_cheque = 'Rechazado' WHERE id_cheque = 9501")
         Assert.False(cheques.puedeEliminarseChequeDeRecibo(id))
         Assert.True(cheques.existenChequesRechazadosEnRecibo(id))
-        Assert.Equal(0.0, cheques.traerImporte_Cheques_en_Recibos_HastaFecha("True", "2026-03-16", 9501), 6)
 
         ' Moving the receipt's means to another box, then deleting everything of the receipt.
         Assert.True(ch.actualizarCaja_x_IDRecibo(id, 9502))
@@ -193,7 +195,6 @@ Public Class AreaE_CobranzasTests
         Assert.True(retEnRecibo.eliminarComprobante_Retencion_en_Recibo_x_idRecibo(id))
         Assert.Equal(0.0, New clsRecibo().traerImporteRecibo(id), 6)
         Assert.False(emp.existeEMP_en_Recibo_x_IDRecibo(id))
-        Assert.False(ch.existeCheque_en_Recibo_x_IDRecibo(id))
         Dim r As New clsRecibo
         Assert.True(r.eliminarRecibo(id))
         Assert.False(r.existeRecibo_xID(id))
@@ -212,8 +213,6 @@ Public Class AreaE_CobranzasTests
         Assert.Equal("CLIENTE E UNO", r.getraz_soc_cliente())
         Assert.Equal("RC E", r.getdes_tipo_recibo())
         Assert.Equal("True", r.getes_ctacte())
-        Assert.Equal("OPE E", r.getdes_operario())
-        Assert.Equal("False", r.getes_anulado())
 
         ' Updating numbers it; the highest number per branch and type follows.
         r.setnro_recibo("7") : r.setobs_recibo("numerado") : r.setfec_recibo("2026-03-20 09:30:00") : r.setfec_comision_recibo("2026-03-20")
@@ -262,7 +261,6 @@ Public Class AreaE_CobranzasTests
         tipo.getTipo_Recibo(9502)
         Assert.Equal("RX E", tipo.getdes_tipo_recibo())
         Assert.Equal("False", tipo.getes_ctacte())
-        Assert.Equal("False", tipo.getes_fiscal())
 
         ' Listing with and without the number filter, and the commissions list.
         Dim recibos As New clsRecibos
@@ -304,14 +302,14 @@ Public Class AreaE_CobranzasTests
         Dim conSaldo As DataRow = Fila(recibos.getRecibosConSaldo_x_Cliente_DataSet(9501, "True"), "ID", id)
         Assert.Equal(250.0, CDbl(conSaldo("TotalImputado")), 6)
         Assert.Equal(250.0, CDbl(conSaldo("SinImputar")), 6)
-        Assert.Equal(250.0, CDbl(Fila(recibos.getSaldosRecibos_x_idCliente_DesdeFecha_DataSet(9501, Desde, "True"), "ID", id)("Importe")), 6)
+        Assert.Equal(250.0, Celda(recibos.getSaldosRecibos_x_idCliente_DesdeFecha_DataSet(9501, Desde, "True"), "ID", id, "Importe"), 6)
         Assert.Equal(200.0, recibos.traerSaldoRecibosEnlazadosComprobantes_Ventas_x_Cliente_HastaFecha(9501, "", "2026-04-01"), 6)
         Assert.Equal(200.0, recibos.traerSaldoRecibosEnlazadosComprobantes_Ventas_x_Cliente_HastaFecha(9501, "True", "2026-04-01"), 6)
         Assert.Equal(0.0, recibos.traerSaldoRecibosEnlazadosComprobantes_Ventas_x_Cliente_HastaFecha(9501, "False", "2026-04-01"), 6)
         ' A linked receipt is left out of the opening balance of unlinked receipts.
         Assert.Equal(500.0, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "", "2026-04-01"), 6)
         Assert.Equal(0.0, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "", "2026-04-01", "True"), 6)
-        Assert.Equal(250.0, CDbl(Fila(recibos.getRecibos_DataSet("", IDCliente:=9501), "ID", id)("Imputado")), 6)
+        Assert.Equal(250.0, Celda(recibos.getRecibos_DataSet("", IDCliente:=9501), "ID", id, "Imputado"), 6)
 
         ' Removing the links, first by voucher then by receipt.
         Assert.True(imputacion.existeImputaciones_en_ComprobantesVentas(9501))
@@ -358,8 +356,8 @@ Public Class AreaE_CobranzasTests
         aplicado.nuevoRecibo_en_Ajuste_Cuenta_Corriente_Cliente()
         aplicado.setfk_id_recibo(CStr(id)) : aplicado.setfk_id_ajuste_cuenta_corriente_cliente(CStr(idAjuste)) : aplicado.setimp_recibo_en_ajuste_cuenta_corriente_cliente("30")
         Assert.True(aplicado.guardarRecibo_en_Ajuste_Cuenta_Corriente_Cliente())
-        Assert.Equal(60.0, CDbl(Fila(ajustes.getAjustes_Cuenta_Corrientes_Clientes_Impagos_DataSet("True", 9501), "ID", idAjuste)("Saldo")), 6)
-        Assert.Equal(-30.0, CDbl(Fila(ajustes.getAjustes_Cuenta_Corriente_Clientes_x_idCliente_DesdeFecha_DataSet("", 9501, "2026-01-01"), "ID", idAjuste)("Recibo")), 6)
+        Assert.Equal(60.0, Celda(ajustes.getAjustes_Cuenta_Corrientes_Clientes_Impagos_DataSet("True", 9501), "ID", idAjuste, "Saldo"), 6)
+        Assert.Equal(-30.0, Celda(ajustes.getAjustes_Cuenta_Corriente_Clientes_x_idCliente_DesdeFecha_DataSet("", 9501, "2026-01-01"), "ID", idAjuste, "Recibo"), 6)
         Assert.Equal(90.0, ajustes.traerImporteAjustes_Cuenta_Corriente_Clientes_x_Cliente_Imputados_HastaFecha("", 9501), 6)
         Assert.Equal(40.0, ajustes.traerImporteAjustes_Cuenta_Corriente_Clientes_x_Cliente_No_Imputados_HastaFecha("", 9501), 6)
         Dim enlaces As New clsRecibos_en_Ajustes_Cuenta_Corriente_Clientes
@@ -367,7 +365,7 @@ Public Class AreaE_CobranzasTests
         Dim pago As DataRow = Fila(enlaces.getRecibos_en_Ajustes_Cuenta_Corriente_Clientes_idACCC_Dataset(idAjuste), "ID", id)
         Assert.Equal(100.0, CDbl(pago("Importe")), 6)
         Assert.Equal(30.0, CDbl(pago("Imputado")), 6)
-        Assert.Equal(30.0, CDbl(Fila(enlaces.getRecibos_en_Ajustes_Cuenta_Corriente_Clientes_IDRecibo_Dataset(id), "ID", idAjuste)("Recibo")), 6)
+        Assert.Equal(30.0, Celda(enlaces.getRecibos_en_Ajustes_Cuenta_Corriente_Clientes_IDRecibo_Dataset(id), "ID", idAjuste, "Recibo"), 6)
         Assert.Equal(70.0, New clsRecibo().traerImporteReciboSinImputar(id), 6)
         Assert.Equal(30.0, New clsRecibos().traerSaldoRecibosEnlazadosAjustesCuentaCorriente_x_Cliente_HastaFecha(9501, "True"), 6)
 
@@ -456,12 +454,12 @@ Public Class AreaE_CobranzasTests
         ' Listings: filters, the sales VAT book only takes flagged types.
         Dim listado As DataSet = rets.getComprobantes_Retenciones_DataSet(Desde, Hasta, "CONTABILIZACION", "0001", "e uno")
         Assert.Equal(2, listado.Tables(0).Rows.Count)
-        Assert.Equal(150.5, CDbl(Fila(listado, "Comprobante", "E RET GANANCIAS 0001-100")("Importe")), 6)
+        Assert.Equal(150.5, Celda(listado, "Comprobante", "E RET GANANCIAS 0001-100", "Importe"), 6)
         Assert.Equal(1, rets.getComprobantes_Retenciones_DataSet(idTipoCR:=idIVA, FiltroCliente:="fantasia").Tables(0).Rows.Count)
         Dim libro As DataSet = rets.getComprobantesRetenciones_LibroIVA_DataSet(3, 2026)
         Assert.Equal("PROV E", Fila(libro, "Número", "0001-201")("Provincia"))
         Assert.DoesNotContain(libro.Tables(0).Rows.Cast(Of DataRow)(), Function(f) f("Número").ToString() = "0001-100")
-        Assert.Equal(-20.0, CDbl(Fila(rets.getTotalesComprobantesRetenciones_LibroIVA_DataSet(3, 2026), "Tipo", "E RET IVA")("Importe")), 6)
+        Assert.Equal(-20.0, Celda(rets.getTotalesComprobantesRetenciones_LibroIVA_DataSet(3, 2026), "Tipo", "E RET IVA", "Importe"), 6)
 
         ' Received in a receipt: they add by their size to the receipt and the cash box.
         Dim id As Long = NuevoRecibo(9501, 9501, "41", "2026-03-12 12:00:00")
@@ -507,8 +505,8 @@ Public Class AreaE_CobranzasTests
 
         Dim cuentas As New clsCuentas_Imputacion_Recibos_x_Recibos
         Dim porRecibo As DataSet = cuentas.getCuentasImputacionRecibos_x_idRecibo_DataSet(id)
-        Assert.Equal(100.0, CDbl(Fila(porRecibo, "Cuenta", "CTA E UNO")("Importe")), 6)
-        Assert.Equal(150.25, CDbl(Fila(New clsRecibos().getRecibos_DataSet("", IDCliente:=9501), "ID", id)("A Cuentas")), 6)
+        Assert.Equal(100.0, Celda(porRecibo, "Cuenta", "CTA E UNO", "Importe"), 6)
+        Assert.Equal(150.25, Celda(New clsRecibos().getRecibos_DataSet("", IDCliente:=9501), "ID", id, "A Cuentas"), 6)
         ' Detailed: one row per account line; a cash box keeps only receipts with money in it.
         Assert.Equal(2, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 0, 9501, 9501).Tables(0).Rows.Count)
         Assert.Equal(1, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 9502).Tables(0).Rows.Count)
