@@ -53,3 +53,5 @@ CREATE TABLE sucursales (
     es_fiscal BOOLEAN,
     es_cai BOOLEAN
 );
+
+-- added by area E for joins

@@ -126,3 +126,7 @@ CREATE TABLE conceptos_x_items_pedidos (
 CREATE TABLE conceptos_x_items_remitos_ventas (
     fk_id_concepto_venta BIGINT
 );
+
+-- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins

@@ -275,3 +275,7 @@ CREATE TABLE cuentas_imputacion_items_ventas (
     id_cuenta_imputacion_item_venta BIGSERIAL PRIMARY KEY,
     des_cuenta_imputacion_item_venta TEXT
 );
+
+-- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins

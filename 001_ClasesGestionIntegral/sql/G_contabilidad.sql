@@ -15,3 +15,7 @@ CREATE TABLE planes_de_cuentas (
 -- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area C for joins
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins
