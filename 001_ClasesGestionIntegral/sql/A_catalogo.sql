@@ -301,3 +301,233 @@ CREATE TABLE configuracion_sistema (
 );
 -- The one settings row every getter and actualizarConfiguracion_Sistema work on.
 INSERT INTO configuracion_sistema (id_configuracion_sistema) VALUES (1);
+
+-- Report settings: one row, read and written by clsConfiguracionInformes.
+CREATE TABLE configuracion_informes (
+    id_configuracion_informes BIGINT PRIMARY KEY,
+    total_vendido TEXT DEFAULT 'False',
+    correo_informes_gi1 TEXT DEFAULT '',
+    correo_informes_gi2 TEXT DEFAULT '',
+    hora_informes_gi TEXT DEFAULT '08:00',
+    enviar_iva_ventas_compras BOOLEAN DEFAULT False,
+    enviar_informe_dia_anterior BOOLEAN DEFAULT False,
+    ventas_separadas_por_puntos_ventas BOOLEAN DEFAULT False,
+    top_cinco_ventas_diarias BOOLEAN DEFAULT False,
+    total_pagado BOOLEAN DEFAULT False,
+    top_diez_clientes_mensuales BOOLEAN DEFAULT False,
+    ventas_agrupadas_por_vendedor BOOLEAN DEFAULT False,
+    incluir_iva BOOLEAN DEFAULT False,
+    total_cobrado BOOLEAN DEFAULT False,
+    total_comprado BOOLEAN DEFAULT False
+);
+INSERT INTO configuracion_informes (id_configuracion_informes) VALUES (1);
+
+CREATE TABLE sucursales (
+    id_sucursal BIGSERIAL PRIMARY KEY,
+    nro_sucursal INTEGER,
+    obs_sucursal TEXT,
+    impresora_sucursal TEXT,
+    reporte_a_sucursal TEXT,
+    reporte_b_sucursal TEXT,
+    reporte_m_sucursal TEXT,
+    reporte_c_sucursal TEXT,
+    reporte_x_sucursal TEXT,
+    es_bono_fiscal BOOLEAN DEFAULT False,
+    es_cai BOOLEAN DEFAULT False,
+    es_factura_linea BOOLEAN DEFAULT False,
+    es_factura_electronica BOOLEAN DEFAULT False,
+    es_fiscal BOOLEAN DEFAULT False
+);
+
+CREATE TABLE monedas_historicos (
+    id_moneda_historico BIGSERIAL PRIMARY KEY,
+    des_moneda TEXT,
+    fk_id_moneda BIGINT,
+    fk_id_operario BIGINT,
+    imp_moneda NUMERIC DEFAULT 0,
+    imp_moneda_precio NUMERIC DEFAULT 0,
+    fec_moneda_historico TIMESTAMP,
+    es_predeterminada BOOLEAN DEFAULT False
+);
+
+CREATE TABLE productos_en_listas_precios (
+    id_producto_en_lista_precio BIGSERIAL PRIMARY KEY,
+    fec_producto_en_lista_precio TIMESTAMP,
+    porc_producto_en_lista_precio NUMERIC DEFAULT 0,
+    imp_producto_en_lista_precio NUMERIC DEFAULT 0,
+    des_producto_en_lista_precio TEXT,
+    fk_id_lista_precio BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_en_listas_precios_historicos (
+    id_producto_en_lista_precio_historico BIGSERIAL PRIMARY KEY,
+    fec_producto_en_lista_precio_historico TIMESTAMP,
+    porc_producto_en_lista_precio_historico NUMERIC DEFAULT 0,
+    imp_producto_en_lista_precio_historico NUMERIC DEFAULT 0,
+    des_producto_en_lista_precio_historico TEXT,
+    fk_id_lista_precio BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_costos (
+    id_producto_costo BIGSERIAL PRIMARY KEY,
+    fec_producto_costo TIMESTAMP,
+    imp_producto_costo NUMERIC DEFAULT 0,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_costos_comparativos (
+    id_producto_costo_comparativo BIGSERIAL PRIMARY KEY,
+    fec_producto_costo_comparativo TIMESTAMP,
+    imp_producto_costo_comparativo NUMERIC DEFAULT 0,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_costos_por_proveedor (
+    id_producto_costo_por_proveedor BIGSERIAL PRIMARY KEY,
+    fec_vig_producto_costo_por_proveedor TIMESTAMP,
+    cod_producto_costo_por_proveedor TEXT,
+    des_producto_costo_por_proveedor TEXT,
+    obs_producto_costo_por_proveedor TEXT,
+    es_activo BOOLEAN DEFAULT False,
+    costo_unit_producto_costo_por_proveedor NUMERIC DEFAULT 0,
+    fk_id_proveedor BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_depositos (
+    id_producto_deposito BIGSERIAL PRIMARY KEY,
+    des_producto_deposito TEXT,
+    es_predeterminado_produccion BOOLEAN DEFAULT False,
+    es_predeterminado_materia_prima BOOLEAN DEFAULT False
+);
+
+CREATE TABLE productos_stocks (
+    id_producto_stock BIGSERIAL PRIMARY KEY,
+    stock_producto NUMERIC DEFAULT 0,
+    fk_id_producto_deposito BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_stock_depositos (
+    id_producto_stock_deposito BIGSERIAL PRIMARY KEY,
+    stock_minimo_deposito NUMERIC DEFAULT 0,
+    stock_ideal_deposito NUMERIC DEFAULT 0,
+    fk_id_producto_deposito BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_ajustes_stock (
+    id_producto_ajuste_stock BIGSERIAL PRIMARY KEY,
+    fec_producto_ajuste_stock TIMESTAMP,
+    can_producto_ajuste_stock NUMERIC DEFAULT 0,
+    des_producto_ajuste_stock TEXT,
+    es_ctacte BOOLEAN DEFAULT False,
+    fk_id_producto_deposito BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_transferencias_stock (
+    id_producto_transferencia_stock BIGSERIAL PRIMARY KEY,
+    fec_producto_transferencia_stock TIMESTAMP,
+    can_producto_transferencia_stock NUMERIC DEFAULT 0,
+    costo_producto_transferencia_stock NUMERIC DEFAULT 0,
+    es_ctacte BOOLEAN DEFAULT False,
+    fk_id_operario BIGINT,
+    fk_id_producto_deposito_destino BIGINT,
+    fk_id_producto_deposito_origen BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_demanda_no_satisfecha (
+    id_producto_demanda_no_satisfecha BIGSERIAL PRIMARY KEY,
+    fec_producto_demanda_no_satisfecha TIMESTAMP,
+    can_producto_demanda_no_satisfecha NUMERIC DEFAULT 0,
+    fk_id_cliente BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_pendientes_clientes (
+    id_producto_pendiente_cliente BIGSERIAL PRIMARY KEY,
+    fec_producto_pendiente_cliente TIMESTAMP,
+    estado_producto_pendiente_cliente TEXT,
+    obs_producto_pendiente_cliente TEXT,
+    can_producto_pendiente_cliente NUMERIC DEFAULT 0,
+    fk_id_cliente BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_formulas (
+    id_producto_formula BIGSERIAL PRIMARY KEY,
+    fec_ult_act_producto_formula TIMESTAMP,
+    can_producto_formula NUMERIC DEFAULT 0,
+    obs_producto_formula TEXT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE productos_formulas_items (
+    id_producto_formula_item BIGSERIAL PRIMARY KEY,
+    fec_ult_act_producto_formula_item TIMESTAMP,
+    can_producto_formula_item NUMERIC DEFAULT 0,
+    obs_producto_formula_item TEXT,
+    porc_iva_producto_formula_item NUMERIC DEFAULT 0,
+    imp_neto_producto_formula_item NUMERIC DEFAULT 0,
+    item_producto_formula_item INTEGER,
+    fk_id_producto BIGINT,
+    fk_id_producto_formula BIGINT
+);
+
+CREATE TABLE ordenes_produccion (
+    id_orden_produccion BIGSERIAL PRIMARY KEY,
+    fec_orden_produccion TIMESTAMP,
+    fec_carga_orden_produccion TIMESTAMP,
+    fec_cambio_estado_orden_produccion TIMESTAMP,
+    nro_orden_produccion INTEGER,
+    can_orden_produccion NUMERIC DEFAULT 0,
+    estado_orden_produccion TEXT,
+    es_ctacte BOOLEAN DEFAULT False,
+    obs_orden_produccion TEXT,
+    fk_id_producto_deposito BIGINT,
+    fk_id_operario BIGINT,
+    fk_id_producto BIGINT,
+    can_producto_formula NUMERIC DEFAULT 0
+);
+
+CREATE TABLE ordenes_produccion_items (
+    id_orden_produccion_item BIGSERIAL PRIMARY KEY,
+    can_orden_produccion_item NUMERIC DEFAULT 0,
+    item_orden_produccion_item INTEGER,
+    porc_iva_orden_produccion_item NUMERIC DEFAULT 0,
+    imp_neto_orden_produccion_item NUMERIC DEFAULT 0,
+    obs_orden_produccion_item TEXT,
+    fk_id_producto_deposito BIGINT,
+    fk_id_orden_produccion BIGINT,
+    fk_id_producto BIGINT
+);
+
+CREATE TABLE promociones (
+    id_promocion BIGSERIAL PRIMARY KEY,
+    ini_promocion TIMESTAMP,
+    fin_promocion TIMESTAMP,
+    des_promocion TEXT,
+    fk_id_operario BIGINT,
+    obs_promocion TEXT
+);
+
+CREATE TABLE productos_x_promociones (
+    id_producto_x_promocion BIGSERIAL PRIMARY KEY,
+    can_producto_x_promocion NUMERIC DEFAULT 0,
+    obs_producto_x_promocion TEXT,
+    imp_neto_producto_x_promocion NUMERIC DEFAULT 0,
+    fk_id_promocion BIGINT,
+    fk_id_producto BIGINT
+);

@@ -31,7 +31,7 @@ Public Class clsProductos_Ajustes_Stock
 
         conPostgreSQL.closeConection()
 
-        Return conPostgreSQL.getCampo("idProductoAjustesStock ")
+        Return conPostgreSQL.getCampo("idProductoAjustesStock")
 
     End Function
 

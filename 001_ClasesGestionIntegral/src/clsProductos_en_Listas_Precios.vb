@@ -24,7 +24,7 @@ Public Class clsProductos_en_Listas_Precios
 
         ' The field is read after closeConection, so this order relies on the fetched row staying
         ' readable once the connection is closed.
-        Return conPostgreSQL.getCampo("idProductoEnListaPrecio ")
+        Return conPostgreSQL.getCampo("idProductoEnListaPrecio")
 
     End Function
 
