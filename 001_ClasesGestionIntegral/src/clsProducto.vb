@@ -2277,7 +2277,7 @@ Public Class clsProducto
         query = query & "FROM Productos p "
         query = query & "WHERE p.id_producto = " & idProducto & " "
 
-        conPostgreSQL.consultas_DataSet(query)
+        conPostgreSQL.consultas(query)
 
         getStock = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Stock"))
 

@@ -3,6 +3,22 @@
 ''' Rows are made with names starting "ZA " so they never collide with other areas' rows.
 ''' </summary>
 Public Class AreaA_CatalogoTests
+    Implements IDisposable
+
+    ''' <summary>Rows of other areas the listings join: an operator and the two tax activities.</summary>
+    Private Const ID_AJENO As Long = 9001
+
+    Public Sub New()
+        Ejecutar("INSERT INTO operarios (id_operario, des_operario) VALUES (@p0, 'ZA OPERARIO') ON CONFLICT DO NOTHING", ID_AJENO)
+        Ejecutar("INSERT INTO actividades_liquidacion_iva (id_actividad_liquidacion_iva, cod_actividad_liquidacion_iva, des_actividad_liquidacion_iva) VALUES (@p0, 'ZA', 'ZA IVA') ON CONFLICT DO NOTHING", ID_AJENO)
+        Ejecutar("INSERT INTO actividades_liquidacion_dgr (id_actividad_liquidacion_dgr, cod_actividad_liquidacion_dgr, des_actividad_liquidacion_dgr) VALUES (@p0, 'ZA', 'ZA DGR') ON CONFLICT DO NOTHING", ID_AJENO)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ejecutar("DELETE FROM operarios WHERE id_operario = @p0", ID_AJENO)
+        Ejecutar("DELETE FROM actividades_liquidacion_iva WHERE id_actividad_liquidacion_iva = @p0", ID_AJENO)
+        Ejecutar("DELETE FROM actividades_liquidacion_dgr WHERE id_actividad_liquidacion_dgr = @p0", ID_AJENO)
+    End Sub
 
     Private Function NuevaMarca(ByVal nombre As String, ByVal porc As String) As Long
         Dim marca As New clsProducto_Marca
@@ -32,8 +48,8 @@ Public Class AreaA_CatalogoTests
         p.setporc_iva_producto("21")
         p.setfk_id_alicuota_iva("5")
         p.setincluir_en_listas_precios("True")
-        p.setfk_id_actividad_liquidacion_dgr("0")
-        p.setfk_id_actividad_liquidacion_iva("0")
+        p.setfk_id_actividad_liquidacion_dgr(ID_AJENO.ToString())
+        p.setfk_id_actividad_liquidacion_iva(ID_AJENO.ToString())
         p.setfk_id_plan_de_cuenta("0")
         p.setfk_id_cuenta_imputacion_item_venta("0")
         p.setfk_id_moneda(idMoneda.ToString())
@@ -86,6 +102,284 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(1L, New clsLista_Precio().getIDListaPrecioPredeterminada())
         Finally
             Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1)", idUno, idDos)
+            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
+            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+        End Try
+    End Sub
+
+    Private Function NuevoTipo(ByVal nombre As String) As Long
+        Dim tipo As New clsProducto_Tipo
+        tipo.setdes_producto_tipo(nombre)
+        tipo.setes_materia_prima("False")
+        tipo.setincluir_compras("True")
+        tipo.setincluir_ventas("True")
+        Assert.True(tipo.guardarTipo_Producto())
+        Return CLng(New clsProductos_Tipos().MaximoValor())
+    End Function
+
+    Private Function NuevaMoneda(ByVal nombre As String, ByVal cotizacion As String) As Long
+        Dim moneda As New clsMoneda
+        moneda.nuevaMoneda()
+        moneda.setdes_moneda(nombre)
+        moneda.setimp_moneda(cotizacion)
+        moneda.setimp_moneda_precio(cotizacion)
+        moneda.setes_predeterminada("False")
+        Assert.True(moneda.guardarMoneda())
+        Return CLng(New clsMonedas().MaximoValor())
+    End Function
+
+    Private Function NuevoDeposito(ByVal nombre As String) As Long
+        Dim deposito As New clsProducto_Deposito
+        deposito.nuevoDepositoProducto()
+        deposito.setdes_producto_deposito(nombre)
+        deposito.setes_predeterminado_produccion("False")
+        deposito.setes_predeterminado_materia_prima("False")
+        Assert.True(deposito.guardarDepositoProducto())
+        Return CLng(Valor("SELECT MAX(id_producto_deposito) AS valor FROM productos_depositos"))
+    End Function
+
+    <Fact>
+    Public Sub ProductoConMarcaRubroTipoYUnidadSeGuardaActualizaYElimina()
+        Dim idMarca As Long = NuevaMarca("ZA MARCA ABM", "0")
+        Dim idRubro As Long = NuevoRubro("ZA RUBRO ABM", "0")
+        Dim idTipo As Long = NuevoTipo("ZA TIPO ABM")
+        Dim idUno As Long = NuevoProducto("ZA LLAVE", "ZA-L1", idMarca, idRubro, "10", 1, idTipo)
+        Dim idDos As Long = NuevoProducto("ZA PINZA", "ZA-P1", idMarca, idRubro, "20", 1, idTipo)
+        Try
+            Dim p As New clsProducto
+            p.getProducto(idUno)
+            Assert.Equal("ZA LLAVE", p.getdes_producto())
+            Assert.Equal("ZA MARCA ABM", p.getdes_producto_marca())
+            Assert.Equal("ZA RUBRO ABM", p.getdes_producto_rubro())
+            Assert.Equal("ZA TIPO ABM", p.getdes_producto_tipo())
+            Assert.Equal("Unidades", p.getdes_producto_unidad_de_medida())
+            Assert.Equal("Pesos", p.getdes_moneda())
+            Assert.Equal(10.0, CDbl(p.getcosto_producto()))
+
+            ' Repeated description and code are found; the same product is not its own repeat.
+            Assert.True(p.esDetalleProductoRepetido("ZA PINZA"))
+            Assert.Equal("Ya existe un producto cargado con este detalle!!", p.getMensajedeError())
+            Assert.False(p.esDetalleProductoRepetidoActualizar("ZA LLAVE", idUno))
+            Assert.True(p.esCodigoProductoRepetido("ZA-P1"))
+            Assert.False(p.esCodigoProductoRepetido("ZA-NINGUNO"))
+
+            ' Update what getProducto loaded, then read it back.
+            p.setdes_producto("ZA LLAVE FIJA")
+            p.setcosto_producto("12.5")
+            p.setdiscontinuado("False")
+            Assert.True(p.actualizarProducto(idUno))
+            Dim leido As New clsProducto
+            leido.getProducto(idUno)
+            Assert.Equal("ZA LLAVE FIJA", leido.getdes_producto())
+            Assert.Equal(12.5, CDbl(leido.getcosto_producto()))
+
+            ' Lists: brands, rubros, types, units and the product list by brand.
+            Assert.Equal(1, New clsProductos_Tipos().getTipos_Productos_DataSet("True").Tables(0).Select("Descripción = 'ZA TIPO ABM'").Length)
+            Assert.Equal(1, New clsProductos_Unidades_de_Medidas().getProductosUnidadesDeMedidas_DataSet("True").Tables(0).Rows.Count)
+            Assert.Equal(1, New clsProductos_Rubros().getRubros_Productos_DataSet(idMarca).Tables(0).Rows.Count)
+            Dim lista As DataTable = New clsProductos().getProductos_DataSet("ZA", 0, "False", idMarca).Tables(0)
+            Assert.Equal(2, lista.Rows.Count)
+
+            ' A brand in use is reported; deleting the product removes it.
+            Assert.True(New clsProducto_Marca().existeProducto_en_MarcaProducto(idMarca))
+            Assert.True(p.eliminarProducto(idDos))
+            Assert.False(p.existeProducto(idDos))
+            Assert.True(p.existeProducto(idUno))
+        Finally
+            Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1)", idUno, idDos)
+            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
+            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            Ejecutar("DELETE FROM productos_tipos WHERE id_producto_tipo = @p0", idTipo)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PrecioDeProductoEnListaConCotizacionPorcentajesImportesManualesEHistorico()
+        Dim idMarca As Long = NuevaMarca("ZA MARCA PRECIO", "5")
+        Dim idRubro As Long = NuevoRubro("ZA RUBRO PRECIO", "10")
+        Dim idMoneda As Long = NuevaMoneda("ZA DOLAR", "2")
+        Dim idProducto As Long = NuevoProducto("ZA MECHA", "ZA-M1", idMarca, idRubro, "100", idMoneda)
+        Dim lista As New clsLista_Precio
+        lista.nuevaLista_Precio()
+        lista.setdes_lista_precio("ZA LISTA MAYORISTA")
+        lista.setporc_lista_precio("20")
+        lista.setutiliza_porc_producto("False")
+        lista.setutiliza_porc_iva("True")
+        lista.setutiliza_importes_manuales("True")
+        lista.setlista_predeterminada("False")
+        lista.guardarLista_Precio()
+        Dim idLista As Long = CLng(New clsListas_Precios().MaximoValor())
+        Try
+            Assert.True(lista.esLista_PrecioRepetida("ZA LISTA MAYORISTA"))
+            Assert.False(lista.esLista_PrecioRepetidaActualizar("ZA LISTA MAYORISTA", idLista))
+            ' 100 x 2 = 200, rubro 10 % = 220, list 20 % = 264, VAT 21 % = 319.44, brand 5 % = 335.412.
+            Assert.Equal(335.412, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, False), 6)
+            Assert.Equal(21.0, CDbl(lista.getporc_iva_producto()))
+            Assert.Equal(336.0, lista.getPrecioProducto(idLista, idProducto, False, True, "Decimal", True, False, False), 6)
+            Assert.Equal(340.0, lista.getPrecioProducto(idLista, idProducto, False, True, "Enteros de 10 en 10", True, False, False), 6)
+            ' Net: 264 x 1.05 = 277.2; with the product's 50 % first: 300 x 1.1 x 1.2 x 1.05 = 415.8.
+            Assert.Equal(277.2, lista.getPrecioNetoProducto(idLista, idProducto, False, False, "", False), 6)
+            Assert.Equal(415.8, lista.getPrecioNetoProducto(idLista, idProducto, True, False, "", False), 6)
+
+            ' A manual amount in the list replaces the chain; VAT goes on top. No amount gives 0.
+            Assert.Equal(0.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, True))
+            Dim enLista As New clsProducto_en_Lista_Precio
+            enLista.nuevoProductoEnListaPrecio()
+            enLista.setfec_producto_en_lista_precio("2024-05-02 09:30")
+            enLista.setporc_producto_en_lista_precio("0")
+            enLista.setimp_producto_en_lista_precio("500")
+            enLista.setdes_producto_en_lista_precio("ZA MECHA ESPECIAL")
+            enLista.setfk_id_lista_precio(idLista.ToString())
+            enLista.setfk_id_operario(ID_AJENO.ToString())
+            enLista.setfk_id_producto(idProducto.ToString())
+            Assert.True(enLista.guardarProductoEnListaPrecio())
+            Assert.True(enLista.existeProducto_en_ListaPrecios(idProducto, idLista))
+            Assert.False(enLista.existeProducto_en_ListaPrecios(idProducto, 1))
+            Assert.Equal(605.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, True), 6)
+            Assert.Equal(500.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", False, False, True), 6)
+            Assert.Equal(1, New clsProductos_en_Listas_Precios().getProductosEnListasPrecios_DataSet(idProducto).Tables(0).Rows.Count)
+
+            ' The history keeps each manual amount; actualizarImporteProducto changes its amount.
+            Dim historico As New clsProducto_en_Lista_Precio_Historico
+            historico.nuevoProductoEnListaPrecioHistorico()
+            historico.setfec_producto_en_lista_precio_historico("2024-05-02 09:30")
+            historico.setporc_producto_en_lista_precio_historico("0")
+            historico.setimp_producto_en_lista_precio_historico("500")
+            historico.setfk_id_lista_precio(idLista.ToString())
+            historico.setfk_id_operario(ID_AJENO.ToString())
+            historico.setfk_id_producto(idProducto.ToString())
+            Assert.True(historico.guardarProductoEnListaPrecioHistorico())
+            Assert.True(historico.actualizarImporteProducto(idProducto, idLista, 550))
+            Assert.True(historico.existeProducto_en_ListaPrecios_x_Codigo("ZA-M1", idLista, True, False))
+            Assert.Equal(550.0, CDbl(historico.getimp_producto_en_lista_precio_historico()))
+            Assert.Equal(1, New clsProductos_en_Listas_Precios_Historicos().getProductosEnListasPreciosHistoricos_DataSet(idProducto).Tables(0).Rows.Count)
+
+            ' Lists that use manual amounts; the default list stays the seeded one.
+            Assert.Equal(1, New clsListas_Precios().getListasPrecios_DataSet("True").Tables(0).Rows.Count)
+            Assert.Equal(1L, lista.getIDListaPrecioPredeterminada())
+        Finally
+            Ejecutar("DELETE FROM productos_en_listas_precios WHERE fk_id_producto = @p0", idProducto)
+            Ejecutar("DELETE FROM productos_en_listas_precios_historicos WHERE fk_id_producto = @p0", idProducto)
+            Ejecutar("DELETE FROM listas_precios WHERE id_lista_precio = @p0", idLista)
+            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
+            Ejecutar("DELETE FROM monedas WHERE id_moneda = @p0", idMoneda)
+            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
+            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MonedasYSuHistoricoDeCotizaciones()
+        Dim idMoneda As Long = NuevaMoneda("ZA EURO", "900")
+        Try
+            Dim moneda As New clsMoneda
+            Assert.True(moneda.esMonedaRepetida("ZA EURO"))
+            Assert.False(moneda.esMonedaRepetidaActualizar("ZA EURO", idMoneda))
+            Assert.Equal(900.0, CDbl(moneda.getImporteMoneda("ZA EURO")))
+            moneda.getMoneda(idMoneda)
+            moneda.setimp_moneda("950")
+            moneda.setimp_moneda_precio("960")
+            Assert.True(moneda.actualizarMonedaTipo(idMoneda))
+            Dim leida As New clsMoneda
+            leida.getMoneda(idMoneda)
+            Assert.Equal(960.0, CDbl(leida.getimp_moneda_precio()))
+            Assert.Equal(1L, moneda.getIDMonedaPredeterminada())
+
+            For Each par In {New String() {"2024-01-10 12:00:00", "900"}, New String() {"2024-02-10 12:00:00", "950"}}
+                Dim h As New clsMoneda_Historico
+                h.nuevaMonedaHistorico()
+                h.setdes_moneda("ZA EURO")
+                h.setfk_id_moneda(idMoneda.ToString())
+                h.setfk_id_operario(ID_AJENO.ToString())
+                h.setimp_moneda(par(1))
+                h.setimp_moneda_precio(par(1))
+                h.setes_predeterminada("False")
+                h.setfec_moneda_historico(par(0))
+                Assert.True(h.guardarMonedaHistorico())
+            Next
+            ' The rate in force at a date is the last one recorded up to it.
+            Dim historico As New clsMoneda_Historico
+            Assert.Equal(900.0, historico.getImporteMonedaHistorico("ZA EURO", "2024-01-31"))
+            Assert.Equal(950.0, historico.getImporteMonedaHistorico("ZA EURO"))
+            Assert.Equal(1, New clsMonedas().getMonedas_DataSet().Tables(0).Select("ID = " & idMoneda).Length)
+            Assert.True(moneda.eliminarMoneda(idMoneda))
+            Assert.False(moneda.esMonedaRepetida("ZA EURO"))
+        Finally
+            Ejecutar("DELETE FROM monedas_historicos WHERE fk_id_moneda = @p0", idMoneda)
+            Ejecutar("DELETE FROM monedas WHERE id_moneda = @p0", idMoneda)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StockConAjustesTransferenciasPendientesYDemanda()
+        Dim idMarca As Long = NuevaMarca("ZA MARCA STOCK", "0")
+        Dim idRubro As Long = NuevoRubro("ZA RUBRO STOCK", "0")
+        Dim idProducto As Long = NuevoProducto("ZA CABLE", "ZA-C1", idMarca, idRubro, "5")
+        Dim idCentral As Long = NuevoDeposito("ZA CENTRAL")
+        Dim idSucursal As Long = NuevoDeposito("ZA SUCURSAL")
+        Try
+            Assert.True(New clsProducto_Deposito().esDepositoProductoRepetido("ZA CENTRAL"))
+            Assert.False(New clsProducto_Deposito().esDepositoProductoRepetido("ZA OTRO"))
+
+            Dim ajuste As New clsProducto_Ajuste_Stock
+            ajuste.nuevoProductoAjustesStock()
+            ajuste.setfec_producto_ajuste_stock("2024-03-01 08:00")
+            ajuste.setcan_producto_ajuste_stock("10")
+            ajuste.setdes_producto_ajuste_stock("ZA INVENTARIO")
+            ajuste.setes_ctacte("True")
+            ajuste.setfk_id_producto_deposito(idCentral.ToString())
+            ajuste.setfk_id_operario(ID_AJENO.ToString())
+            ajuste.setfk_id_producto(idProducto.ToString())
+            Assert.True(ajuste.guardarProductoAjustesStock())
+
+            Dim transferencia As New clsProducto_Transferencia_Stock
+            transferencia.nuevoProductoTransferenciaStock()
+            transferencia.setfec_producto_transferencia_stock("2024-03-02 08:00:00")
+            transferencia.setcan_producto_transferencia_stock("3")
+            transferencia.setcosto_producto_transferencia_stock("5")
+            transferencia.setes_ctacte("True")
+            transferencia.setfk_id_operario(ID_AJENO.ToString())
+            transferencia.setfk_id_producto(idProducto.ToString())
+            transferencia.setfk_id_producto_deposito_origen(idCentral.ToString())
+            transferencia.setfk_id_producto_deposito_destino(idSucursal.ToString())
+            Assert.True(transferencia.guardarProductoTransferenciaStock())
+
+            Dim p As New clsProducto
+            Assert.Equal(7.0, p.getStock("True", idProducto, idCentral))
+            Assert.Equal(3.0, p.getStock("True", idProducto, idSucursal))
+            Assert.Equal(10.0, p.getStock("", idProducto, 0))
+            ' Up to a date before the transfer only the adjustment counts.
+            Assert.Equal(10.0, p.getStock("True", idProducto, idCentral, "2024-03-01"))
+            Assert.True(New clsProducto_Ajuste_Stock().existeProducto_en_AjustesStock(idProducto))
+            Assert.True(New clsProducto_Deposito().existeDeposito(idSucursal))
+
+            Dim pendiente As New clsProducto_Pendiente_Cliente
+            pendiente.nuevaProductoPendienteCliente()
+            pendiente.setfec_producto_pendiente_cliente("2024-03-03")
+            pendiente.setestado_producto_pendiente_cliente_a_ACTIVO()
+            pendiente.setobs_producto_pendiente_cliente("ZA")
+            pendiente.setcan_producto_pendiente_cliente("4")
+            pendiente.setfk_id_cliente("1")
+            pendiente.setfk_id_operario(ID_AJENO.ToString())
+            pendiente.setfk_id_producto(idProducto.ToString())
+            Assert.True(pendiente.guardarProductoPendienteCliente())
+            Assert.True(pendiente.existeProducto_enProductoPendienteCliente(idProducto, 1))
+            Assert.Equal(4.0, pendiente.traerCantidadProductoPendiente(idProducto))
+
+            Dim demanda As New clsProducto_Demanda_No_Satisfecha
+            demanda.nuevaProductoDemandaNoSatisfecha()
+            demanda.setfec_producto_demanda_no_satisfecha("2024-03-04 10:00:00")
+            demanda.setfk_id_cliente("1")
+            demanda.setfk_id_producto(idProducto.ToString())
+            Assert.True(demanda.guardarProductoDemandaNoSatisfecha())
+            Assert.True(demanda.existeProducto_enProductoDemandaNoSatisfecha(idProducto, 1))
+            Assert.False(demanda.existeProducto_enProductoDemandaNoSatisfecha(idProducto, 2))
+        Finally
+            For Each tabla In {"productos_ajustes_stock", "productos_transferencias_stock", "productos_pendientes_clientes", "productos_demanda_no_satisfecha"}
+                Ejecutar("DELETE FROM " & tabla & " WHERE fk_id_producto = @p0", idProducto)
+            Next
+            Ejecutar("DELETE FROM productos_depositos WHERE id_producto_deposito IN (@p0, @p1)", idCentral, idSucursal)
+            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
             Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
             Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
         End Try
