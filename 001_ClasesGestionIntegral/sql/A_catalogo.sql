@@ -19,6 +19,7 @@ CREATE TABLE productos_tipos (
     incluir_compras BOOLEAN DEFAULT True,
     incluir_ventas BOOLEAN DEFAULT True
 );
+INSERT INTO productos_tipos (des_producto_tipo) VALUES ('General');
 
 -- Only read by the library (clsProductos_Unidades_de_Medidas).
 CREATE TABLE productos_unidades_de_medidas (

@@ -386,6 +386,244 @@ Public Class AreaA_CatalogoTests
     End Sub
 
     <Fact>
+    Public Sub CostosPorProveedorFormulaYOrdenDeProduccion()
+        Dim idMarca As Long = NuevaMarca("ZA MARCA FORMULA", "0")
+        Dim idRubro As Long = NuevoRubro("ZA RUBRO FORMULA", "0")
+        Dim idHarina As Long = NuevoProducto("ZA HARINA", "ZA-H1", idMarca, idRubro, "10")
+        Dim idAgua As Long = NuevoProducto("ZA AGUA", "ZA-A1", idMarca, idRubro, "2")
+        Dim idPan As Long = NuevoProducto("ZA PAN", "ZA-PAN", idMarca, idRubro, "0")
+        Dim idProveedor As Long = CLng(Valor("INSERT INTO proveedores (raz_soc_proveedor) VALUES ('ZA PROVEEDOR') RETURNING id_proveedor AS valor"))
+        Dim idDeposito As Long = NuevoDeposito("ZA PLANTA")
+        Try
+            ' Formula: 2 units of bread from 3 of flour and 1 of water.
+            Dim formula As New clsProducto_Formula
+            formula.setfec_ult_act_producto_formula("2024-04-01 10:00:00")
+            formula.setcan_producto_formula("2")
+            formula.setobs_producto_formula("ZA")
+            formula.setfk_id_operario(ID_AJENO.ToString())
+            formula.setfk_id_producto(idPan.ToString())
+            Assert.True(formula.guardarProductoFormula())
+            Dim idFormula As Long = CLng(New clsProductos_Formulas().MaximoValor())
+            Dim item As Integer = 0
+            For Each par In {New Long() {idHarina, 3, 10}, New Long() {idAgua, 1, 2}}
+                item += 1
+                Dim fi As New clsProducto_Formula_Item
+                fi.setfec_ult_act_producto_formula_item("2024-04-01 10:00:00")
+                fi.setcan_producto_formula_item(par(1).ToString())
+                fi.setobs_producto_formula_item("ZA")
+                fi.setporc_iva_producto_formula_item("21")
+                fi.setimp_neto_producto_formula_item(par(2).ToString())
+                fi.setitem_producto_formula_item(item.ToString())
+                fi.setfk_id_producto(par(0).ToString())
+                fi.setfk_id_producto_formula(idFormula.ToString())
+                Assert.True(fi.guardarProductoFormulaItem())
+            Next
+            Dim items As New clsProductos_Formulas_Items
+            Assert.Equal(32.0, items.traerImporteProductosFormulasItems(idFormula))
+            Assert.Equal(2, items.getProductosFormulasItems_DataSet(idFormula).Tables(0).Rows.Count)
+            Assert.True(New clsProducto_Formula_Item().existeProducto_en_Formula(idHarina))
+
+            ' A new flour cost goes to the product, its history and the formula items, and the
+            ' bread's cost becomes (3 x 12 + 1 x 2) / 2 = 19.
+            Dim costo As New clsProducto_Costo
+            costo.nuevaProductoCosto()
+            costo.setimp_producto_costo("12")
+            costo.setfec_producto_costo("2024-04-02 10:00:00")
+            costo.setfk_id_operario(ID_AJENO.ToString())
+            costo.setfk_id_producto(idHarina.ToString())
+            Assert.True(costo.guardarProductoCosto(True, True))
+            Dim p As New clsProducto
+            p.getProducto(idHarina)
+            Assert.Equal(12.0, CDbl(p.getcosto_producto()))
+            p.getProducto(idPan)
+            Assert.Equal(19.0, CDbl(p.getcosto_producto()))
+            Assert.Equal("02/04/2024", costo.traerUltimoCambioCosto(idHarina))
+            Assert.Equal(1, New clsProductos_Costos().getProductosCostos_DataSet(idPan).Tables(0).Rows.Count)
+
+            ' Costs by supplier: one active cost per product and supplier.
+            Dim cpp As New clsProducto_Costo_Por_Proveedor
+            cpp.nuevaProductoCostoPorProveedor()
+            cpp.setfec_vig_producto_costo_por_proveedor("2024-04-03")
+            cpp.setcod_producto_costo_por_proveedor("PRV-H")
+            cpp.setdes_producto_costo_por_proveedor("HARINA 000")
+            cpp.setobs_producto_costo_por_proveedor("")
+            cpp.setes_activo("True")
+            cpp.setcosto_unit_producto_costo_por_proveedor("11.5")
+            cpp.setfk_id_proveedor(idProveedor.ToString())
+            cpp.setfk_id_operario(ID_AJENO.ToString())
+            cpp.setfk_id_producto(idHarina.ToString())
+            Assert.True(cpp.guardarProductoCostoPorProveedor())
+            Assert.True(cpp.existeProducto_enProductoCostoPorProveedor(idHarina, idProveedor))
+            Assert.False(cpp.existeProducto_enProductoCostoPorProveedor(idAgua, idProveedor))
+            Assert.True(cpp.existeProducto_enProductoCostoPorProveedor_x_Codigo("PRV-H", idProveedor))
+            Assert.Equal(1, New clsProductos_Costos_Por_Proveedor().getProductos_Costos_Por_Proveedor_DataSet(idHarina).Tables(0).Rows.Count)
+
+            ' Production order: the next number, saved, read back and counted in stock when done.
+            Dim orden As New clsOrden_Produccion
+            Dim numero As Long = orden.getMayor_Nro_OCP() + 1
+            orden.nuevoOrden_Produccion()
+            orden.setfec_orden_produccion("2024-04-05")
+            orden.setfec_carga_orden_produccion("2024-04-05 09:00:00")
+            orden.setfec_cambio_estado_orden_produccion("2024-04-05 09:00:00")
+            orden.setnro_orden_produccion(numero.ToString())
+            orden.setcan_orden_produccion("5")
+            orden.setestado_orden_produccion("TERMINADA")
+            orden.setes_ctacte("True")
+            orden.setobs_orden_produccion("ZA")
+            orden.setfk_id_producto_deposito(idDeposito.ToString())
+            orden.setfk_id_operario(ID_AJENO.ToString())
+            orden.setfk_id_producto(idPan.ToString())
+            orden.setcan_producto_formula("2")
+            Assert.True(orden.guardarOrden_Produccion())
+            Assert.Equal(numero, orden.getMayor_Nro_OCP())
+            Assert.True(orden.existeOP(CInt(numero)))
+            Dim idOrden As Long = CLng(New clsOrdenes_Produccion().MaximoValor())
+            Dim opi As New clsOrden_Produccion_Item
+            opi.setcan_orden_produccion_item("3")
+            opi.setitem_orden_produccion_item("1")
+            opi.setporc_iva_orden_produccion_item("21")
+            opi.setimp_neto_orden_produccion_item("12")
+            opi.setobs_orden_produccion_item("ZA")
+            opi.setfk_id_producto_deposito(idDeposito.ToString())
+            opi.setfk_id_orden_produccion(idOrden.ToString())
+            opi.setfk_id_producto(idHarina.ToString())
+            Assert.True(opi.guardarOrdenProduccionItem())
+            orden.getOrdenProduccion(idOrden)
+            Assert.Equal("ZA PAN", orden.getdes_producto())
+            ' 5 orders x 2 breads made; 5 x 3 flour used.
+            Assert.Equal(10.0, p.getStock("True", idPan, idDeposito))
+            Assert.Equal(-15.0, p.getStock("True", idHarina, idDeposito))
+        Finally
+            Ejecutar("DELETE FROM ordenes_produccion_items WHERE fk_id_producto = @p0", idHarina)
+            Ejecutar("DELETE FROM ordenes_produccion WHERE fk_id_producto = @p0", idPan)
+            Ejecutar("DELETE FROM productos_formulas_items WHERE fk_id_producto IN (@p0, @p1)", idHarina, idAgua)
+            Ejecutar("DELETE FROM productos_formulas WHERE fk_id_producto = @p0", idPan)
+            Ejecutar("DELETE FROM productos_costos WHERE fk_id_producto IN (@p0, @p1)", idHarina, idPan)
+            Ejecutar("DELETE FROM productos_costos_por_proveedor WHERE fk_id_producto = @p0", idHarina)
+            Ejecutar("DELETE FROM proveedores WHERE id_proveedor = @p0", idProveedor)
+            Ejecutar("DELETE FROM productos_depositos WHERE id_producto_deposito = @p0", idDeposito)
+            Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1, @p2)", idHarina, idAgua, idPan)
+            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
+            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PromocionVigenteConSusProductos()
+        Dim idMarca As Long = NuevaMarca("ZA MARCA PROMO", "0")
+        Dim idRubro As Long = NuevoRubro("ZA RUBRO PROMO", "0")
+        Dim idProducto As Long = NuevoProducto("ZA GALLETITA", "ZA-G1", idMarca, idRubro, "3")
+        Dim idPromocion As Long = 0
+        Try
+            Dim promo As New clsPromocion
+            promo.nuevoPromocion()
+            promo.setdes_promocion("ZA 2X1")
+            promo.setini_promocion(Date.Today.AddDays(-1).ToString("yyyy-MM-dd"))
+            promo.setfin_promocion(Date.Today.AddDays(1).ToString("yyyy-MM-dd"))
+            promo.setfk_id_operario(ID_AJENO.ToString())
+            promo.setobs_promocion("ZA")
+            Assert.True(promo.guardarPromocion())
+            idPromocion = CLng(New clsPromociones().MaximoValor())
+            Dim pxp As New clsProducto_x_Promocion
+            pxp.nuevaProducto_x_Promocion()
+            pxp.setcan_producto_x_promocion("2")
+            pxp.setobs_producto_x_promocion("ZA")
+            pxp.setimp_neto_producto_x_promocion("4.5")
+            pxp.setfk_id_promocion(idPromocion.ToString())
+            pxp.setfk_id_producto(idProducto.ToString())
+            Assert.True(pxp.guardarProducto_x_Promocion())
+            Assert.True(pxp.existeProducto_enPromocionVigente(idProducto))
+            Assert.False(pxp.existeProducto_enPromocionVigente(idProducto, idPromocion))
+            Assert.True(pxp.existeProducto_enProducto_x_Promocion(idProducto, idPromocion))
+            Dim ds As DataTable = New clsPromociones().getPromociones_DataSet("", "", "ZA 2X1").Tables(0)
+            Assert.Equal(1, ds.Rows.Count)
+            Assert.Equal(9D, CDec(ds.Rows(0)("$ Total")))
+            ' Ended yesterday: no longer in force.
+            promo.getPromocion(idPromocion)
+            promo.setfin_promocion(Date.Today.AddDays(-1).ToString("yyyy-MM-dd"))
+            Assert.True(promo.actualizarPromocion(idPromocion))
+            Assert.False(pxp.existeProducto_enPromocionVigente(idProducto))
+            Assert.True(pxp.eliminarProducto_x_Promocion_xIDPromocion(idPromocion))
+            Assert.True(promo.eliminarPromocion(idPromocion))
+        Finally
+            Ejecutar("DELETE FROM productos_x_promociones WHERE fk_id_producto = @p0", idProducto)
+            Ejecutar("DELETE FROM promociones WHERE id_promocion = @p0", idPromocion)
+            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
+            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
+            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SucursalesEInformes()
+        Dim suc As New clsSucursal
+        suc.nuevoSucursal()
+        suc.setnro_sucursal("7")
+        suc.setobs_sucursal("ZA")
+        suc.setimpresora_sucursal("ZA IMPRESORA")
+        suc.setreporte_a_sucursal("a.rpt")
+        suc.setreporte_b_sucursal("b.rpt")
+        suc.setreporte_m_sucursal("m.rpt")
+        suc.setreporte_c_sucursal("c.rpt")
+        suc.setreporte_x_sucursal("x.rpt")
+        suc.setes_bono_fiscal("False")
+        suc.setes_cai("False")
+        suc.setes_factura_linea("False")
+        suc.setes_factura_electronica("True")
+        suc.setes_fiscal("False")
+        Assert.True(suc.guardarSucursal())
+        Dim idSuc As Long = CLng(Valor("SELECT id_sucursal AS valor FROM sucursales WHERE nro_sucursal = 7"))
+        Try
+            Assert.True(suc.esSucursalRepetida(7))
+            Assert.False(suc.esSucursalRepetidaActualizar(7, idSuc))
+            Dim leida As New clsSucursal
+            leida.getSucursal_x_NroSucursal(7)
+            Assert.Equal("ZA IMPRESORA", leida.getimpresora_sucursal())
+            Assert.True(CBool(leida.getes_factura_electronica()))
+            leida.setimpresora_sucursal("ZA OTRA")
+            Assert.True(leida.actualizarSucursal(idSuc))
+            leida.getSucursal(idSuc)
+            Assert.Equal("ZA OTRA", leida.getimpresora_sucursal())
+            Assert.Equal(1, New clsSucursales().getSucursales_DataSet().Tables(0).Select("ID = " & idSuc).Length)
+            Assert.True(suc.eliminarSucursal(idSuc))
+            Assert.False(suc.esSucursalRepetida(7))
+        Finally
+            Ejecutar("DELETE FROM sucursales WHERE id_sucursal = @p0", idSuc)
+        End Try
+
+        Dim informes As New clsConfiguracionInformes
+        Dim correo As String = informes.getcorreo_informes_gi1()
+        informes.settotal_vendido("True")
+        informes.setcorreo_informes_gi1("za@ejemplo.com")
+        informes.setcorreo_informes_gi2("")
+        informes.sethora_informes_gi("09:30")
+        For Each bandera In {"enviar_iva_ventas_compras", "enviar_informe_dia_anterior", "ventas_separadas_por_puntos_ventas", "top_cinco_ventas_diarias", "total_pagado", "top_diez_clientes_mensuales", "ventas_agrupadas_por_vendedor", "incluir_iva", "total_cobrado", "total_comprado"}
+            CallByName(informes, "set" & bandera, CallType.Method, "False")
+        Next
+        informes.setincluir_iva("True")
+        informes.actualizarConfiguracionInformes()
+        Dim leidos As New clsConfiguracionInformes
+        Assert.Equal("za@ejemplo.com", leidos.getcorreo_informes_gi1())
+        Assert.Equal("09:30", leidos.gethora_informes_gi())
+        Assert.True(CBool(leidos.getincluir_iva()))
+        Assert.True(CBool(leidos.gettotal_vendido()))
+        Assert.False(CBool(leidos.gettotal_cobrado()))
+        Ejecutar("UPDATE configuracion_informes SET correo_informes_gi1 = @p0, incluir_iva = False, total_vendido = 'False', hora_informes_gi = '08:00'", correo)
+    End Sub
+
+    ''' <summary>Like the settings form: every getter's value goes back through its setter.</summary>
+    Private Shared Sub CargarConfiguracion(ByVal config As clsConfiguracionSistema)
+        Dim nombres As New Dictionary(Of String, String) From {
+            {"getcuit", "setcuit_empresa"}, {"getib", "setib_empresa"}, {"gettiporedondeo", "settipo_redondeo"},
+            {"getpreguntar_si_actualiza_costo_producto_en_compras", "setpreguntarSiActualizaCostoProductoEnCompras"}}
+        For Each getter In GetType(clsConfiguracionSistema).GetMethods()
+            If Not getter.Name.StartsWith("get") OrElse getter.GetParameters().Length > 0 OrElse getter.Name = "getMensajedeError" Then Continue For
+            Dim setter As String = If(nombres.ContainsKey(getter.Name.ToLower()), nombres(getter.Name.ToLower()), "set" & getter.Name.Substring(3))
+            CallByName(config, setter, CallType.Method, CStr(getter.Invoke(config, Nothing)).Trim())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ConfiguracionDelSistemaSeLeeYSeGuardaEnSuFila()
         Dim config As New clsConfiguracionSistema
         Assert.True(CBool(config.getpedidos_remotos()))
@@ -399,6 +637,34 @@ Public Class AreaA_CatalogoTests
         Assert.Equal("Centecimal", config.getTipoRedondeo())
         Assert.Equal("Empresa de prueba", config.getnombre_fantasia_empresa())
         Assert.Equal(10, CInt(config.getcant_items_factura()))
+
+        ' Load every setting, change some, save the row and read them back.
+        CargarConfiguracion(config)
+        config.setnombre_fantasia_empresa("ZA O'Neil")
+        config.setcant_items_factura("12")
+        config.settipo_redondeo("Decimal")
+        config.setmostrar_stock_productos_remotos("True")
+        config.setcuit_empresa("20-12345678-9")
+        config.setfecha_tope("2024-06-30")
+        config.setdiferencia_valida("0.5")
+        config.setfk_id_moneda_alta_cv("1")
+        config.actualizarConfiguracion_Sistema()
+        Dim leida As New clsConfiguracionSistema
+        Try
+            Assert.Equal("ZA O'Neil", leida.getnombre_fantasia_empresa())
+            Assert.Equal(12, CInt(leida.getcant_items_factura()))
+            Assert.Equal("Decimal", leida.getTipoRedondeo())
+            Assert.True(CBool(leida.getmostrar_stock_productos_remotos()))
+            Assert.Equal("20-12345678-9", leida.getcuit())
+            Assert.Equal(New Date(2024, 6, 30), CDate(leida.getfecha_tope()))
+            Assert.Equal(0.5, CDbl(leida.getdiferencia_valida()))
+            ' Settings not changed kept their values.
+            Assert.True(CBool(leida.getpedidos_remotos()))
+            Assert.Equal(1, CInt(leida.getnro_suc_factura()))
+        Finally
+            Ejecutar("DELETE FROM configuracion_sistema")
+            Ejecutar("INSERT INTO configuracion_sistema (id_configuracion_sistema) VALUES (1)")
+        End Try
     End Sub
 
 End Class
