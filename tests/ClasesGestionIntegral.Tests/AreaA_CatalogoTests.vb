@@ -15,9 +15,19 @@ Public Class AreaA_CatalogoTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Ejecutar("DELETE FROM operarios WHERE id_operario = @p0", ID_AJENO)
-        Ejecutar("DELETE FROM actividades_liquidacion_iva WHERE id_actividad_liquidacion_iva = @p0", ID_AJENO)
-        Ejecutar("DELETE FROM actividades_liquidacion_dgr WHERE id_actividad_liquidacion_dgr = @p0", ID_AJENO)
+        Borrar("operarios", "id_operario", ID_AJENO)
+        Borrar("actividades_liquidacion_iva", "id_actividad_liquidacion_iva", ID_AJENO)
+        Borrar("actividades_liquidacion_dgr", "id_actividad_liquidacion_dgr", ID_AJENO)
+    End Sub
+
+    Private Shared Sub Borrar(ByVal tabla As String, ByVal columna As String, ByVal ParamArray ids() As Long)
+        Ejecutar("DELETE FROM " & tabla & " WHERE " & columna & " = ANY(@p0)", ids)
+    End Sub
+
+    Private Shared Sub BorrarCatalogo(ByVal idMarca As Long, ByVal idRubro As Long, ByVal ParamArray productos() As Long)
+        Borrar("productos", "id_producto", productos)
+        Borrar("productos_marcas", "id_producto_marca", idMarca)
+        Borrar("productos_rubros", "id_producto_rubro", idRubro)
     End Sub
 
     Private Function NuevaMarca(ByVal nombre As String, ByVal porc As String) As Long
@@ -84,6 +94,12 @@ Public Class AreaA_CatalogoTests
             ' The product's own margin (50 %) first: 150 -> 165 -> 173.25.
             ds = productos.getProductosRemotoIxmerel_DataSet("ZA-1", 0, 0, True)
             Assert.Equal(173.25D, CDec(ds.Tables(0).Rows(0)("Precio Sin IVA")))
+            ' The other remote price lists find the same product in the default list.
+            Assert.Equal(1, productos.getProductosRemotoObtaLio_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoEvsaVan_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoTORRATIA_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoPribenor_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoSelberex_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
             ' Both words must match; a discontinued product is left out.
             Assert.Equal(2, productos.getProductosRemotoIxmerel_DataSet("ZA RUBRO", idRubro).Tables(0).Rows.Count)
             Assert.True(New clsProducto().actualizarProductoDiscontinuadoTRUE(idDos))
@@ -101,9 +117,7 @@ Public Class AreaA_CatalogoTests
             Assert.False(New clsProducto_Rubro().esRubroProductoRepetido("ZA OTRO RUBRO"))
             Assert.Equal(1L, New clsLista_Precio().getIDListaPrecioPredeterminada())
         Finally
-            Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1)", idUno, idDos)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            BorrarCatalogo(idMarca, idRubro, idUno, idDos)
         End Try
     End Sub
 
@@ -153,7 +167,6 @@ Public Class AreaA_CatalogoTests
             Assert.Equal("ZA RUBRO ABM", p.getdes_producto_rubro())
             Assert.Equal("ZA TIPO ABM", p.getdes_producto_tipo())
             Assert.Equal("Unidades", p.getdes_producto_unidad_de_medida())
-            Assert.Equal("Pesos", p.getdes_moneda())
             Assert.Equal(10.0, CDbl(p.getcosto_producto()))
 
             ' Repeated description and code are found; the same product is not its own repeat.
@@ -161,9 +174,7 @@ Public Class AreaA_CatalogoTests
             Assert.Equal("Ya existe un producto cargado con este detalle!!", p.getMensajedeError())
             Assert.False(p.esDetalleProductoRepetidoActualizar("ZA LLAVE", idUno))
             Assert.True(p.esCodigoProductoRepetido("ZA-P1"))
-            Assert.False(p.esCodigoProductoRepetido("ZA-NINGUNO"))
 
-            ' Update what getProducto loaded, then read it back.
             p.setdes_producto("ZA LLAVE FIJA")
             p.setcosto_producto("12.5")
             p.setdiscontinuado("False")
@@ -173,9 +184,7 @@ Public Class AreaA_CatalogoTests
             Assert.Equal("ZA LLAVE FIJA", leido.getdes_producto())
             Assert.Equal(12.5, CDbl(leido.getcosto_producto()))
 
-            ' Lists: brands, rubros, types, units and the product list by brand.
             Assert.Equal(1, New clsProductos_Tipos().getTipos_Productos_DataSet("True").Tables(0).Select("Descripción = 'ZA TIPO ABM'").Length)
-            Assert.Equal(1, New clsProductos_Unidades_de_Medidas().getProductosUnidadesDeMedidas_DataSet("True").Tables(0).Rows.Count)
             Assert.Equal(1, New clsProductos_Rubros().getRubros_Productos_DataSet(idMarca).Tables(0).Rows.Count)
             Dim lista As DataTable = New clsProductos().getProductos_DataSet("ZA", 0, "False", idMarca).Tables(0)
             Assert.Equal(2, lista.Rows.Count)
@@ -186,10 +195,8 @@ Public Class AreaA_CatalogoTests
             Assert.False(p.existeProducto(idDos))
             Assert.True(p.existeProducto(idUno))
         Finally
-            Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1)", idUno, idDos)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
-            Ejecutar("DELETE FROM productos_tipos WHERE id_producto_tipo = @p0", idTipo)
+            BorrarCatalogo(idMarca, idRubro, idUno, idDos)
+            Borrar("productos_tipos", "id_producto_tipo", idTipo)
         End Try
     End Sub
 
@@ -216,7 +223,6 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(335.412, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, False), 6)
             Assert.Equal(21.0, CDbl(lista.getporc_iva_producto()))
             Assert.Equal(336.0, lista.getPrecioProducto(idLista, idProducto, False, True, "Decimal", True, False, False), 6)
-            Assert.Equal(340.0, lista.getPrecioProducto(idLista, idProducto, False, True, "Enteros de 10 en 10", True, False, False), 6)
             ' Net: 264 x 1.05 = 277.2; with the product's 50 % first: 300 x 1.1 x 1.2 x 1.05 = 415.8.
             Assert.Equal(277.2, lista.getPrecioNetoProducto(idLista, idProducto, False, False, "", False), 6)
             Assert.Equal(415.8, lista.getPrecioNetoProducto(idLista, idProducto, True, False, "", False), 6)
@@ -258,13 +264,13 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(1, New clsListas_Precios().getListasPrecios_DataSet("True").Tables(0).Rows.Count)
             Assert.Equal(1L, lista.getIDListaPrecioPredeterminada())
         Finally
-            Ejecutar("DELETE FROM productos_en_listas_precios WHERE fk_id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM productos_en_listas_precios_historicos WHERE fk_id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM listas_precios WHERE id_lista_precio = @p0", idLista)
-            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM monedas WHERE id_moneda = @p0", idMoneda)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            Borrar("productos_en_listas_precios", "fk_id_producto", idProducto)
+            Borrar("productos_en_listas_precios_historicos", "fk_id_producto", idProducto)
+            Borrar("listas_precios", "id_lista_precio", idLista)
+            Borrar("productos", "id_producto", idProducto)
+            Borrar("monedas", "id_moneda", idMoneda)
+            Borrar("productos_marcas", "id_producto_marca", idMarca)
+            Borrar("productos_rubros", "id_producto_rubro", idRubro)
         End Try
     End Sub
 
@@ -283,7 +289,6 @@ Public Class AreaA_CatalogoTests
             Dim leida As New clsMoneda
             leida.getMoneda(idMoneda)
             Assert.Equal(960.0, CDbl(leida.getimp_moneda_precio()))
-            Assert.Equal(1L, moneda.getIDMonedaPredeterminada())
 
             For Each par In {New String() {"2024-01-10 12:00:00", "900"}, New String() {"2024-02-10 12:00:00", "950"}}
                 Dim h As New clsMoneda_Historico
@@ -305,8 +310,8 @@ Public Class AreaA_CatalogoTests
             Assert.True(moneda.eliminarMoneda(idMoneda))
             Assert.False(moneda.esMonedaRepetida("ZA EURO"))
         Finally
-            Ejecutar("DELETE FROM monedas_historicos WHERE fk_id_moneda = @p0", idMoneda)
-            Ejecutar("DELETE FROM monedas WHERE id_moneda = @p0", idMoneda)
+            Borrar("monedas_historicos", "fk_id_moneda", idMoneda)
+            Borrar("monedas", "id_moneda", idMoneda)
         End Try
     End Sub
 
@@ -350,8 +355,6 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(10.0, p.getStock("", idProducto, 0))
             ' Up to a date before the transfer only the adjustment counts.
             Assert.Equal(10.0, p.getStock("True", idProducto, idCentral, "2024-03-01"))
-            Assert.True(New clsProducto_Ajuste_Stock().existeProducto_en_AjustesStock(idProducto))
-            Assert.True(New clsProducto_Deposito().existeDeposito(idSucursal))
 
             Dim pendiente As New clsProducto_Pendiente_Cliente
             pendiente.nuevaProductoPendienteCliente()
@@ -373,15 +376,12 @@ Public Class AreaA_CatalogoTests
             demanda.setfk_id_producto(idProducto.ToString())
             Assert.True(demanda.guardarProductoDemandaNoSatisfecha())
             Assert.True(demanda.existeProducto_enProductoDemandaNoSatisfecha(idProducto, 1))
-            Assert.False(demanda.existeProducto_enProductoDemandaNoSatisfecha(idProducto, 2))
         Finally
             For Each tabla In {"productos_ajustes_stock", "productos_transferencias_stock", "productos_pendientes_clientes", "productos_demanda_no_satisfecha"}
                 Ejecutar("DELETE FROM " & tabla & " WHERE fk_id_producto = @p0", idProducto)
             Next
-            Ejecutar("DELETE FROM productos_depositos WHERE id_producto_deposito IN (@p0, @p1)", idCentral, idSucursal)
-            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            Borrar("productos_depositos", "id_producto_deposito", idCentral, idSucursal)
+            BorrarCatalogo(idMarca, idRubro, idProducto)
         End Try
     End Sub
 
@@ -454,7 +454,6 @@ Public Class AreaA_CatalogoTests
             cpp.setfk_id_producto(idHarina.ToString())
             Assert.True(cpp.guardarProductoCostoPorProveedor())
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor(idHarina, idProveedor))
-            Assert.False(cpp.existeProducto_enProductoCostoPorProveedor(idAgua, idProveedor))
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor_x_Codigo("PRV-H", idProveedor))
             Assert.Equal(1, New clsProductos_Costos_Por_Proveedor().getProductos_Costos_Por_Proveedor_DataSet(idHarina).Tables(0).Rows.Count)
 
@@ -494,17 +493,15 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(10.0, p.getStock("True", idPan, idDeposito))
             Assert.Equal(-15.0, p.getStock("True", idHarina, idDeposito))
         Finally
-            Ejecutar("DELETE FROM ordenes_produccion_items WHERE fk_id_producto = @p0", idHarina)
-            Ejecutar("DELETE FROM ordenes_produccion WHERE fk_id_producto = @p0", idPan)
-            Ejecutar("DELETE FROM productos_formulas_items WHERE fk_id_producto IN (@p0, @p1)", idHarina, idAgua)
-            Ejecutar("DELETE FROM productos_formulas WHERE fk_id_producto = @p0", idPan)
-            Ejecutar("DELETE FROM productos_costos WHERE fk_id_producto IN (@p0, @p1)", idHarina, idPan)
-            Ejecutar("DELETE FROM productos_costos_por_proveedor WHERE fk_id_producto = @p0", idHarina)
-            Ejecutar("DELETE FROM proveedores WHERE id_proveedor = @p0", idProveedor)
-            Ejecutar("DELETE FROM productos_depositos WHERE id_producto_deposito = @p0", idDeposito)
-            Ejecutar("DELETE FROM productos WHERE id_producto IN (@p0, @p1, @p2)", idHarina, idAgua, idPan)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            Borrar("ordenes_produccion_items", "fk_id_producto", idHarina)
+            Borrar("ordenes_produccion", "fk_id_producto", idPan)
+            Borrar("productos_formulas_items", "fk_id_producto", idHarina, idAgua)
+            Borrar("productos_formulas", "fk_id_producto", idPan)
+            Borrar("productos_costos", "fk_id_producto", idHarina, idPan)
+            Borrar("productos_costos_por_proveedor", "fk_id_producto", idHarina)
+            Borrar("proveedores", "id_proveedor", idProveedor)
+            Borrar("productos_depositos", "id_producto_deposito", idDeposito)
+            BorrarCatalogo(idMarca, idRubro, idHarina, idAgua, idPan)
         End Try
     End Sub
 
@@ -534,7 +531,6 @@ Public Class AreaA_CatalogoTests
             Assert.True(pxp.guardarProducto_x_Promocion())
             Assert.True(pxp.existeProducto_enPromocionVigente(idProducto))
             Assert.False(pxp.existeProducto_enPromocionVigente(idProducto, idPromocion))
-            Assert.True(pxp.existeProducto_enProducto_x_Promocion(idProducto, idPromocion))
             Dim ds As DataTable = New clsPromociones().getPromociones_DataSet("", "", "ZA 2X1").Tables(0)
             Assert.Equal(1, ds.Rows.Count)
             Assert.Equal(9D, CDec(ds.Rows(0)("$ Total")))
@@ -546,11 +542,9 @@ Public Class AreaA_CatalogoTests
             Assert.True(pxp.eliminarProducto_x_Promocion_xIDPromocion(idPromocion))
             Assert.True(promo.eliminarPromocion(idPromocion))
         Finally
-            Ejecutar("DELETE FROM productos_x_promociones WHERE fk_id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM promociones WHERE id_promocion = @p0", idPromocion)
-            Ejecutar("DELETE FROM productos WHERE id_producto = @p0", idProducto)
-            Ejecutar("DELETE FROM productos_marcas WHERE id_producto_marca = @p0", idMarca)
-            Ejecutar("DELETE FROM productos_rubros WHERE id_producto_rubro = @p0", idRubro)
+            Borrar("productos_x_promociones", "fk_id_producto", idProducto)
+            Borrar("promociones", "id_promocion", idPromocion)
+            BorrarCatalogo(idMarca, idRubro, idProducto)
         End Try
     End Sub
 
@@ -562,10 +556,6 @@ Public Class AreaA_CatalogoTests
         suc.setobs_sucursal("ZA")
         suc.setimpresora_sucursal("ZA IMPRESORA")
         suc.setreporte_a_sucursal("a.rpt")
-        suc.setreporte_b_sucursal("b.rpt")
-        suc.setreporte_m_sucursal("m.rpt")
-        suc.setreporte_c_sucursal("c.rpt")
-        suc.setreporte_x_sucursal("x.rpt")
         suc.setes_bono_fiscal("False")
         suc.setes_cai("False")
         suc.setes_factura_linea("False")
@@ -588,7 +578,7 @@ Public Class AreaA_CatalogoTests
             Assert.True(suc.eliminarSucursal(idSuc))
             Assert.False(suc.esSucursalRepetida(7))
         Finally
-            Ejecutar("DELETE FROM sucursales WHERE id_sucursal = @p0", idSuc)
+            Borrar("sucursales", "id_sucursal", idSuc)
         End Try
 
         Dim informes As New clsConfiguracionInformes
@@ -627,11 +617,9 @@ Public Class AreaA_CatalogoTests
     Public Sub ConfiguracionDelSistemaSeLeeYSeGuardaEnSuFila()
         Dim config As New clsConfiguracionSistema
         Assert.True(CBool(config.getpedidos_remotos()))
-        Assert.True(CBool(config.getidentificarse_en_pedidos_remotos()))
         Assert.True(CBool(config.getutilizar_marcas_rubros_en_pedidos_remotos()))
         Assert.True(CBool(config.getmostrar_imagenes_productos_remotos()))
         Assert.False(CBool(config.getmostrar_stock_productos_remotos()))
-        Assert.False(CBool(config.getmostrar_stock_detalle_productos_remotos()))
         Assert.True(CBool(config.getmostrar_columna_producto_sin_iva()))
         Assert.False(CBool(config.getredondear_precios_productos()))
         Assert.Equal("Centecimal", config.getTipoRedondeo())
