@@ -24,7 +24,8 @@ CREATE TABLE proveedores (
     nro_casa_proveedor TEXT,
     piso_proveedor TEXT,
     prov_proveedor TEXT,
-    raz_soc_proveedor TEXT
+    raz_soc_proveedor TEXT,
+    porc_bon_total_escalonado_proveedor NUMERIC DEFAULT 0
 );
 
 CREATE TABLE transportes (
@@ -93,10 +94,6 @@ CREATE TABLE provincias (
     id_provincia BIGSERIAL PRIMARY KEY,
     des_provincia TEXT
 );
-CREATE TABLE listas_precios (
-    id_lista_precio BIGSERIAL PRIMARY KEY,
-    des_lista_precio TEXT
-);
 CREATE TABLE pedidos (
     id_pedido BIGSERIAL PRIMARY KEY,
     fec_pedido TIMESTAMP,
@@ -130,3 +127,54 @@ CREATE TABLE conceptos_x_items_remitos_ventas (
 -- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area E for joins
+
+-- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins
+CREATE TABLE remitos_ventas (
+    id_remito_venta BIGSERIAL PRIMARY KEY,
+    fec_remito_venta TIMESTAMP,
+    estado_remito_venta TEXT,
+    descuenta_stock BOOLEAN DEFAULT False,
+    fk_id_producto_deposito BIGINT
+);
+CREATE TABLE items_remitos_ventas (
+    id_item_remito_venta BIGSERIAL PRIMARY KEY,
+    can_item_remito_venta NUMERIC DEFAULT 0,
+    fk_id_remito_venta BIGINT
+);
+CREATE TABLE productos_x_items_remitos_ventas (
+    fk_id_item_remito_venta BIGINT,
+    fk_id_producto BIGINT
+);
+CREATE TABLE remitos_compras (
+    id_remito_compra BIGSERIAL PRIMARY KEY,
+    fec_remito_compra TIMESTAMP,
+    estado_remito_compra TEXT,
+    suma_stock BOOLEAN DEFAULT False,
+    fk_id_producto_deposito BIGINT
+);
+CREATE TABLE items_remitos_compras (
+    id_item_remito_compra BIGSERIAL PRIMARY KEY,
+    can_item_remito_compra NUMERIC DEFAULT 0,
+    fk_id_remito_compra BIGINT
+);
+CREATE TABLE productos_x_items_remitos_compras (
+    fk_id_item_remito_compra BIGINT,
+    fk_id_producto BIGINT
+);
+CREATE TABLE remitos_transito (
+    id_remito_transito BIGSERIAL PRIMARY KEY,
+    fec_remito_transito TIMESTAMP,
+    stock BOOLEAN DEFAULT False,
+    fk_id_producto_deposito BIGINT
+);
+CREATE TABLE items_remitos_transito (
+    id_item_remito_transito BIGSERIAL PRIMARY KEY,
+    can_item_remito_transito NUMERIC DEFAULT 0,
+    fk_id_remito_transito BIGINT
+);
+CREATE TABLE productos_x_items_remitos_transito (
+    fk_id_item_remito_transito BIGINT,
+    fk_id_producto BIGINT
+);

@@ -279,3 +279,7 @@ CREATE TABLE cuentas_imputacion_items_ventas (
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area E for joins
+
+-- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins

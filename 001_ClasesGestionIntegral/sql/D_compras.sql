@@ -310,3 +310,7 @@ CREATE TABLE tipos_regimenes_compras (
 -- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area E for joins
+
+-- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins

@@ -19,3 +19,7 @@ CREATE TABLE planes_de_cuentas (
 -- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area E for joins
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins
