@@ -306,3 +306,11 @@ CREATE TABLE tipos_regimenes_compras (
     id_tipo_regimen_compra BIGSERIAL PRIMARY KEY,
     des_tipo_regimen_compra TEXT
 );
+
+-- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins
+
+-- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins

@@ -47,7 +47,8 @@ CREATE TABLE efectivo_deposito_bancario (
 CREATE TABLE efectivo_medio_de_pago (
     id_efectivo_medio_de_pago BIGSERIAL PRIMARY KEY,
     imp_efectivo_medio_de_pago NUMERIC,
-    imp_equivalente_peso NUMERIC
+    imp_equivalente_peso NUMERIC,
+    fk_id_moneda BIGINT
 );
 
 CREATE TABLE movimientos_cuentas_bancarias (
@@ -72,4 +73,25 @@ CREATE TABLE otro_medio_de_pago (
 
 CREATE TABLE tarjeta_credito_propia (
     id_tarjeta_credito_propia BIGSERIAL PRIMARY KEY
+);
+
+-- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins
+CREATE TABLE tarjetas_credito (
+    id_tarjeta_credito BIGSERIAL PRIMARY KEY,
+    des_tarjeta_credito TEXT
+);
+CREATE TABLE movimientos_tarjeta_credito (
+    id_movimiento_tarjeta_credito BIGSERIAL PRIMARY KEY,
+    nro_movimiento_tarjeta_credito TEXT,
+    estado_movimiento_tarjeta_credito TEXT,
+    imp_movimiento_tarjeta_credito NUMERIC,
+    fk_id_tarjeta_credito BIGINT
+);
+CREATE TABLE cheques_a_cuentas_bancarias (
+    fk_id_cheque BIGINT
+);
+CREATE TABLE cheques_en_movimientos_caja (
+    fk_id_cheque BIGINT
 );

@@ -11,3 +11,15 @@ CREATE TABLE planes_de_cuentas (
     cod_plan_de_cuenta TEXT,
     des_plan_de_cuenta TEXT
 );
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area C for joins
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area E for joins
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area A for joins
