@@ -528,9 +528,8 @@ Public Class clsPlanes_de_Cuentas
         conPostgreSQL.openConection("")
 
         Dim fechaDesde As String
-        ' The day comes first in this text, so CDate reads it correctly only under a culture that
-        ' parses dd/MM/yyyy. The month-range method builds year-first text instead.
-        fechaDesde = Format(CDate("01" + "/" + CStr(mes) + "/" + CStr(Ano)), "yyyy-MM-dd") + " 00:00:00"
+        ' Year-first text, as in the month-range method, so CDate reads it under any culture.
+        fechaDesde = Format(CDate(CStr(Ano) + "-" + CStr(mes) + "-01"), "yyyy-MM-dd") + " 00:00:00"
 
         query = "SELECT pc.id_plan_de_cuenta AS ""ID"", "
         query += "pc.cod_plan_de_cuenta AS ""Código"", "
