@@ -1128,18 +1128,17 @@ Public Class clsAsiento_Contable
                                  Optional ByVal FiltroSoloVisados As String = "")
         conPostgreSQL = New clsConectarPostgreSQL : conPostgreSQL.openConection("")
         query = "SELECT "
-        ' Each subquery is evaluated per entry in the outer FROM, so the statement yields one row
-        ' per matching entry. Only the values getCampo returns are stored in v_importe_debe and
-        ' v_importe_haber.
-        query &= "(SELECT SUM(acm.imp_asiento_contable_movimiento) "
+        ' Each subquery is evaluated per entry in the outer FROM, and the outer SUM adds them up
+        ' over every matching entry into one row.
+        query &= "SUM((SELECT SUM(acm.imp_asiento_contable_movimiento) "
         query &= "FROM asientos_contables_movimientos AS acm "
         query &= "WHERE acm.fk_id_asiento_contable = ac.id_asiento_contable "
-        query &= "AND acm.es_debe = True) "
+        query &= "AND acm.es_debe = True)) "
         query &= "AS ""Debe"", "
-        query &= "(SELECT SUM(acm.imp_asiento_contable_movimiento) "
+        query &= "SUM((SELECT SUM(acm.imp_asiento_contable_movimiento) "
         query &= "FROM asientos_contables_movimientos AS acm "
         query &= "WHERE acm.fk_id_asiento_contable = ac.id_asiento_contable "
-        query &= "AND acm.es_haber = True) "
+        query &= "AND acm.es_haber = True)) "
         query &= "AS ""Haber"" "
         query &= "FROM asientos_contables AS ac, "
         query &= "operarios AS o "

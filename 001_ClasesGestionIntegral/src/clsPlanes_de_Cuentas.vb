@@ -62,9 +62,9 @@ Public Class clsPlanes_de_Cuentas
         query += "FROM planes_de_cuentas AS pc "
         query += "WHERE pc.imputable = TRUE "
         If ordenarPorCodigo Then
-            query += "ORDER BY pc.des_plan_de_cuenta"
-        Else
             query += "ORDER BY pc.cod_plan_de_cuenta"
+        Else
+            query += "ORDER BY pc.des_plan_de_cuenta"
         End If
 
         getPlanesDeCuentasImputables_DataSet = conPostgreSQL.consultas_DataSet(query)

@@ -92,6 +92,7 @@ Public Class AreaG_ContabilidadTests
         Try
             Dim idCaja As Long = NuevaCuenta("Caja", "110101")
             Dim idVentas As Long = NuevaCuenta("Ventas", "410101", "True", "False")
+            NuevaCuenta("Alquileres", "510101", "True", "False")
             Dim pc As New clsPlan_de_Cuenta
             pc.getPlanDeCuenta(idCaja)
             Assert.Equal("Caja", pc.getdes_plan_de_cuenta())
@@ -122,14 +123,15 @@ Public Class AreaG_ContabilidadTests
 
             Dim lista As New clsPlanes_de_Cuentas
             Dim tabla As DataTable = lista.getPlanesDeCuentas_DataSet().Tables("TablaMultiple")
-            Assert.Equal(2, tabla.Rows.Count)
+            Assert.Equal(3, tabla.Rows.Count)
             Assert.Equal("1-1-01-01", CStr(tabla.Rows(0)("Código")).Trim())
             Assert.Equal(1, lista.getPlanesDeCuentas_DataSet("venta").Tables(0).Rows.Count)
             Assert.Equal(1, lista.getPlanesDeCuentas_DataSet("4101").Tables(0).Rows.Count)
-            ' Only Ventas is still postable.
+            ' Caja is no longer postable; the rest by code or by description.
             Dim imputables As DataTable = lista.getPlanesDeCuentasImputables_DataSet().Tables(0)
-            Assert.Equal(1, imputables.Rows.Count)
+            Assert.Equal(2, imputables.Rows.Count)
             Assert.Equal("Ventas - 410101", imputables.Rows(0)("Plan"))
+            Assert.Equal("Alquileres", lista.getPlanesDeCuentasImputables_DataSet(False).Tables(0).Rows(0)("Descripción"))
 
             ' Default accounts live in row 1 of planes_de_cuentas_config.
             Dim cfg As New clsPlan_de_Cuenta_Config
@@ -155,7 +157,7 @@ Public Class AreaG_ContabilidadTests
             Assert.Equal("99", leida.getfk_id_plan_de_cuenta_resultado())
 
             pc.eliminarPlanDeCuenta(idCaja)
-            Assert.Equal(1, lista.getPlanesDeCuentas_DataSet().Tables(0).Rows.Count)
+            Assert.Equal(2, lista.getPlanesDeCuentas_DataSet().Tables(0).Rows.Count)
         Finally
             Ejecutar("UPDATE planes_de_cuentas_config SET fk_id_plan_de_cuenta_cliente = NULL")
             Limpiar()
@@ -193,6 +195,7 @@ Public Class AreaG_ContabilidadTests
             Dim mov As New clsAsiento_Contable_Movimiento
             mov.getAsientoContableMovimiento(idMovHaber)
             Assert.Equal("Ventas", mov.getdes_plan_de_cuenta())
+            Assert.Equal("410101", mov.getcod_plan_de_cuenta())
             Assert.Equal("True", mov.getes_haber())
             mov.setimp_asiento_contable_movimiento("1500")
             Assert.True(mov.actualizarAsientoContableMovimiento(idMovHaber))
@@ -203,6 +206,12 @@ Public Class AreaG_ContabilidadTests
             Assert.True(ac.visarAsiento(idMar))
             ac.getSumasDebeHaber("2024-03-01", "2024-03-31", "venta", "Si")
             Assert.Equal(1500.0, CDbl(ac.getimporte_debe()))
+            ' Without filters the sums cover both entries; "No" keeps the unapproved one.
+            ac.getSumasDebeHaber()
+            Assert.Equal(2500.0, CDbl(ac.getimporte_debe()))
+            Assert.Equal(2500.0, CDbl(ac.getimporte_haber()))
+            ac.getSumasDebeHaber("", "", "", "No")
+            Assert.Equal(1000.0, CDbl(ac.getimporte_haber()))
             Assert.True(ac.actualizarDetalleAsientoContable(idMar, "venta contado"))
             Assert.True(ac.actualizarFechaAsientoContable(idMar, "2024-03-06"))
             ac.getAsientoContable(idMar)
@@ -220,6 +229,10 @@ Public Class AreaG_ContabilidadTests
             Assert.Equal(1500.0, CDbl(mayorCaja.Rows(1)("Debe")))
             Assert.True(IsDBNull(mayorCaja.Rows(1)("Haber")))
             Assert.Equal(CStr(idMovHaber), movs.MaximoValor())
+            Ejecutar("UPDATE planes_de_cuentas SET des_planilla_gasto = 'CAJA', des_planilla_gasto_grupo = 'DISPONIBLE' WHERE id_plan_de_cuenta = @p0", idCaja)
+            Assert.Equal(2500.0, movs.getImporteAsientosPlanillaGastos_EntreMesAno(2, 2024, 3, 2024, "CAJA", True, False, False))
+            Assert.Equal(1500.0, movs.getImporteAsientosPlanillaGastos_EntreMesAno(3, 2024, 3, 2024, "DISPONIBLE", True, False, True))
+            Assert.Equal(0.0, movs.getImporteAsientosPlanillaGastos_EntreMesAno(2, 2024, 3, 2024, "CAJA", False, True, False))
 
             ' General ledger for March: Caja opens at 1000 debit and adds 1500; Ventas the opposite.
             Dim planes As New clsPlanes_de_Cuentas
@@ -253,6 +266,106 @@ Public Class AreaG_ContabilidadTests
     End Sub
 
     <Fact>
+    Public Sub AsientosPorOrigenSeGuardanBuscanYBorranPorSuVinculo()
+        Limpiar()
+        Try
+            Dim idOp As Long = NuevoOperario("Origenes", "origenes", "True")
+            Dim idCaja As Long = NuevaCuenta("Caja", "110101")
+            ' {suffix of guardarAsientoContable_de_, link field, suffix of the _x_id lookups}
+            Dim origenes As String()() = {
+                New String() {"TransferenciaEntreCuentasBancarias", "transferencia_entre_cuenta_bancaria", "TransferenciaEntreCuentaBancaria"},
+                New String() {"MovimientoCaja", "movimiento_caja", "MovimientoCaja"},
+                New String() {"DepositoEfectivo", "deposito_efectivo_a_cuenta_bancaria", "DepositoEfectivo"},
+                New String() {"ExtraccionEfectivo", "extraccion_efectivo_de_cuenta_bancaria", "ExtraccionEfectivo"},
+                New String() {"MovimientoCuentaBancaria", "movimiento_cuenta_bancaria", "MovimientoCuentaBancaria"},
+                New String() {"AjusteCtaCteCliente", "ajuste_cuenta_corriente_cliente", "AjusteCtaCteCliente"},
+                New String() {"MovimientoFondo", "movimiento_fondo", "MovimientoFondo"},
+                New String() {"AjusteCtaCteProveedor", "ajuste_cuenta_corriente_proveedor", "AjusteCtaCteProveedor"},
+                New String() {"Pago", "pago", "Pago"},
+                New String() {"PlazoFijo", "plazo_fijo", "PlazoFijo"},
+                New String() {"ComprobanteVenta", "comprobante_venta", "ComprobanteVenta"},
+                New String() {"ComprobanteCompra", "comprobante_compra", "ComprobanteCompra"},
+                New String() {"ChequeTercero", "cheque", "Cheque"},
+                New String() {"OtroAsientoContable", "asiento_contable", "fkidAsientoContable"}}
+            Dim ac As New clsAsiento_Contable
+            Dim mov As New clsAsiento_Contable_Movimiento
+            For i As Integer = 0 To origenes.Length - 1
+                Dim o As String() = origenes(i)
+                Dim idOrigen As Long = 700 + i
+                Dim buscar As String = If(o(2).StartsWith("fk"), "_x_", "_x_id") & o(2)
+                ac.nuevoAsientoContable()
+                ac.setfec_asiento_contable("2024-06-0" & (1 + i Mod 9))
+                ac.setdes_asiento_contable("origen " & o(0))
+                ac.setnro_grupo_asiento_contable(CStr(i))
+                ac.setfk_id_operario(CStr(idOp))
+                CallByName(ac, "setfk_id_" & o(1), CallType.Method, CStr(idOrigen))
+                Assert.True(CallByName(ac, "guardarAsientoContable_de_" & o(0), CallType.Method), o(0))
+                Assert.True(CallByName(ac, "existeAsientoContable" & buscar, CallType.Method, idOrigen), o(0))
+                Dim idAsiento As Long = CLng(ac.getid_asiento_contable())
+                Movimiento(idAsiento, idCaja, "10", True)
+                ac.getAsientoContable(idAsiento)
+                Assert.Equal(CStr(idOrigen), CStr(CallByName(ac, "getfk_id_" & o(1), CallType.Method)))
+                Assert.Equal("ORIGEN " & o(0).ToUpper(), ac.getdes_asiento_contable())
+                Assert.True(CallByName(mov, "eliminarAsientoContableMovimiento" & buscar, CallType.Method, idOrigen), o(0))
+                Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM asientos_contables_movimientos WHERE fk_id_asiento_contable = @p0", idAsiento))
+                Assert.True(CallByName(ac, "eliminarAsientoContable" & buscar, CallType.Method, idOrigen), o(0))
+                Assert.False(CallByName(ac, "existeAsientoContable" & buscar, CallType.Method, idOrigen), o(0))
+            Next
+            Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM asientos_contables"))
+
+            ' A payment entry moved to a cancelled own cheque.
+            ac.nuevoAsientoContable()
+            ac.setfec_asiento_contable("2024-07-01")
+            ac.setdes_asiento_contable("pago con cheque")
+            ac.setnro_grupo_asiento_contable("1")
+            ac.setfk_id_operario(CStr(idOp))
+            ac.setfk_id_pago("800")
+            Assert.True(ac.guardarAsientoContable_de_Pago())
+            Assert.True(ac.existeAsientoContable_x_idPago(800))
+            Dim idPago As Long = CLng(ac.getid_asiento_contable())
+            Assert.True(ac.actualizarAsientoContable_porChequeAnulado(idPago, 801))
+            Assert.False(ac.existeAsientoContable_x_idPago(800))
+            Assert.True(ac.existeAsientoContable_x_idChequePropio(801))
+            Assert.Equal("801", CStr(ac.getfk_id_cheque_propio()))
+            ' Own cheque entries, automatic and manual.
+            ac.setfk_id_cheque_propio("802")
+            Assert.True(ac.guardarAsientoContable_de_ChequePropio())
+            ac.setnro_orden_manual_asiento_contable("5")
+            ac.setfk_id_cheque_propio("803")
+            ac.setmanual_aTrue()
+            Assert.True(ac.guardarAsientoContable_Manual_conCheque())
+            Assert.True(ac.existeAsientoContable_x_idChequePropio(803))
+            Dim idManual As Long = CLng(ac.getid_asiento_contable())
+            ac.getAsientoContable(idManual)
+            Assert.Equal("True", ac.getmanual())
+            Assert.Equal("5", ac.getnro_orden_manual_asiento_contable())
+            ac.setfec_asiento_contable("2024-07-02")
+            ac.setdes_asiento_contable("manual corregido")
+            ac.setes_ctacte("False")
+            ac.setmodulo("AJUSTES")
+            Assert.True(ac.actualizarAsientoManual(idManual))
+            Assert.True(ac.actualizarNroGrupoAsientoContable(idManual, "9"))
+            Assert.True(ac.actualizarNroOrdenManualAsientoContable(idManual, "6"))
+            ac.setdes_asiento_contable("manual final")
+            Assert.True(ac.actualizarAsientoContable(idManual))
+            Assert.True(ac.visarAsiento(idManual))
+            Assert.True(ac.desvisarAsiento(idManual))
+            ac.getAsientoContable(idManual)
+            Assert.Equal("MANUAL FINAL|False|AJUSTES|9|6|False", String.Join("|", ac.getdes_asiento_contable(), ac.getes_ctacte(), ac.getmodulo(),
+                ac.getnro_grupo_asiento_contable(), ac.getnro_orden_manual_asiento_contable(), ac.getvisado()))
+            Assert.StartsWith("2024-07-02", CDate(ac.getfec_asiento_contable()).ToString("yyyy-MM-dd"))
+            Dim idMov As Long = Movimiento(idManual, idCaja, "5", True)
+            Movimiento(idManual, idCaja, "5", False)
+            Assert.True(mov.eliminarAsientoContableMovimiento(idMov))
+            Assert.True(mov.eliminarAsientoContableMovimiento_x_idAsientoContable(idManual))
+            Assert.True(ac.eliminarAsientoContable(idManual))
+            Assert.Equal("2", Valor("SELECT COUNT(*) AS valor FROM asientos_contables"))
+        Finally
+            Limpiar()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AsientoManualModulosYCierreMensual()
         Limpiar()
         Try
@@ -278,8 +391,14 @@ Public Class AreaG_ContabilidadTests
             Assert.True(ac.existeAsientoContable_DeCierreResultado("2024-05-01", "2024-05-31"))
             Assert.False(ac.existeAsientoContable_DeCierrePatrimonial("2024-05-01", "2024-05-31"))
 
+            ac.setfk_id_comprobante_venta("41")
+            Assert.True(ac.guardarAsientoContable_de_ComprobanteVenta())
+            ac.setfk_id_comprobante_compra("42")
+            Assert.True(ac.guardarAsientoContable_de_ComprobanteCompra())
             Assert.True(ac.actualizarModulo_Fondos(5, 2024))
-            Assert.Equal("CONTABLE,FONDOS", Valor("SELECT string_agg(modulo, ',' ORDER BY id_asiento_contable) AS valor FROM asientos_contables"))
+            Assert.True(ac.actualizarModulo_Ventas(5, 2024))
+            Assert.True(ac.actualizarModulo_Compras(5, 2024))
+            Assert.Equal("CONTABLE,FONDOS,VENTAS,COMPRAS", Valor("SELECT string_agg(modulo, ',' ORDER BY id_asiento_contable) AS valor FROM asientos_contables"))
             ' An entry left empty is refused before any SQL is sent.
             ac.nuevoAsientoContable()
             Assert.Throws(Of InvalidCastException)(Function() ac.guardarAsientoContable())
@@ -625,6 +744,8 @@ Public Class AreaG_ContabilidadTests
         Assert.Contains("RCPT TO:<cliente@prueba.com>", sesion)
         Assert.Contains("RCPT TO:<copia@prueba.com>", sesion)
         Assert.Contains("MAIL FROM:<ventas@empresa.com>", sesion)
+        ' AUTH LOGIN with the account and password of the settings, base64 encoded.
+        Assert.Contains("Y3VlbnRh" & vbLf & "c2VjcmV0YQ==", sesion)
         Assert.Contains("EMPRESA SA", sesion)
         Assert.Contains("Subject: Factura 0001", sesion)
         Assert.Contains("Adjuntamos la factura.", sesion)
