@@ -615,6 +615,8 @@ Public Class AreaG_ContabilidadTests
                      "cuenta_correo = 'ventas@empresa.com', razon_social = 'EMPRESA SA', nombre_fantasia_empresa = 'La Empresa', " &
                      "titulo_al_enviar_correos_electronicos_raz_soc = True", CInt(puerto))
             Assert.True(util.EnviarMail("cliente@prueba.com", "copia@prueba.com", "", "Factura 0001", "Adjuntamos la factura.", adjunto))
+            ' With the same settings, a missing attachment makes the send fail without throwing.
+            Assert.False(util.EnviarMail("cliente@prueba.com", "", "", "x", "y", "/no/existe.txt"))
         Finally
             util.Rollback()
             If Not servidor.WaitForExit(20000) Then servidor.Kill()
@@ -627,8 +629,6 @@ Public Class AreaG_ContabilidadTests
                                      "filename=adjunto_G.txt", "Disposition-Notification-To: ventas@empresa.com"}
             Assert.Contains(parte, sesion)
         Next
-        ' A missing attachment makes the send fail without throwing.
-        Assert.False(util.EnviarMail("cliente@prueba.com", "", "", "x", "y", "/no/existe.txt"))
     End Sub
 
 End Class
