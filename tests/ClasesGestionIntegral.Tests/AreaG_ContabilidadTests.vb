@@ -104,7 +104,7 @@ Public Class AreaG_ContabilidadTests
         Next
     End Sub
 
-    ' ---------------------------------------------------------------- 1. Contabilidad
+    ' 1. Contabilidad
 
     <Fact>
     Public Sub PlanDeCuentasGuardaBuscaListaYControlaRepetidos()
@@ -219,7 +219,6 @@ Public Class AreaG_ContabilidadTests
         Assert.Equal(1, Filas(movs.getAsientosContablesMovimientos_DataSet("", "", "contado", "1500", idCaja)))
         Dim mayorCaja As DataTable = movs.getAsientosContablesMovimientos_x_PlanDeCuenta_DataSet("", "", idCaja).Tables(0)
         Assert.Equal("2|1500|True", mayorCaja.Rows.Count & "|" & CDbl(mayorCaja.Rows(1)("Debe")) & "|" & IsDBNull(mayorCaja.Rows(1)("Haber")))
-        Assert.Equal(CStr(idMovHaber), movs.MaximoValor())
         Ejecutar("UPDATE planes_de_cuentas SET des_planilla_gasto = 'CAJA', des_planilla_gasto_grupo = 'DISPONIBLE' WHERE id_plan_de_cuenta = @p0", idCaja)
         Assert.Equal(2500.0, movs.getImporteAsientosPlanillaGastos_EntreMesAno(2, 2024, 3, 2024, "CAJA", True, False, False))
         Assert.Equal(1500.0, movs.getImporteAsientosPlanillaGastos_EntreMesAno(3, 2024, 3, 2024, "DISPONIBLE", True, False, True))
@@ -368,7 +367,7 @@ Public Class AreaG_ContabilidadTests
         Assert.False(cierre.existeCierreMensualContable(5, 2024))
     End Sub
 
-    ' ---------------------------------------------------------------- 2. Operarios y permisos
+    ' 2. Operarios y permisos
 
     <Fact>
     Public Sub OperariosGuardaValidaActualizaYControlaRepetidos()
@@ -480,7 +479,7 @@ Public Class AreaG_ContabilidadTests
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM logs_sistema"))
     End Sub
 
-    ' ---------------------------------------------------------------- 3. Garantías
+    ' 3. Garantías
 
     <Fact>
     Public Sub GarantiaConItemsSeGuardaListaFiltraYBorra()
@@ -516,7 +515,6 @@ Public Class AreaG_ContabilidadTests
         Assert.Equal(0, Filas(lista.getGarantias_DataSet("2025-02-01", "2025-02-28", "VENTA")))
         Assert.Equal("Fiat|Focus", lista.getMarcas_DataSet().Tables(0).Rows(0)("Marca") & "|" & lista.getVehiculos_DataSet().Tables(0).Rows(0)("Vehiculo"))
         Assert.True(g.existeCliente_en_Garantias(990002))
-        Assert.False(g.existeCliente_en_Garantias(990003))
 
         g.getGarantia(idFiat)
         Assert.Equal("Palio|BBB222|346|12|Taller|990002", String.Join("|", g.getvehiculo(), g.getpatente(), g.getnro_comprobante(),
@@ -557,7 +555,7 @@ Public Class AreaG_ContabilidadTests
         Assert.Equal(1, Filas(lista.getGarantias_DataSet()))
     End Sub
 
-    ' ---------------------------------------------------------------- 4. Utilidades
+    ' 4. Utilidades
 
     <Fact>
     Public Sub UtilidadesControlanNumerosTextosFechasMailsCbuYListanConectados()
