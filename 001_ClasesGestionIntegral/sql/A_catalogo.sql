@@ -512,3 +512,6 @@ CREATE TABLE productos_x_promociones (
     fk_id_promocion BIGINT,
     fk_id_producto BIGINT
 );
+
+-- added by area G for joins
+-- clsUtilidades.EnviarMail reads its SMTP settings from this single-row table.

@@ -178,3 +178,11 @@ CREATE TABLE productos_x_items_remitos_transito (
     fk_id_item_remito_transito BIGINT,
     fk_id_producto BIGINT
 );
+
+-- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area G for joins
+CREATE TABLE presupuestos (
+    id_presupuesto BIGSERIAL PRIMARY KEY,
+    fk_id_operario BIGINT
+);

@@ -19,7 +19,7 @@ Public Class AreaE_CobranzasTests
                  "INSERT INTO tipos_recibos (id_tipo_recibo, des_tipo_recibo, es_ctacte, es_fiscal, nro_orden_tipo_recibo) VALUES (9501, 'RC E', True, True, 2), (9502, 'RX E', False, False, 1);" &
                  "INSERT INTO cajas (id_caja, des_caja) VALUES (9501, 'CAJA E'), (9502, 'CAJA E DOS');" &
                  "INSERT INTO monedas (id_moneda, des_moneda) VALUES (9501, 'PESO E');" &
-                 "INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta, cod_plan_de_cuenta) VALUES (9501, 'RETENCIONES E', '1.1.9');" &
+                 "INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta, cod_plan_de_cuenta) VALUES (9501, 'RETENCIONES E', '119');" &
                  "INSERT INTO condiciones_venta (id_condicion_venta) VALUES (9501);" &
                  "INSERT INTO tipos_comprobantes_ventas (id_tipo_comprobante_venta, des_tipo_comprobante_venta, es_nc) VALUES (9501, 'FA E', False), (9502, 'NC E', True);" &
                  "INSERT INTO cuentas_imputacion_items_ventas (id_cuenta_imputacion_item_venta, des_cuenta_imputacion_item_venta) VALUES (9501, 'CTA E UNO'), (9502, 'CTA E DOS')")
@@ -410,7 +410,7 @@ Public Class AreaE_CobranzasTests
         Dim lista As DataSet = tipos.getTipos_Comprobantes_Retenciones_DataSet()
         Dim idIIBB As Long = CLng(Fila(lista, "Comprobante", "E RET IIBB")("ID"))
         Dim idIVA As Long = CLng(Fila(lista, "Comprobante", "E RET IVA")("ID"))
-        Assert.Equal("RETENCIONES E - 1.1.9", Fila(lista, "Comprobante", "E RET IVA")("Cuenta"))
+        Assert.Equal("RETENCIONES E - 119", Fila(lista, "Comprobante", "E RET IVA")("Cuenta"))
 
         ' Renaming a type: its own name is no duplicate, another type's name is.
         tipo.getTipo_Comprobante_Retencion(idIIBB)
