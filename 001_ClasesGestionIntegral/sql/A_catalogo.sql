@@ -5,3 +5,9 @@ CREATE TABLE productos_marcas (
     des_producto_marca TEXT,
     porc_precio_producto_marca NUMERIC DEFAULT 0
 );
+
+-- added by area F for joins
+CREATE TABLE monedas (
+    id_moneda BIGSERIAL PRIMARY KEY,
+    des_moneda TEXT
+);

@@ -192,7 +192,7 @@ Public Class clsBanco
         conPostgreSQL.openConection("")
 
         query = "SELECT * "
-        query &= "FROM Cuentas_Bnacarias "
+        query &= "FROM Cuentas_Bancarias "
         query &= "WHERE (fk_id_banco = " & fk_id_banco & ") "
 
         conPostgreSQL.consultas(query)

@@ -84,7 +84,7 @@ Public Class clsCajas_Transferencias_Efectivo
 
         'Armo la consulta
         query = "SELECT SUM(cte.imp_caja_transferencia_efectivo) AS ""Importe"" "
-        query += "FROM Movimientos_Caja AS cte "
+        query += "FROM cajas_transferencias_efectivo AS cte "
 
         'Agrego el Filtro de Fecha
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"

@@ -106,14 +106,14 @@ Public Class clsCheques_De_Terceros
             ' Quotes are doubled so the text stays inside the SQL literal, and the % on both
             ' sides makes each ILIKE a case-insensitive substring test.
             Filtro = "%" & Replace(Filtro, "'", "''") & "%"
-            query = query & "AND ((ct.id_cheque_de_tercero ILIKE '" & Filtro & "') "
+            query = query & "AND ((ct.id_cheque_de_tercero::text ILIKE '" & Filtro & "') "
             query = query & "or (ct.des_cheque_de_tercero ILIKE '" & Filtro & "') "
             query = query & "or (ct.dir_cheque_de_tercero ILIKE '" & Filtro & "') "
             query = query & "or (ct.loc_cheque_de_tercero ILIKE '" & Filtro & "') "
             query = query & "or (ct.cp_cheque_de_tercero ILIKE '" & Filtro & "') "
             query = query & "or (ct.cuit_cheque_de_tercero ILIKE '" & Filtro & "') "
             query = query & "or (c.nro_cheque ILIKE '" & Filtro & "') "
-            query = query & "or (c.fec_ven_cheque ILIKE '" & Filtro & "') "
+            query = query & "or (c.fec_ven_cheque::text ILIKE '" & Filtro & "') "
             query = query & "or (b.des_banco ILIKE '" & Filtro & "')) "
         End If
         ' Appended after the optional filter so ORDER BY stays the last clause.

@@ -54,7 +54,7 @@ Public Class clsCuentas_Bancarias
             query = query & "AND ((cb.nro_cuenta_bancaria ILIKE '" & Filtro & "') "
             query = query & "or (b.des_banco ILIKE '" & Filtro & "') "
             query = query & "or (cb.tipo_cuenta_bancaria ILIKE '" & Filtro & "') "
-            query = query & "or (cb.fec_cuenta_bancaria ILIKE '" & Filtro & "')) "
+            query = query & "or (cb.fec_cuenta_bancaria::text ILIKE '" & Filtro & "')) "
         End If
         query = query & "ORDER BY cb.id_cuenta_bancaria"
         getCuentas_Bancarias_DataSet = conPostgreSQL.consultas_DataSet(query)

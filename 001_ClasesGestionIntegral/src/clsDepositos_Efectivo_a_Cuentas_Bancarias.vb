@@ -45,7 +45,7 @@ Public Class clsDepositos_Efectivo_a_Cuentas_Bancarias
         query += "decb.id_deposito_efectivo_a_cuenta_bancaria AS ""ID"", "
         query += "decb.nro_deposito_efectivo_a_cuenta_bancaria AS ""Número"", "
         query += "decb.fec_deposito_efectivo_a_cuenta_bancaria AS ""Fecha"", "
-        query += "decb.nro_cuenta_bancaria AS ""Cuenta"", "
+        query += "cb.nro_cuenta_bancaria AS ""Cuenta"", "
         query += "decb.imp_deposito_efectivo_a_cuenta_bancaria AS ""Importe"", "
         query += "decb.obs_deposito_efectivo_a_cuenta_bancaria AS ""Observaciones"" "
         ' The join to Cuentas_Bancarias drops deposits whose account row does not exist, even

@@ -152,13 +152,13 @@ Public Class clsCuenta_Imputacion_Items_Ventas
   End Sub
 
   ''' <summary>
-  ''' Reports whether any Items_Comprobantes row references this account. The delete method does
+  ''' Reports whether any Items_Comprobantes_Ventas row references this account. The delete method does
   ''' not check this itself, so callers should run this check first.
   ''' </summary>
   Public Function existeItem_en_Cuenta_Imputacion_Item_Venta(ByVal fk_id_cuenta_imputacion_item_venta As Long) As Boolean
     conPostgreSQL = New clsConectarPostgreSQL : conPostgreSQL.openConection("")
     query = "SELECT * "
-    query = query & "FROM Items_Comprobantes "
+    query = query & "FROM Items_Comprobantes_Ventas "
     query = query & "WHERE (fk_id_cuenta_imputacion_item_venta = " & fk_id_cuenta_imputacion_item_venta & ") "
     conPostgreSQL.consultas(query)
     Dim existe As Boolean

@@ -54,7 +54,7 @@ Public Class clsExtracciones_Efectivo_de_Cuentas_Bancarias
         query = query & "eecb.id_extraccion_efectivo_de_cuenta_bancaria AS ""ID"", "
         query = query & "eecb.nro_extraccion_efectivo_de_cuenta_bancaria AS ""Número"", "
         query = query & "eecb.fec_extraccion_efectivo_de_cuenta_bancaria AS ""Fecha"", "
-        query = query & "eecb.nro_cuenta_bancaria AS ""Cuenta"", "
+        query = query & "cb.nro_cuenta_bancaria AS ""Cuenta"", "
         query = query & "eecb.imp_extraccion_efectivo_de_cuenta_bancaria AS ""Importe"", "
         query = query & "eecb.obs_extraccion_efectivo_de_cuenta_bancaria AS ""Observaciones"" "
         query = query & "FROM extracciones_efectivo_de_cuentas_bancarias AS eecb"

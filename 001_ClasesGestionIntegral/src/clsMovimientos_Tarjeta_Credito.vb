@@ -343,9 +343,9 @@ Public Class clsMovimientos_Tarjeta_Credito
         Me.query &= "WHERE mtc.fk_id_tarjeta_credito = " & idCuentaBancaria & " "
         ' NOT IN returns no rows at all if either subquery yields a NULL fk.
         Me.query &= "AND mtc.id_movimiento_tarjeta_credito "
-        Me.query &= "NOT IN (SELECT fk_id_movimiento_tarjeta_credito FROM Movimientos_Cuenta_Bancaria_en_Recibos) "
+        Me.query &= "NOT IN (SELECT fk_id_movimiento_tarjeta_credito FROM Movimientos_Tarjeta_Credito_en_Recibos) "
         Me.query &= "AND mtc.id_movimiento_tarjeta_credito "
-        Me.query &= "NOT IN (SELECT fk_id_movimiento_tarjeta_credito FROM Movimientos_Cuenta_Bancaria_en_Pagos) "
+        Me.query &= "NOT IN (SELECT fk_id_movimiento_tarjeta_credito FROM Movimientos_Tarjeta_Credito_en_Pagos) "
         If fechaHasta <> "" Then
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
             Me.query &= "AND (mtc.fec_movimiento_tarjeta_credito <= '" & fechaHasta & "') "
@@ -402,8 +402,8 @@ Public Class clsMovimientos_Tarjeta_Credito
         Me.query &= "mtc.fec_movimiento_tarjeta_credito AS ""Fecha"", "
         Me.query &= "mtc.imp_movimiento_tarjeta_credito AS ""Importe"", "
         Me.query &= "mtc.obs_movimiento_tarjeta_credito AS ""Observaciones"", "
-        ' This column has no alias, so the DataSet column is named des_proveedor.
-        Me.query &= "pro.des_proveedor "
+        ' This column has no alias, so the DataSet column is named raz_soc_proveedor.
+        Me.query &= "pro.raz_soc_proveedor "
         Me.query &= "FROM movimientos_tarjeta_credito AS mtc, "
         Me.query &= "Movimientos_Tarjeta_Credito_en_Pagos AS mtcp, "
         Me.query &= "Pagos AS p, "

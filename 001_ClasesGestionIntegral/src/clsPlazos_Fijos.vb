@@ -35,7 +35,7 @@ Public Class clsPlazos_Fijos
         query += "pf.id_plazo_fijo AS ""ID"", "
         query += "pf.fec_plazo_fijo AS ""Fecha"", "
         query += "pf.fec_venc_plazo_fijo AS ""Vencimiento"", "
-        query += "pf.nro_cuenta_bancaria AS ""Cuenta"", "
+        query += "cb.nro_cuenta_bancaria AS ""Cuenta"", "
         query += "pf.imp_plazo_fijo AS ""Importe"", "
         query += "pf.obs_plazo_fijo AS ""Observaciones"" "
         ' The comma join plus the WHERE condition works as an inner join: a deposit whose account
@@ -47,7 +47,7 @@ Public Class clsPlazos_Fijos
             ' Single quotes are doubled so the text stays inside the SQL literal, and % on both
             ' sides makes it a substring match: a'b becomes %a''b%.
             Filtro = "%" & Filtro.Replace("'", "''") & "%"
-            query += "AND ((pf.fec_venc_plazo_fijo ILIKE '" & Filtro & "') "
+            query += "AND ((pf.fec_venc_plazo_fijo::text ILIKE '" & Filtro & "') "
             query += "or (cb.nro_cuenta_bancaria ILIKE '" & Filtro & "')) "
         End If
         query += "ORDER BY pf.fec_plazo_fijo "
@@ -94,7 +94,7 @@ Public Class clsPlazos_Fijos
 
         If FiltroNro <> "" Then
             FiltroNro = "%" & FiltroNro.Replace("'", "''") & "%"
-            query += "AND (pf.fec_venc_plazo_fijo ILIKE '" & FiltroNro & "') "
+            query += "AND (pf.fec_venc_plazo_fijo::text ILIKE '" & FiltroNro & "') "
         End If
 
         If fechaHasta <> "" Then
@@ -158,7 +158,7 @@ Public Class clsPlazos_Fijos
 
         If FiltroNro <> "" Then
             FiltroNro = "%" & FiltroNro.Replace("'", "''") & "%"
-            query += "AND (pf.fec_venc_plazo_fijo ILIKE '" & FiltroNro & "') "
+            query += "AND (pf.fec_venc_plazo_fijo::text ILIKE '" & FiltroNro & "') "
         End If
 
         Dim resultado As DataSet

@@ -47,7 +47,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
         ' The inner join to Tarjeta_Credito_Propia leaves out payments whose card id has no
         ' matching card.
         query &= "FROM Tarjetas_Creditos_Propias_en_Movimientos_Fondos AS tcpmf, "
-        query &= "Tarjeta_Credito_Propia AS tcp, "
+        query &= "Tarjetas_Creditos_Propias AS tcp, "
         query &= "Movimientos_Fondos AS mf "
         query &= "WHERE tcpmf.fk_id_movimiento_fondo = mf.id_movimiento_fondo "
         query &= "AND tcpmf.fk_id_tarjeta_credito_propia = tcp.id_tarjeta_credito_propia "
@@ -87,7 +87,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
         conPostgreSQL.openConection("")
         query = "SELECT SUM(tcpmf.imp_tarjeta_credito_propia_en_movimiento_fondo) AS ""Importe"" "
         query &= "FROM Tarjetas_Creditos_Propias_en_Movimientos_Fondos AS tcpmf, "
-        query &= "Tarjeta_Credito_Propia AS tcp, "
+        query &= "Tarjetas_Creditos_Propias AS tcp, "
         query &= "Movimientos_Fondos AS mf "
         query &= "WHERE tcpmf.fk_id_movimiento_fondo = mf.id_movimiento_fondo "
         query &= "AND tcpmf.fk_id_tarjeta_credito_propia = tcp.id_tarjeta_credito_propia "
