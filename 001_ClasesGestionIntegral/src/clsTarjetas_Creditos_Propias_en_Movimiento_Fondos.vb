@@ -105,7 +105,30 @@ Public Class clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
     Public Function getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset(Optional fechaDesde As String = "", Optional fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset = conPostgreSQL.consultas_DataSet(query)
+        ' The payments of own cards in fund movements, with the same filters as the card coupons
+        ' listing: the cash box when not 0, and the whole days from fechaDesde to fechaHasta when both
+        ' are given.
+        Dim valores As New List(Of Object)
+        query = "SELECT tcpmf.id_tarjeta_credito_propia_en_movimiento_fondo AS ""ID"", "
+        query &= "mf.fec_movimiento_fondo AS ""Fecha"", "
+        query &= "tcp.des_tarjeta_credito_propia || ' ' || tcpmf.cbte_tarjeta_credito_propia_en_movimiento_fondo AS ""Detalle"", "
+        query &= "tcpmf.imp_tarjeta_credito_propia_en_movimiento_fondo AS ""Importe"" "
+        query &= "FROM Tarjetas_Creditos_Propias_en_Movimientos_Fondos AS tcpmf, "
+        query &= "Tarjetas_Creditos_Propias AS tcp, "
+        query &= "Movimientos_Fondos AS mf "
+        query &= "WHERE tcpmf.fk_id_movimiento_fondo = mf.id_movimiento_fondo "
+        query &= "AND tcpmf.fk_id_tarjeta_credito_propia = tcp.id_tarjeta_credito_propia "
+        If FiltroIDCaja <> 0 Then
+            query &= "AND tcpmf.fk_id_caja = @p" & valores.Count & " "
+            valores.Add(FiltroIDCaja)
+        End If
+        If fechaDesde <> "" And fechaHasta <> "" Then
+            query &= "AND (mf.fec_movimiento_fondo BETWEEN @p" & valores.Count & " AND @p" & (valores.Count + 1) & ") "
+            valores.Add(CDate(fechaDesde).Date)
+            valores.Add(CDate(fechaHasta).Date.AddDays(1).AddSeconds(-1))
+        End If
+        query &= "ORDER BY mf.fec_movimiento_fondo "
+        getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset = conPostgreSQL.consultas_DataSet(query, valores.ToArray())
         conPostgreSQL.closeConection()
     End Function
     Public Function gettcpmf() As Long
