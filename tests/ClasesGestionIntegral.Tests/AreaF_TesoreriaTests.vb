@@ -99,6 +99,55 @@ Public Class AreaF_TesoreriaTests
         Return Ultimo("cajas", "id_caja")
     End Function
 
+    Private Function NuevoTipoMovimiento(descripcion As String, ingreso As Boolean, Optional grupo As String = "Grupo F") As Long
+        Dim cat As New clsMovimiento_Fondo_Categoria
+        cat.nuevoMovimientoFondoCategoria()
+        cat.setdes_movimiento_fondo_categoria("Categoría " & descripcion)
+        cat.setdes_grupo_estado_resultado(grupo)
+        cat.setorden_grupo_estado_resultado("1")
+        Assert.True(cat.guardarMovimientoFondoCategoria())
+        Dim tipo As New clsMovimiento_Fondo_Tipo
+        tipo.nuevoMovimientoFondoTipo()
+        tipo.setdes_movimiento_fondo_tipo(descripcion)
+        tipo.setobs_movimiento_fondo_tipo("")
+        tipo.setfk_id_movimiento_fondo_categoria(Ultimo("movimientos_fondos_categorias", "id_movimiento_fondo_categoria"))
+        tipo.setfk_id_plan_de_cuenta(PLAN)
+        tipo.setgenera_asiento("False")
+        tipo.setes_ingreso(ingreso.ToString())
+        tipo.setes_egreso((Not ingreso).ToString())
+        Assert.True(tipo.guardarMovimientoFondoTipo())
+        Return Ultimo("movimientos_fondos_tipos", "id_movimiento_fondo_tipo")
+    End Function
+
+    Private Function NuevoMovimientoFondo(idCaja As Long, idTipo As Long, ingreso As Boolean, fecha As String, Optional descripcion As String = "Movimiento F") As Long
+        Dim mf As New clsMovimiento_Fondo
+        mf.nuevoMovimientoFondo()
+        mf.setfec_movimiento_fondo(fecha)
+        mf.setdes_movimiento_fondo(descripcion)
+        mf.setobs_movimiento_fondo("")
+        mf.setes_ingreso(ingreso.ToString())
+        mf.setes_egreso((Not ingreso).ToString())
+        mf.setes_ctacte("False")
+        mf.setfk_id_caja(idCaja)
+        mf.setfk_id_operario(OPERARIO)
+        mf.setfk_id_movimiento_fondo_tipo(idTipo)
+        Assert.True(mf.guardarMovimientoFondo())
+        Return Ultimo("movimientos_fondos", "id_movimiento_fondo")
+    End Function
+
+    Private Function NuevoCheque(nro As String, idBanco As Long, importe As String, vence As String) As Long
+        Dim c As New clsCheque
+        c.nuevoCheque()
+        c.setnro_cheque(nro)
+        c.setfk_id_banco(idBanco)
+        c.settipo_cheque("Común")
+        c.setloc_cheque("Rosario")
+        c.setfec_ven_cheque(vence)
+        c.setimp_cheque(importe)
+        Assert.True(c.guardarCheque())
+        Return Ultimo("cheques", "id_cheque")
+    End Function
+
     ' ---------------------------------------------------------------- 1. Banks and bank accounts
 
     <Fact>
@@ -207,6 +256,184 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(190.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta))
         Assert.True(mov.eliminarMovimiento_Cuenta_Bancaria(id2))
         Assert.Equal(250.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta))
+    End Sub
+
+    <Fact>
+    Public Sub DepositosExtraccionesTransferenciasYPlazosFijos_TotalesPorCuenta()
+        Dim idCaja As Long = NuevaCaja("Caja Banco F")
+        Dim idA As Long = NuevaCuenta("A-1", NuevoBanco("Banco A F"))
+        Dim idB As Long = NuevaCuenta("B-1", NuevoBanco("Banco B F"))
+        For Each d In {New String() {"D1", "100", "2026-04-01"}, New String() {"D2", "50", "2026-04-03"}}
+            Dim dep As New clsDeposito_Efectivo_a_Cuenta_Bancaria
+            dep.nuevoDeposito_Efectivo_a_Cuenta_Bancaria()
+            dep.setnro_deposito_efectivo_a_cuenta_bancaria(d(0))
+            dep.setobs_deposito_efectivo_a_cuenta_bancaria("depósito " & d(0))
+            dep.setfec_deposito_efectivo_a_cuenta_bancaria(d(2))
+            dep.setfk_id_cuenta_bancaria(idA)
+            dep.setfk_id_caja(idCaja)
+            dep.setfk_id_operario(OPERARIO)
+            dep.setimp_deposito_efectivo_a_cuenta_bancaria(d(1))
+            Assert.True(dep.guardarDeposito_Efectivo_a_Cuenta_Bancaria())
+        Next
+        Dim deposito As New clsDeposito_Efectivo_a_Cuenta_Bancaria
+        Assert.True(deposito.existeDeposito_Efectivo_a_Cuenta_Bancaria("D1", idA))
+        Assert.Equal("El Deposito con este número ya ha sido cargado !", deposito.getMensajedeError())
+        Assert.False(New clsDeposito_Efectivo_a_Cuenta_Bancaria().existeDeposito_Efectivo_a_Cuenta_Bancaria("D1", idB))
+        Dim depositos As New clsDepositos_Efectivo_a_Cuentas_Bancarias
+        Assert.Equal(100.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idA, "2026-04-03"))
+        Assert.Equal(150.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idA))
+        Assert.Equal(0.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idB))
+        ' The listing shows the account number of the joined account.
+        Dim listaDep = Filas(depositos.getDepositos_Efectivo_a_Cuentas_Bancarias_DataSet("A-1"))
+        Assert.Equal(2, listaDep.Count)
+        Assert.Equal("A-1", listaDep(0)("Cuenta"))
+
+        Dim ext As New clsExtraccion_Efectivo_de_Cuenta_Bancaria
+        ext.nuevoExtraccion_Efectivo_de_Cuenta_Bancaria()
+        ext.setnro_extraccion_efectivo_de_cuenta_bancaria("E1")
+        ext.setobs_extraccion_efectivo_de_cuenta_bancaria("extracción")
+        ext.setfec_extraccion_efectivo_de_cuenta_bancaria("2026-04-02")
+        ext.setfk_id_cuenta_bancaria(idA)
+        ext.setfk_id_caja(idCaja)
+        ext.setfk_id_operario(OPERARIO)
+        ext.setimp_extraccion_efectivo_de_cuenta_bancaria("30")
+        Assert.True(ext.guardarExtraccion_Efectivo_de_Cuenta_Bancaria())
+        Assert.Equal(30.0, New clsExtracciones_Efectivo_de_Cuentas_Bancarias().traerImporteExtracciones_Efectivo_HastaFecha(idA))
+        Dim listaExt = Filas(New clsExtracciones_Efectivo_de_Cuentas_Bancarias().getExtracciones_Efectivo_de_Cuentas_Bancarias_DataSet("E1"))
+        Assert.Equal("A-1", listaExt(0)("Cuenta"))
+
+        Dim tr As New clsTransferencia_Entre_Cuenta_Bancaria
+        tr.nuevoTransferencia_Entre_Cuenta_Bancaria()
+        tr.setnro_transferencia_entre_cuenta_bancaria("T1")
+        tr.setobs_transferencia_entre_cuenta_bancaria("de A a B")
+        tr.setfec_transferencia_entre_cuenta_bancaria("2026-04-02")
+        tr.setfk_id_cuenta_bancaria_origen(idA)
+        tr.setfk_id_cuenta_bancaria_destino(idB)
+        tr.setfk_id_operario(OPERARIO)
+        tr.setimp_transferencia_entre_cuenta_bancaria("70")
+        Assert.True(tr.guardarTransferencia_Entre_Cuenta_Bancaria())
+        Dim trs As New clsTransferencias_Entre_Cuentas_Bancarias
+        Assert.Equal(70.0, trs.traerImporteTransferenciasOrigen_HastaFecha(idA))
+        Assert.Equal(0.0, trs.traerImporteTransferenciasOrigen_HastaFecha(idB))
+        Assert.Equal(70.0, trs.traerImporteTransferenciasDestino_HastaFecha(idB, "2026-04-03"))
+        Assert.Equal(0.0, trs.traerImporteTransferenciasDestino_HastaFecha(idB, "2026-04-02"))
+        Assert.Equal(1, Filas(trs.getTransferencias_Entre_Cuentas_Bancarias_DataSet("t1")).Count)
+
+        Dim pf As New clsPlazo_Fijo
+        pf.nuevoPlazo_Fijo()
+        pf.setfec_plazo_fijo("2026-04-05")
+        pf.setfec_venc_plazo_fijo("2026-05-05")
+        pf.setobs_plazo_fijo("30 días")
+        pf.setfk_id_cuenta_bancaria(idA)
+        pf.setfk_id_operario(OPERARIO)
+        pf.setimp_plazo_fijo("1000")
+        Assert.True(pf.guardarPlazo_Fijo())
+        Dim idPf As Long = Ultimo("plazos_fijos", "id_plazo_fijo")
+        Dim pfs As New clsPlazos_Fijos
+        Assert.Equal(1000.0, pfs.traerImportePlazos_Fijos_HastaFecha(idA))
+        Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA))
+        ' Credited: principal plus interest, counted by the maturity date.
+        pf.setfec_visado_acreditado_plazo_fijo("2026-05-05")
+        pf.setimp_intereses("25")
+        pf.setimp_ret_ganancias("0")
+        Assert.True(pf.actualizarPlazoFijo_a_Acreditado(idPf))
+        Assert.Equal(1025.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA, "2026-05-06"))
+        Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA, "2026-05-05"))
+        ' The listing filter matches the maturity date as text, or the account number.
+        Dim listaPf = Filas(pfs.getPlazos_Fijos_DataSet("2026-05"))
+        Assert.Equal(1, listaPf.Count)
+        Assert.Equal("A-1", listaPf(0)("Cuenta"))
+        Assert.Equal(1, Filas(pfs.getPlazos_Fijos_DataSet("A-1")).Count)
+        pf.getPlazo_Fijo(idPf)
+        Assert.Equal(25.0, pf.getimp_intereses())
+        Assert.True(pf.eliminarPlazo_Fijo(idPf))
+        Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_HastaFecha(idA))
+    End Sub
+
+    ' ---------------------------------------------------------------- 2. Cheques
+
+    <Fact>
+    Public Sub ChequesDeTerceros_IngresoPorMovimientoDeFondosDepositoYEstados()
+        Dim idBanco As Long = NuevoBanco("Banco Cheques F")
+        Dim idOtroBanco As Long = NuevoBanco("Banco Otro Cheques F")
+        Dim idCuenta As Long = NuevaCuenta("C-77", idBanco)
+        Dim idCaja As Long = NuevaCaja("Caja Cheques F")
+        Dim idCh1 As Long = NuevoCheque("00012345", idBanco, "300", "2026-06-10")
+        Dim idCh2 As Long = NuevoCheque("00012345", idOtroBanco, "200", "2026-06-20")
+        Dim cheque As New clsCheque
+        ' The number repeats only within one bank.
+        Assert.True(cheque.existeCheque("00012345", idBanco))
+        Assert.False(cheque.existeChequeActualizar("00012345", idBanco, idCh1))
+        cheque.getCheque(idCh1)
+        Assert.Equal("Activo", cheque.getestado_cheque())
+        Assert.Equal("Banco Cheques F", cheque.getdes_banco())
+        Assert.Equal(300.0, cheque.getimp_cheque())
+
+        ' The drawer and the client of the first cheque.
+        Dim tercero As New clsCheque_De_Tercero
+        tercero.nuevoCheque_De_Tercero()
+        tercero.setdes_cheque_de_tercero("Librador SA")
+        tercero.setdir_cheque_de_tercero("Calle 1")
+        tercero.setloc_cheque_de_tercero("Rosario")
+        tercero.setcp_cheque_de_tercero("2000")
+        tercero.setcuit_cheque_de_tercero("30-11111111-5")
+        tercero.setfk_id_cheque(idCh1)
+        Assert.True(tercero.guardarCheque_De_Tercero())
+        Assert.True(New clsCheque_De_Tercero().existeCheque_de_Tercero_x_CUIT("30-11111111-5"))
+        Assert.True(New clsCheque_De_Tercero().existeCheque_de_Tercero(idCh1))
+        Assert.False(New clsCheque_De_Tercero().existeCheque_de_Tercero(idCh2))
+        ' The listing filter also matches the id and the due date, read as text.
+        Assert.Equal(1, Filas(New clsCheques_De_Terceros().getCheques_De_Terceros_DataSet("librador")).Count)
+        Assert.Equal(1, Filas(New clsCheques_De_Terceros().getCheques_De_Terceros_DataSet("2026-06-10")).Count)
+        Dim porCliente As New clsCheque_x_Cliente
+        porCliente.nuevoCheque_x_Cliente()
+        porCliente.setfk_id_cheque(idCh1)
+        porCliente.setfk_id_cliente(CLIENTE)
+        porCliente.guardarCheque_x_Cliente()
+        Assert.True(New clsCheque_x_Cliente().existeCliente_en_Cheques(CLng(CLIENTE)))
+
+        ' Both cheques come in through an income fund movement into the cash box.
+        Dim idTipo As Long = NuevoTipoMovimiento("Ingreso cheques F", True)
+        Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, True, "2026-05-02")
+        For Each idCh In {idCh1, idCh2}
+            Dim cmf As New clsCheque_en_Movimento_Fondo
+            cmf.nuevoCheque_en_movimiento_fondo()
+            cmf.setfk_id_movimiento_fondo(idMf)
+            cmf.setfk_id_caja(idCaja)
+            cmf.setfk_id_cheque(idCh)
+            Assert.True(cmf.guardarCheque_en_MovimientoFondo())
+        Next
+        Dim cheques As New clsCheques
+        Assert.Equal(500.0, cheques.traerImporte_Cheques_Activos("False"))
+        Assert.Equal(0.0, cheques.traerImporte_Cheques_Activos("True"))
+        Assert.Equal(300.0, cheques.traerImporte_Cheques_Activos("", "2026-06-01", "2026-06-15"))
+
+        ' The first is deposited in the account, the second delivered.
+        Dim aCuenta As New clsCheque_a_Cuenta_Bancaria
+        aCuenta.nuevoCheque_a_Cuenta_Bancaria()
+        aCuenta.setfk_id_cuenta_bancaria(idCuenta)
+        aCuenta.setfk_id_cheque(idCh1)
+        Assert.True(aCuenta.guardarCheque_a_Cuenta_Bancaria())
+        Assert.True(cheque.actualizarEstado_de_Cheque_a_Depositado(idCh1, "2026-05-10", "OP-1"))
+        Assert.True(cheque.actualizarEstado_de_Cheque_a_Entregado(idCh2, "2026-05-11"))
+        Assert.Equal("Depositado", New clsCheque().getestado_cheque(idCh1))
+        Assert.Equal("Entregado", New clsCheque().getestado_cheque(idCh2))
+        Assert.Equal(0.0, cheques.traerImporte_Cheques_Activos("False"))
+        Assert.Equal(300.0, cheques.traerImporteChequesDepositados_x_idCuentaBancaria_HastaFecha("False", idCuenta))
+        Assert.Equal(0.0, cheques.traerImporteChequesDepositados_x_idCuentaBancaria_HastaFecha("False", idCuenta, "2026-05-10"))
+        Dim depositados = Filas(cheques.getCheques_x_Estado_DataSet("", strEstado:="Depositado"))
+        Assert.Equal(1, depositados.Count)
+        Assert.Equal(idCh1, CLng(depositados(0)("ID")))
+
+        ' A delivered cheque left with no link to a payment, deposit, fund or cash movement goes
+        ' back to Activo; the deposited one keeps its state.
+        Ejecutar("DELETE FROM cheques_en_movimientos_fondos WHERE fk_id_cheque = @p0", idCh2)
+        Assert.True(cheque.actualizarEstado_de_Cheque_a_Activo_SinEnlazar())
+        Assert.Equal("Activo", New clsCheque().getestado_cheque(idCh2))
+        Assert.Equal("Depositado", New clsCheque().getestado_cheque(idCh1))
+        Assert.True(cheques.eliminarCheques_sin_enlazar())
+        Assert.False(New clsCheque().existeCheque("00012345", idOtroBanco))
+        Assert.True(New clsCheque().existeCheque("00012345", idBanco))
     End Sub
 
 End Class
