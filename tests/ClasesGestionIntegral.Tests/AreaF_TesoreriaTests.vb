@@ -436,4 +436,164 @@ Public Class AreaF_TesoreriaTests
         Assert.True(New clsCheque().existeCheque("00012345", idBanco))
     End Sub
 
+    <Fact>
+    Public Sub ChequesPropios_RepetidosTotalActivoYMovimientoDeFondos()
+        Dim idCuenta As Long = NuevaCuenta("P-1", NuevoBanco("Banco Propios F"))
+        Dim idCaja As Long = NuevaCaja("Caja Propios F")
+        For Each datos In {New String() {"900001", "400", "2026-07-01", "ACTIVO"}, New String() {"900002", "150", "2026-07-20", "ACTIVO"}, New String() {"900003", "75", "2026-07-01", "ANULADO"}}
+            Dim cp As New clsCheque_Propio
+            cp.nuevoCheque_Propio()
+            cp.setnro_cheque_propio(datos(0))
+            cp.setfk_id_cuenta_bancaria(idCuenta)
+            cp.settipo_cheque_propio("Diferido")
+            cp.setfec_ent_cheque_propio("2026-06-01")
+            cp.setfec_ven_cheque_propio(datos(2))
+            cp.setimp_cheque_propio(datos(1))
+            cp.setestado_cheque_propio(datos(3))
+            Assert.True(cp.guardarCheque_Propio())
+        Next
+        Dim idPrimero As Long = CLng(Valor("SELECT id_cheque_propio AS valor FROM cheques_propios WHERE nro_cheque_propio = '900001'"))
+        Dim propio As New clsCheque_Propio
+        Assert.True(propio.existeCheque_Propio("900001", idCuenta))
+        Assert.Equal("El cheque con este número ya ha sido cargado !", propio.getMensajedeError())
+        Assert.False(New clsCheque_Propio().existeCheque_Propio("900009", idCuenta))
+        propio.getCheque_Propio(idPrimero)
+        Assert.Equal(400.0, propio.getimp_cheque_propio())
+        Assert.Equal("P-1", propio.getnro_cuenta_bancaria())
+
+        ' Only ACTIVO cheques count, by due date up to the end of the given day.
+        Dim propios As New clsCheques_Propios
+        Assert.Equal(550.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta))
+        Assert.Equal(400.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta, "2026-07-01"))
+        propio.setfec_visado_cheque_propio("2026-07-02")
+        Assert.True(propio.actualizarFechaVisado(idPrimero))
+        Assert.Equal(150.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta, "", "NO VISADOS"))
+        Assert.Equal(400.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta, "", "VISADOS"))
+
+        ' The first one is paid out through an expense fund movement of the cash box.
+        Dim idMf As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Pago con cheque F", False), False, "2026-06-01")
+        Dim cpmf As New clsCheque_Propio_en_Movimiento_Fondo
+        cpmf.nuevoCheque_Propio_en_movimiento_fondo()
+        cpmf.setfk_id_cheque_propio(idPrimero)
+        cpmf.setfk_id_movimiento_fondo(idMf)
+        cpmf.setfk_id_caja(idCaja)
+        Assert.True(cpmf.guardarCheque_Propio_en_MovimientoFondo())
+        Assert.True(New clsCheque_Propio_en_Movimiento_Fondo().getCheque_Propio_en_MovimientoFondo_x_idChequePropio(idPrimero))
+        Dim enMf = Filas(New clsCheques_Propios_en_Movimientos_Fondos().getCheques_Propios_en_movimientos_fondos_idMovimientoFondo_Dataset(idMf))
+        Assert.Equal(1, enMf.Count)
+        Assert.Equal(400.0, New clsCheques_Propios_en_Movimientos_Fondos().traerImporte_Cheques_Propios_en_MovimientosFondos("2026-06-01", "2026-06-01", idCaja))
+    End Sub
+
+    ' ---------------------------------------------------------------- 3. Credit cards
+
+    Private Function NuevoCupon(idTarjeta As Long, nro As String, importe As String, fecha As String) As Long
+        Dim m As New clsMovimiento_Tarjeta_Credito
+        m.nuevoMovimiento_Tarjeta_Credito()
+        m.setnro_movimiento_tarjeta_credito(nro)
+        m.setfk_id_tarjeta_credito(idTarjeta)
+        m.setobs_movimiento_tarjeta_credito("cupón " & nro)
+        m.setfec_movimiento_tarjeta_credito(fecha)
+        m.setimp_movimiento_tarjeta_credito(importe)
+        m.setestado_movimiento_tarjeta_credito_a_LISTO()
+        Assert.True(m.guardarMovimiento_Tarjeta_Credito())
+        Return Ultimo("movimientos_tarjeta_credito", "id_movimiento_tarjeta_credito")
+    End Function
+
+    <Fact>
+    Public Sub TarjetasDeCredito_CuponesSinCobrarYLiquidacionEnCuentaBancaria()
+        Dim tarjeta As New clsTarjeta_Credito
+        tarjeta.nuevaTarjetaCredito()
+        tarjeta.setdes_tarjeta_credito("Visa F")
+        Assert.True(tarjeta.guardarTarjetaCredito())
+        Dim idVisa As Long = Ultimo("tarjetas_credito", "id_tarjeta_credito")
+        tarjeta.setdes_tarjeta_credito("Master F")
+        Assert.True(tarjeta.guardarTarjetaCredito())
+        Dim idMaster As Long = Ultimo("tarjetas_credito", "id_tarjeta_credito")
+        Assert.True(New clsTarjeta_Credito().esTarjetaCredito_Repetido("Visa F"))
+        Assert.False(New clsTarjeta_Credito().esTarjetaCredito_RepetidoActualizar("Visa F", idVisa))
+        tarjeta.setdes_tarjeta_credito("Mastercard F")
+        Assert.True(tarjeta.actualizarTarjetaCredito(idMaster))
+        tarjeta.getTarjetaCredito(idMaster)
+        Assert.Equal("Mastercard F", tarjeta.getdes_tarjeta_credito())
+
+        Dim id1 As Long = NuevoCupon(idVisa, "501", "120", "2026-08-01")
+        Dim id2 As Long = NuevoCupon(idVisa, "502", "80", "2026-08-03")
+        NuevoCupon(idMaster, "601", "999", "2026-08-01")
+        Dim cupon As New clsMovimiento_Tarjeta_Credito
+        cupon.getMovimiento_Tarjeta_Credito(id2)
+        Assert.Equal(80.0, cupon.getimp_movimiento_tarjeta_credito())
+        Assert.Equal("Listo", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id2))
+        Assert.True(New clsMovimiento_Tarjeta_Credito().existeMovimiento_en_Tarjeta_Credito(idVisa))
+
+        ' Coupons of the card in no receipt and no payment, up to 00:00 of the given day.
+        Dim cupones As New clsMovimientos_Tarjeta_Credito
+        Assert.Equal(200.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa))
+        Assert.Equal(120.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa, "2026-08-02"))
+        Ejecutar("INSERT INTO movimientos_tarjeta_credito_en_pagos (fk_id_movimiento_tarjeta_credito, fk_id_pago) VALUES (@p0, 7001)", id1)
+        Assert.Equal(80.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa))
+        Assert.Equal(1, Filas(cupones.getMovimientosTarjetaCredito_x_idTarjetaCredito_DesdeFecha_DataSet(idVisa, "2026-07-01")).Count)
+        Ejecutar("DELETE FROM movimientos_tarjeta_credito_en_pagos WHERE fk_id_pago = 7001")
+
+        ' Settlement: the coupons credited to a bank account, by deposit date.
+        Dim idCuenta As Long = NuevaCuenta("TC-1", NuevoBanco("Banco Tarjetas F"))
+        For Each idCupon In {id1, id2}
+            Dim acb As New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria
+            acb.nuevoMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria()
+            acb.setfk_id_cuenta_bancaria(idCuenta)
+            acb.setfk_id_movimiento_tarjeta_credito(idCupon)
+            Assert.True(acb.guardarMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria())
+        Next
+        Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_DEPOSITADO(id1, "2026-08-10"))
+        Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_DEPOSITADO(id2, "2026-08-12"))
+        Assert.Equal("Depositado", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id1))
+        Assert.Equal(120.0, cupones.traerImporteCuponesDepositados_x_idCuentaBancaria_HastaFecha(idCuenta, "2026-08-11"))
+        Assert.True(New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria().existeMovTarjCred_en_Cuenta_Bancaria(idCuenta))
+        Assert.True(New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria().eliminarMovTarjCred_a_Cuenta_Bancaria(id2))
+        Assert.Equal(120.0, cupones.traerImporteCuponesDepositados_x_idCuentaBancaria_HastaFecha(idCuenta, "2026-08-20"))
+        Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_LISTO(id2))
+        Assert.True(cupon.eliminarMovimiento_Tarjeta_Credito(id2))
+        Assert.False(New clsMovimiento_Tarjeta_Credito().esMovimiento_en_Tarjeta_Credito_Anulado(id1))
+    End Sub
+
+    <Fact>
+    Public Sub TarjetasPropias_PagosEnMovimientosDeFondos()
+        Dim propia As New clsTarjeta_Credito_Propia
+        propia.nuevaTarjeta_Credito_Propia()
+        propia.setdes_tarjeta_credito_propia("Corporativa F")
+        propia.setfk_id_plan_de_cuenta(PLAN)
+        propia.setes_activa("True")
+        propia.setobs_tarjeta_credito_propia("")
+        propia.setfec_venc_tarjeta_credito_propia("2028-12-31")
+        Assert.True(propia.guardarTarjeta_Credito_Propia())
+        Dim idPropia As Long = Ultimo("tarjetas_creditos_propias", "id_tarjeta_credito_propia")
+        Assert.True(New clsTarjeta_Credito_Propia().esTarjeta_Credito_PropiaRepetida("Corporativa F"))
+        Assert.False(New clsTarjeta_Credito_Propia().esTarjeta_Credito_PropiaRepetidaActualizar("Corporativa F", idPropia))
+        Dim lista = Filas(New clsTarjetas_Creditos_Propias().getTarjetas_Creditos_Propios_DataSet("True"))
+        Assert.Equal("11102 Banco F", lista(0)("Cuenta Contable"))
+
+        Dim idCaja As Long = NuevaCaja("Caja Tarjeta Propia F")
+        Dim idTipo As Long = NuevoTipoMovimiento("Gasto con tarjeta F", False)
+        For Each datos In {New String() {"2026-09-01", "55"}, New String() {"2026-09-15", "45"}}
+            Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, False, datos(0))
+            Dim pago As New clsTarjeta_Credito_Propia_en_Movimiento_Fondo
+            pago.nuevoTarjeta_Credito_Propia_en_Movimiento_Fondo()
+            pago.setfk_id_tarjeta_credito_propia(idPropia)
+            pago.setfk_id_movimiento_fondo(idMf)
+            pago.setfk_id_caja(idCaja)
+            pago.setcbte_tarjeta_credito_propia_en_movimiento_fondo("CB-" & datos(1))
+            pago.setobs_tarjeta_credito_propia_en_movimiento_fondo("")
+            pago.setimp_tarjeta_credito_propia_en_movimiento_fondo(datos(1))
+            Assert.True(pago.guardarTarjeta_Credito_Propia_en_Movimiento_Fondo())
+        Next
+        ' The totals join the own cards table.
+        Dim pagos As New clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
+        Assert.Equal(100.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos("False", "", "", idCaja))
+        Assert.Equal(55.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos("", "2026-09-01", "2026-09-10", idCaja))
+        Assert.Equal(55.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos_FechaHasta("2026-09-15", idCaja))
+        Dim listado = Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset("2026-09-10", "2026-09-30", idCaja))
+        Assert.Equal(1, listado.Count)
+        Assert.Equal("Corporativa F CB-45", listado(0)("Detalle"))
+        Assert.Equal(2, Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset(FiltroIDCaja:=idCaja)).Count)
+    End Sub
+
 End Class
