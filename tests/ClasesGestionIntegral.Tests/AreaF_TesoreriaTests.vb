@@ -596,4 +596,123 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(2, Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset(FiltroIDCaja:=idCaja)).Count)
     End Sub
 
+    ' ---------------------------------------------------------------- 4. Cash boxes
+
+    <Fact>
+    Public Sub Cajas_MovimientosYTransferenciasDeEfectivoYCheques()
+        Dim idPrincipal As Long = NuevaCaja("Caja Principal F")
+        Dim idChica As Long = NuevaCaja("Caja Chica F")
+        Dim caja As New clsCaja
+        Assert.True(caja.esCajaRepetida("Caja Principal F"))
+        Assert.False(caja.esCajaRepetidaActualizar("Caja Principal F", idPrincipal))
+        caja.setdes_caja("Caja Chica Privada F")
+        caja.setes_publica("False")
+        caja.sethabilitada("True")
+        caja.actualizarCaja(idChica)
+        caja.getCaja(idChica)
+        Assert.Equal("Caja Chica Privada F", caja.getdes_caja())
+        Assert.False(CBool(caja.getes_publica()))
+        Dim publicas = Filas(New clsCajas().getCajas_DataSet("S"))
+        Assert.Contains(publicas.Cast(Of DataRow)(), Function(r) CLng(r("ID")) = idPrincipal)
+        Assert.DoesNotContain(publicas.Cast(Of DataRow)(), Function(r) CLng(r("ID")) = idChica)
+        Assert.Equal(1, Filas(New clsCajas().getCajas_SinIncluirA_DataSet(idPrincipal)).Cast(Of DataRow)().Count(Function(r) CLng(r("ID")) = idChica))
+
+        ' Cash movements: amount times the peso equivalent, by box and date range.
+        For Each datos In {New String() {"500", "1", "2026-10-01", "False"}, New String() {"20", "1000", "2026-10-02", "False"}, New String() {"70", "1", "2026-10-02", "True"}}
+            Dim mc As New clsMovimiento_Caja
+            mc.nuevoMovimiento_Caja()
+            mc.setdes_movimiento_caja("Movimiento caja F")
+            mc.setobs_movimiento_caja("")
+            mc.setfec_movimiento_caja(datos(2))
+            mc.setimp_movimiento_caja(datos(0))
+            mc.setimp_equivalente_peso(datos(1))
+            mc.setfk_id_moneda(MONEDA)
+            mc.setes_ctacte(datos(3))
+            mc.setfk_id_operario(OPERARIO)
+            mc.setfk_id_caja(idPrincipal)
+            Assert.True(mc.guardarMovimiento_Caja())
+        Next
+        Dim movimientos As New clsMovimientos_Caja
+        Assert.Equal(20500.0, movimientos.traerImporteMovimientos_Caja("False", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
+        Assert.Equal(20570.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
+        Assert.Equal(500.0, movimientos.traerImporteMovimientos_Caja("False", "2026-10-01 00:00:00", "2026-10-01 23:59:59", idPrincipal))
+        Assert.Equal(0.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idChica))
+        Dim porMoneda = Filas(movimientos.getMovimientosCaja_x_Moneda_Dataset("False", "2026-10-01", "2026-10-02", CStr(idPrincipal)))
+        Assert.Equal(1, porMoneda.Count)
+        Assert.Equal(520.0, CDbl(porMoneda(0)("Importe")))
+        Assert.Equal(20500.0, CDbl(porMoneda(0)("Pesos")))
+        Dim idMc As Long = Ultimo("movimientos_caja", "id_movimiento_caja")
+        Dim mov As New clsMovimiento_Caja
+        mov.getMovimiento_Caja(idMc)
+        Assert.Equal("Peso F", mov.getdes_moneda())
+        Assert.Equal("Caja Principal F", mov.getdes_caja())
+        Assert.True(mov.eliminarMovimiento_Caja(idMc))
+        Assert.Equal(20500.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
+
+        ' Cash transferred from the main box to the small one.
+        Dim te As New clsCaja_Transferencia_Efectivo
+        te.nuevoCajaTransferenciaEfectivo()
+        te.setfec_caja_transferencia_efectivo("2026-10-03")
+        te.setimp_caja_transferencia_efectivo("150")
+        te.setobs_caja_transferencia_efectivo("cambio")
+        te.setes_ctacte("False")
+        te.setfk_id_operario(OPERARIO)
+        te.setfk_id_caja_origen(idPrincipal)
+        te.setfk_id_caja_destino(idChica)
+        te.setimp_equivalente_peso("1")
+        te.setfk_id_moneda(MONEDA)
+        Assert.True(te.guardarCajaTransferenciaEfectivo())
+        Dim transferencias As New clsCajas_Transferencias_Efectivo
+        Assert.Equal(150.0, transferencias.traerImporteCajas_Transferencias_Efectivo("False", "2026-10-03 00:00:00", "2026-10-03 23:59:59"))
+        ' Up to a day: transfers before 00:00 of that day, from the transfers table.
+        Assert.Equal(150.0, transferencias.traerImporteCajas_Transferencias_Efectivo_HastaFecha("False", "2026-10-04"))
+        Assert.Equal(0.0, transferencias.traerImporteCajas_Transferencias_Efectivo_HastaFecha("False", "2026-10-03"))
+        Dim haciaChica = Filas(transferencias.getCajas_Transferencias_Efectivo_x_Moneda_Dataset("False", "2026-10-01", "2026-10-31", idChica, idPrincipal))
+        Assert.Equal(150.0, CDbl(haciaChica(0)("Pesos")))
+        te.getCajaTransferenciaEfectivo(Ultimo("cajas_transferencias_efectivo", "id_caja_transferencia_efectivo"))
+        Assert.Equal("Caja Principal F", te.getdes_caja_origen())
+        Assert.Equal("Caja Chica Privada F", te.getdes_caja_destino())
+
+        ' A cheque moved between the boxes, and one cashed through a cash movement.
+        Dim idBanco As Long = NuevoBanco("Banco Cajas F")
+        Dim idCheque As Long = NuevoCheque("777", idBanco, "90", "2026-11-01")
+        Dim tc As New clsCaja_Transferencia_Cheque
+        tc.nuevoCajaTransferenciaCheque()
+        tc.setfec_caja_transferencia_cheque("2026-10-05")
+        tc.setobs_caja_transferencia_cheque("")
+        tc.setfk_id_operario(OPERARIO)
+        tc.setfk_id_caja_origen(idPrincipal)
+        tc.setfk_id_caja_destino(idChica)
+        tc.setfk_id_cheque(idCheque)
+        Assert.True(tc.guardarCajaTransferenciaCheque())
+        Dim chequesTransferidos As New clsCajas_Transferencias_Cheques
+        Assert.Equal(90.0, chequesTransferidos.traerImporteCajas_Transferencias_Cheques_HastaFecha("2026-10-06", idChica))
+        Assert.Equal(0.0, chequesTransferidos.traerImporteCajas_Transferencias_Cheques_HastaFecha("2026-10-06", idPrincipal))
+        Assert.Equal(1, Filas(chequesTransferidos.getCajas_Transferencias_Cheques_DataSet("2026-10-01", "2026-10-31", idChica)).Count)
+
+        Dim mcCheque As New clsMovimiento_Caja
+        mcCheque.nuevoMovimiento_Caja()
+        mcCheque.setdes_movimiento_caja("Cobro de cheque")
+        mcCheque.setobs_movimiento_caja("")
+        mcCheque.setfec_movimiento_caja("2026-10-06")
+        mcCheque.setimp_movimiento_caja("90")
+        mcCheque.setimp_equivalente_peso("1")
+        mcCheque.setfk_id_moneda(MONEDA)
+        mcCheque.setes_ctacte("False")
+        mcCheque.setfk_id_operario(OPERARIO)
+        mcCheque.setfk_id_caja(idChica)
+        Assert.True(mcCheque.guardarMovimiento_Caja())
+        Dim idMovCaja As Long = Ultimo("movimientos_caja", "id_movimiento_caja")
+        Dim cmc As New clsCheque_en_Movimiento_Caja
+        cmc.nuevoCheque_en_MovimientoCaja()
+        cmc.setfk_id_movimiento_caja(idMovCaja)
+        cmc.setfk_id_cheque(idCheque)
+        Assert.True(cmc.guardarCheque_en_MovimientoCaja())
+        Assert.True(New clsCheque().actualizarEstado_de_Cheque_a_Cobrado(idCheque))
+        Assert.True(New clsCheque_en_Movimiento_Caja().existeCheque_en_MovimientoCaja(idMovCaja))
+        Assert.True(New clsCheque_en_Movimiento_Caja().getCheque_en_MovimientoCaja_x_idCheque(idCheque))
+        Assert.Equal("Cobrado", New clsCheque().getestado_cheque(idCheque))
+        Assert.Equal(1, Filas(New clsCheques_en_Movimientos_Caja().getCheques_en_MovimientosCaja_Dataset()).Count)
+    End Sub
+
 End Class
