@@ -715,4 +715,202 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(1, Filas(New clsCheques_en_Movimientos_Caja().getCheques_en_MovimientosCaja_Dataset()).Count)
     End Sub
 
+    ' ---------------------------------------------------------------- 5. Fund movements
+
+    <Fact>
+    Public Sub MovimientosDeFondos_CategoriasTiposMediosYTotalesPorGrupo()
+        Dim cat As New clsMovimiento_Fondo_Categoria
+        cat.nuevoMovimientoFondoCategoria()
+        cat.setdes_movimiento_fondo_categoria("Ventas varias F")
+        cat.setdes_grupo_estado_resultado("Ingresos F")
+        cat.setorden_grupo_estado_resultado("2")
+        Assert.True(cat.guardarMovimientoFondoCategoria())
+        Dim idCat As Long = Ultimo("movimientos_fondos_categorias", "id_movimiento_fondo_categoria")
+        Assert.True(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetida("Ventas varias F"))
+        Assert.False(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetidaActualizar("Ventas varias F", idCat))
+
+        ' A type with ledger account 0 is stored without account.
+        Dim tipo As New clsMovimiento_Fondo_Tipo
+        tipo.nuevoMovimientoFondoTipo()
+        tipo.setdes_movimiento_fondo_tipo("Cobro varios F")
+        tipo.setobs_movimiento_fondo_tipo("sin cuenta")
+        tipo.setfk_id_movimiento_fondo_categoria(idCat)
+        tipo.setfk_id_plan_de_cuenta("0")
+        tipo.setgenera_asiento("False")
+        tipo.setes_ingreso("True")
+        tipo.setes_egreso("False")
+        Assert.True(tipo.guardarMovimientoFondoTipo())
+        Dim idTipo As Long = Ultimo("movimientos_fondos_tipos", "id_movimiento_fondo_tipo")
+        Assert.Equal("", Valor("SELECT fk_id_plan_de_cuenta AS valor FROM movimientos_fondos_tipos WHERE id_movimiento_fondo_tipo = @p0", idTipo))
+        tipo.setfk_id_plan_de_cuenta(PLAN)
+        Assert.True(tipo.actualizarMovimientoFondoTipo(idTipo))
+        tipo.getMovimientoFondoTipo(idTipo)
+        Assert.Equal(PLAN, tipo.getfk_id_plan_de_cuenta())
+        Assert.Equal("Ventas varias F", tipo.getdes_movimiento_fondo_categoria())
+        Assert.True(New clsMovimiento_Fondo_Tipo().existeCategoria_en_MovimientoFondoTipo(idCat))
+        Assert.Equal(1, Filas(New clsMovimientos_Fondos_Tipos().getMovimientosFondosTipos_DataSet("cobro varios")).Count)
+
+        ' An income movement paid in cash (in dollars) and by another means, and an expense one.
+        Dim idCaja As Long = NuevaCaja("Caja Fondos F")
+        Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, True, "2026-11-03", "Cobro alquiler F")
+        Dim mf As New clsMovimiento_Fondo
+        mf.getMovimientoFondo(idMf)
+        Assert.Equal("Cobro alquiler F", mf.getdes_movimiento_fondo())
+        Assert.Equal("Cobro varios F", mf.getdes_movimiento_fondo_tipo())
+        Assert.Equal("Caja Fondos F", mf.getdes_caja())
+        Assert.Equal("Operario F", mf.getdes_operario())
+        Assert.True(mf.existeMovimientoFondo_EsCtaCteFalse(idMf))
+        Dim efectivo As New clsEfectivo_Medio_De_Pago
+        efectivo.nuevoEfectivo_Medio_de_Pago()
+        efectivo.setimp_efectivo_medio_de_pago("10")
+        efectivo.setimp_equivalente_peso("1000")
+        efectivo.setfk_id_moneda(MONEDA)
+        efectivo.setfk_id_caja(idCaja)
+        efectivo.setes_ctacte("False")
+        efectivo.setfecha("2026-11-03")
+        Assert.True(efectivo.guardarEfectivo_Medio_de_Pago())
+        Dim empmf As New clsEfectivo_Medio_De_Pago_en_Movimiento_Fondo
+        empmf.nuevoEfectivo_Medio_de_Pago_en_Movimiento_Fondo()
+        empmf.setfk_id_movimiento_fondo(idMf)
+        empmf.setfk_id_caja(idCaja)
+        empmf.setfk_id_efectivo_medio_de_pago(Ultimo("efectivo_medio_de_pago", "id_efectivo_medio_de_pago"))
+        Assert.True(empmf.guardarEfectivo_Medio_de_Pago_en_Movimiento_Fondo())
+        Dim otro As New clsOtro_Medio_De_Pago
+        otro.nuevoOtro_Medio_de_Pago()
+        otro.setdes_otro_medio_de_pago("Vale F")
+        otro.setimp_otro_medio_de_pago("500")
+        Assert.True(otro.guardarOtro_Medio_de_Pago())
+        Dim ompmf As New clsOtro_Medio_De_Pago_en_Movimiento_Fondo
+        ompmf.nuevoOtro_Medio_de_Pago_en_MovimientoFondo()
+        ompmf.setfk_id_movimiento_fondo(idMf)
+        ompmf.setfk_id_caja(idCaja)
+        ompmf.setfk_id_otro_medio_de_pago(Ultimo("otro_medio_de_pago", "id_otro_medio_de_pago"))
+        Assert.True(ompmf.guardarOtro_Medio_de_Pago_en_MovimientoFondo())
+        Dim idEgreso As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Pago luz F", False, "Gastos F"), False, "2026-11-04", "Pago luz F")
+        Dim otroEgreso As New clsOtro_Medio_De_Pago
+        otroEgreso.nuevoOtro_Medio_de_Pago()
+        otroEgreso.setdes_otro_medio_de_pago("Débito F")
+        otroEgreso.setimp_otro_medio_de_pago("300")
+        Assert.True(otroEgreso.guardarOtro_Medio_de_Pago())
+        ompmf.nuevoOtro_Medio_de_Pago_en_MovimientoFondo()
+        ompmf.setfk_id_movimiento_fondo(idEgreso)
+        ompmf.setfk_id_caja(idCaja)
+        ompmf.setfk_id_otro_medio_de_pago(Ultimo("otro_medio_de_pago", "id_otro_medio_de_pago"))
+        Assert.True(ompmf.guardarOtro_Medio_de_Pago_en_MovimientoFondo())
+
+        Assert.Equal(10.0, New clsEfectivos_Medio_De_Pago_en_Movimientos_Fondos().traerImporte_Efectivo_enMovimientosFondos("Ingreso", "2026-11-01 00:00:00", "2026-11-30 23:59:59", idCaja))
+        Assert.Equal(0.0, New clsEfectivos_Medio_De_Pago_en_Movimientos_Fondos().traerImporte_Efectivo_enMovimientosFondos("Egreso", "", "", idCaja))
+        Dim otros As New clsOtros_Medio_De_Pago_en_Movimientos_Fondos
+        Assert.Equal(800.0, otros.traerImporte_Otro_Medio_de_Pago_en_MovimientosFondos("False", "", "", idCaja))
+        Assert.Equal(300.0, otros.traerImporte_Otro_Medio_de_Pago_en_MovimientosFondos("False", "", "", idCaja, "Egreso"))
+        Assert.Equal(1, Filas(otros.getOtro_Medio_de_Pago_en_MovimientosFondos_x_idMovimientoFondo_Dataset(idMf)).Count)
+        ' The monthly amount adds every means: 10 dollars at 1000 plus 500.
+        Dim fondos As New clsMovimientos_Fondos
+        Assert.Equal(10500.0, fondos.getImporte_MovimientosFondosPorMes("False", 11, 2026, "Ingreso"))
+        Assert.Equal(300.0, fondos.getImporte_MovimientosFondosPorMes("", 11, 2026, "Egreso"))
+        ' Totals by result group, excluding one group.
+        Dim grupos = Filas(fondos.getMovimientosFondos_EntreFecha_Dataset("2026-11-01", "2026-11-30", "", "", "Gastos F", ""))
+        Assert.Equal(1, grupos.Count)
+        Assert.Equal("Ingresos F", grupos(0)("Grupo"))
+        Assert.Equal(10500.0, CDbl(grupos(0)("Total")))
+        Assert.Equal(300.0, CDbl(Filas(fondos.getMovimientosFondos_EntreFecha_Dataset("2026-11-01", "2026-11-30", "Egreso", "Gastos F", "", ""))(0)("Total")))
+
+        ' Update keeps the cash box and flags, and a type in use is reported.
+        mf.setfec_movimiento_fondo("2026-11-05")
+        mf.setdes_movimiento_fondo("Cobro alquiler nov F")
+        Assert.True(mf.actualizarMovimientoFondo(idMf))
+        mf.getMovimientoFondo(idMf)
+        Assert.Equal("Cobro alquiler nov F", mf.getdes_movimiento_fondo())
+        Dim enUso As New clsMovimiento_Fondo
+        Assert.True(enUso.existeTipo_en_MovimientoFondo(idTipo))
+        Assert.Equal("El Tipo de Movimiento está relacionado a algun Movimiento !!", enUso.getMensajedeError())
+        Assert.True(New clsOtro_Medio_De_Pago_en_Movimiento_Fondo().eliminarOtro_Medio_de_Pago_en_MovimientoFondo_x_idMovimientoFondo(idEgreso))
+        Assert.True(New clsOtros_Medio_De_Pago().eliminarOtros_Medio_de_Pago_sin_enlazar())
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM otro_medio_de_pago WHERE des_otro_medio_de_pago = 'Débito F'"))
+        Assert.True(mf.eliminarMovimiento_Fondo(idEgreso))
+    End Sub
+
+    ' ---------------------------------------------------------------- 6. Expenses and daily position
+
+    <Fact>
+    Public Sub Gastos_RubrosTotalesPorPeriodoYSituacionDiaria()
+        Dim rubro As New clsGasto_Rubro
+        rubro.nuevaGastoRubro()
+        rubro.setdes_gasto_rubro("Limpieza F")
+        rubro.guardarGastoRubro()
+        Dim idLimpieza As Long = Ultimo("gastos_rubros", "id_gasto_rubro")
+        rubro.setdes_gasto_rubro("Papelería F")
+        rubro.guardarGastoRubro()
+        Dim idPapeleria As Long = Ultimo("gastos_rubros", "id_gasto_rubro")
+        Assert.True(New clsGasto_Rubro().esGastoRubro_Repetido("Limpieza F"))
+        Assert.False(New clsGasto_Rubro().esGastoRubro_RepetidoActualizar("Limpieza F", idLimpieza))
+        Assert.True(New clsGasto_Rubro().esGastoRubro_RepetidoActualizar("Limpieza F", idPapeleria))
+
+        Dim idCaja As Long = NuevaCaja("Caja Gastos F")
+        For Each datos In {New String() {"2026-12-01", "30", "1", idLimpieza.ToString()}, New String() {"2026-12-15", "5", "100", idPapeleria.ToString()}, New String() {"2027-01-10", "20", "1", idLimpieza.ToString()}}
+            Dim g As New clsGasto
+            g.nuevoGasto()
+            g.setfec_gasto(datos(0))
+            g.setdes_gasto("Gasto F " & datos(0))
+            g.setobs_gasto("")
+            g.setimp_gasto(datos(1))
+            g.setimp_equivalente_peso(datos(2))
+            g.setfk_id_moneda(MONEDA)
+            g.setfk_id_caja(idCaja)
+            g.setfk_id_operario(OPERARIO)
+            g.setfk_id_gasto_rubro(datos(3))
+            Assert.True(g.guardarGasto())
+        Next
+        Dim idUltimo As Long = Ultimo("gastos", "id_gasto")
+        Dim gasto As New clsGasto
+        gasto.getGasto(idUltimo)
+        Assert.Equal("Limpieza F", gasto.getdes_gasto_rubro())
+        Assert.Equal(20.0, gasto.getimp_gasto())
+        Assert.True(New clsGasto().existeRubro_en_Gasto(idLimpieza))
+
+        Dim gastos As New clsGastos
+        Assert.Equal("2", gastos.getCantidadGastosPorPeriodo(12, 2026, 12, 2026))
+        Assert.Equal("3", gastos.getCantidadGastosPorPeriodo(11, 2026, 1, 2027))
+        Assert.Equal("530", gastos.getImporteGastosPorPeriodo(12, 2026, 12, 2026))
+        Dim top = Filas(gastos.getTopGastosPorRubro_Dataset(New Date(2026, 12, 1), New Date(2027, 1, 31), 1))
+        Assert.Equal(1, top.Count)
+        Assert.Equal("Papelería F", top(0)("Rubro"))
+        Assert.Equal(2, Filas(gastos.getGastos_DataSet("2026-12-01", "2026-12-31", idCaja)).Count)
+        Dim porMoneda = Filas(gastos.getGastos_x_Moneda_Dataset("2026-12-01", "2027-01-31", idCaja))
+        Assert.Equal(550.0, CDbl(porMoneda(0)("Pesos")))
+
+        gasto.setimp_gasto("25")
+        Assert.True(gasto.actualizarGasto(idUltimo))
+        Assert.Equal("555", gastos.getImporteGastosPorPeriodo(12, 2026, 1, 2027))
+        Assert.True(gasto.eliminarGasto(idUltimo))
+        Assert.Equal("2", gastos.getCantidadGastosPorPeriodo(1, 2026, 12, 2027))
+
+        ' The daily position: one snapshot a day, found by its date.
+        Dim vsd As New clsValor_Situacion_Diaria
+        vsd.nuevoVSD()
+        vsd.setfec_valor_situacion_diaria("2026-12-31")
+        vsd.setdolar("1000")
+        vsd.setdisponibilidad_pesos("5000")
+        vsd.setdisponibilidad_cheques("800")
+        vsd.setdisponibilidad_banco("1200")
+        vsd.setdisponibilidad_dolares("10")
+        vsd.setdisponibilidad("17000")
+        vsd.setcreditos("300")
+        vsd.setcreditos_clientes("250")
+        vsd.setstock("9000")
+        vsd.setcheques_emitidos("400")
+        vsd.setdeudas_proveedores("700")
+        vsd.setsituacion("25200")
+        Assert.True(vsd.guardarVSD())
+        Assert.True(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
+        Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 30)))
+        Dim idVsd As Long = Ultimo("valores_situacion_diaria", "id_valor_situacion_diaria")
+        Dim leido As New clsValor_Situacion_Diaria
+        leido.getVSD(idVsd)
+        Assert.Equal(25200.0, CDbl(leido.getsituacion()))
+        Assert.Equal(700.0, CDbl(leido.getdeudas_proveedores()))
+        Assert.True(leido.eliminarVSD(idVsd))
+        Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
+    End Sub
+
 End Class
