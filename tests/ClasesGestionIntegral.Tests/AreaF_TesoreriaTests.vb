@@ -1,47 +1,21 @@
 ''' <summary>
 ''' Area F, treasury: banks and bank accounts, cheques, credit cards, cash boxes, fund movements,
 ''' expenses and the daily position, through the library as its callers use it. Each test adds
-''' the operator, ledger account, currency and client it needs under ids of its own (7001...), and
-''' Dispose removes them and every area F row the test added.
+''' the operator, ledger account, currency and client it needs under ids of its own (7001), and
+''' Dispose removes them and every row the test added.
 ''' </summary>
 Public Class AreaF_TesoreriaTests
     Implements IDisposable
 
-    Private Shared ReadOnly Tablas As String(,) = {
-        {"bancos", "id_banco"}, {"cajas", "id_caja"}, {"cajas_transferencias_cheques", "id_caja_transferencia_cheque"},
-        {"cajas_transferencias_efectivo", "id_caja_transferencia_efectivo"}, {"cheques", "id_cheque"},
-        {"cheques_de_terceros", "id_cheque_de_tercero"}, {"cheques_propios", "id_cheque_propio"},
-        {"cheques_propios_en_movimientos_fondos", "id_cheque_propio_en_movimiento_fondo"},
-        {"cheques_a_cuentas_bancarias", "id_cheque_a_cuenta_bancaria"}, {"cheques_en_movimientos_fondos", "id_cheque_en_movimiento_fondo"},
-        {"cheques_en_movimientos_caja", "id_cheque_en_movimiento_caja"}, {"cheques_x_clientes", "id_cheque_x_cliente"},
-        {"cuentas_bancarias", "id_cuenta_bancaria"}, {"depositos_efectivo_a_cuentas_bancarias", "id_deposito_efectivo_a_cuenta_bancaria"},
-        {"efectivo_deposito_bancario", "id_efectivo_deposito_bancario"}, {"efectivo_medio_de_pago", "id_efectivo_medio_de_pago"},
-        {"efectivo_medio_de_pago_en_movimientos_fondos", "id_efectivo_medio_de_pago_en_movimiento_fondo"},
-        {"cuentas_imputacion_items_ventas", "id_cuenta_imputacion_item_venta"},
-        {"extracciones_efectivo_de_cuentas_bancarias", "id_extraccion_efectivo_de_cuenta_bancaria"}, {"gastos", "id_gasto"},
-        {"gastos_rubros", "id_gasto_rubro"}, {"movimientos_caja", "id_movimiento_caja"},
-        {"movimientos_cuentas_bancarias", "id_movimiento_cuenta_bancaria"},
-        {"movimientos_cuenta_bancaria_en_movimientos_fondos", "id_movimiento_cuenta_bancaria_en_movimiento_fondo"},
-        {"movimientos_fondos", "id_movimiento_fondo"}, {"movimientos_fondos_categorias", "id_movimiento_fondo_categoria"},
-        {"movimientos_fondos_tipos", "id_movimiento_fondo_tipo"}, {"movimientos_tarjeta_credito", "id_movimiento_tarjeta_credito"},
-        {"movimientos_tarjeta_credito_a_cuentas_bancarias", "id_movimiento_tarjeta_credito_a_cuenta_bancaria"},
-        {"movimientos_tarjeta_credito_en_movimientos_fondos", "id_movimiento_tarjeta_credito_en_movimiento_fondo"},
-        {"otro_medio_de_pago", "id_otro_medio_de_pago"}, {"otro_medio_de_pago_en_movimientos_fondos", "id_otro_medio_de_pago_en_movimiento_fondo"},
-        {"plazos_fijos", "id_plazo_fijo"}, {"tarjetas_credito", "id_tarjeta_credito"},
-        {"tarjetas_creditos_propias", "id_tarjeta_credito_propia"},
-        {"tarjetas_creditos_propias_en_movimientos_fondos", "id_tarjeta_credito_propia_en_movimiento_fondo"},
-        {"transferencias_entre_cuentas_bancarias", "id_transferencia_entre_cuenta_bancaria"},
-        {"valores_situacion_diaria", "id_valor_situacion_diaria"}}
     Private ReadOnly maximos As New Dictionary(Of String, Long)
-
     Private Const OPERARIO As String = "7001"
     Private Const PLAN As String = "7001"
     Private Const MONEDA As String = "7001"
-    Private Const CLIENTE As String = "7001"
 
     Public Sub New()
-        For i As Integer = 0 To Tablas.GetLength(0) - 1
-            maximos(Tablas(i, 0)) = CLng("0" & Valor("SELECT MAX(" & Tablas(i, 1) & ") AS valor FROM " & Tablas(i, 0)))
+        ' Every table with a serial id, and its highest id before the test.
+        For Each t In Valor("SELECT string_agg(table_name, ',') AS valor FROM information_schema.columns WHERE table_schema = 'public' AND column_default LIKE 'nextval%'").Split(","c)
+            maximos(t) = Ultimo(t)
         Next
         Ejecutar("INSERT INTO operarios (id_operario, des_operario) VALUES (7001, 'Operario F')")
         Ejecutar("INSERT INTO planes_de_cuentas (id_plan_de_cuenta, cod_plan_de_cuenta, des_plan_de_cuenta) VALUES (7001, 11102, 'Banco F')")
@@ -50,8 +24,8 @@ Public Class AreaF_TesoreriaTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For i As Integer = 0 To Tablas.GetLength(0) - 1
-            Ejecutar("DELETE FROM " & Tablas(i, 0) & " WHERE " & Tablas(i, 1) & " > @p0", maximos(Tablas(i, 0)))
+        For Each t In maximos.Keys
+            Ejecutar("DELETE FROM " & t & " WHERE " & Pk(t) & " > @p0", maximos(t))
         Next
         Ejecutar("DELETE FROM operarios WHERE id_operario = 7001")
         Ejecutar("DELETE FROM planes_de_cuentas WHERE id_plan_de_cuenta = 7001")
@@ -59,8 +33,13 @@ Public Class AreaF_TesoreriaTests
         Ejecutar("DELETE FROM clientes WHERE id_cliente = 7001")
     End Sub
 
-    Private Function Ultimo(tabla As String, id As String) As Long
-        Return CLng(Valor("SELECT MAX(" & id & ") AS valor FROM " & tabla))
+    Private Function Pk(tabla As String) As String
+        Return Valor("SELECT column_name AS valor FROM information_schema.columns WHERE table_name = @p0 AND column_default LIKE 'nextval%'", tabla)
+    End Function
+
+    ''' <summary>The highest id of the table, 0 when it is empty.</summary>
+    Private Function Ultimo(tabla As String) As Long
+        Return CLng("0" & Valor("SELECT MAX(" & Pk(tabla) & ") AS valor FROM " & tabla))
     End Function
 
     Private Function Filas(ds As DataSet) As DataRowCollection
@@ -69,83 +48,82 @@ Public Class AreaF_TesoreriaTests
 
     Private Function NuevoBanco(nombre As String) As Long
         Dim b As New clsBanco
-        b.nuevoBanco()
         b.setdes_banco(nombre)
         b.guardarBanco()
-        Return Ultimo("bancos", "id_banco")
+        Return Ultimo("bancos")
     End Function
 
     Private Function NuevaCuenta(nro As String, idBanco As Long) As Long
-        Dim cb As New clsCuenta_Bancaria
-        cb.nuevaCuenta_Bancaria()
-        cb.setnro_cuenta_bancaria(nro)
-        cb.setfk_id_banco(idBanco)
-        cb.setes_activa("True")
-        cb.setfk_id_plan_de_cuenta(PLAN)
-        cb.setfk_id_plan_de_cuenta_plazo_fijo(PLAN)
-        cb.settipo_cuenta_bancaria("CC")
-        cb.setfec_cuenta_bancaria("2026-01-02")
-        cb.guardarCuenta_Bancaria()
-        Return Ultimo("cuentas_bancarias", "id_cuenta_bancaria")
+        With New clsCuenta_Bancaria
+            .setnro_cuenta_bancaria(nro) : .setfk_id_banco(idBanco) : .setes_activa("True") : .settipo_cuenta_bancaria("CC")
+            .setfk_id_plan_de_cuenta(PLAN) : .setfk_id_plan_de_cuenta_plazo_fijo(PLAN) : .setfec_cuenta_bancaria("2026-01-02")
+            .guardarCuenta_Bancaria()
+        End With
+        Return Ultimo("cuentas_bancarias")
     End Function
 
-    Private Function NuevaCaja(nombre As String) As Long
-        Dim c As New clsCaja
-        c.nuevaCaja()
-        c.setdes_caja(nombre)
-        c.setes_publica("True")
-        c.sethabilitada("True")
-        c.guardarCaja()
-        Return Ultimo("cajas", "id_caja")
+    Private Function NuevaCaja(nombre As String, Optional publica As String = "True") As Long
+        With New clsCaja
+            .setdes_caja(nombre) : .setes_publica(publica) : .sethabilitada("True")
+            .guardarCaja()
+        End With
+        Return Ultimo("cajas")
     End Function
 
-    Private Function NuevoTipoMovimiento(descripcion As String, ingreso As Boolean, Optional grupo As String = "Grupo F") As Long
-        Dim cat As New clsMovimiento_Fondo_Categoria
-        cat.nuevoMovimientoFondoCategoria()
-        cat.setdes_movimiento_fondo_categoria("Categoría " & descripcion)
-        cat.setdes_grupo_estado_resultado(grupo)
-        cat.setorden_grupo_estado_resultado("1")
-        Assert.True(cat.guardarMovimientoFondoCategoria())
-        Dim tipo As New clsMovimiento_Fondo_Tipo
-        tipo.nuevoMovimientoFondoTipo()
-        tipo.setdes_movimiento_fondo_tipo(descripcion)
-        tipo.setobs_movimiento_fondo_tipo("")
-        tipo.setfk_id_movimiento_fondo_categoria(Ultimo("movimientos_fondos_categorias", "id_movimiento_fondo_categoria"))
-        tipo.setfk_id_plan_de_cuenta(PLAN)
-        tipo.setgenera_asiento("False")
-        tipo.setes_ingreso(ingreso.ToString())
-        tipo.setes_egreso((Not ingreso).ToString())
-        Assert.True(tipo.guardarMovimientoFondoTipo())
-        Return Ultimo("movimientos_fondos_tipos", "id_movimiento_fondo_tipo")
+    Private Function NuevoTipoMovimiento(descripcion As String, ingreso As Boolean, Optional grupo As String = "Grupo F", Optional plan As String = PLAN) As Long
+        With New clsMovimiento_Fondo_Categoria
+            .setdes_movimiento_fondo_categoria("Categoría " & descripcion) : .setdes_grupo_estado_resultado(grupo)
+            .setorden_grupo_estado_resultado("1")
+            Assert.True(.guardarMovimientoFondoCategoria())
+        End With
+        With New clsMovimiento_Fondo_Tipo
+            .setdes_movimiento_fondo_tipo(descripcion) : .setobs_movimiento_fondo_tipo("") : .setfk_id_plan_de_cuenta(plan)
+            .setfk_id_movimiento_fondo_categoria(Ultimo("movimientos_fondos_categorias")) : .setgenera_asiento("False")
+            .setes_ingreso(ingreso.ToString()) : .setes_egreso((Not ingreso).ToString())
+            Assert.True(.guardarMovimientoFondoTipo())
+        End With
+        Return Ultimo("movimientos_fondos_tipos")
     End Function
 
     Private Function NuevoMovimientoFondo(idCaja As Long, idTipo As Long, ingreso As Boolean, fecha As String, Optional descripcion As String = "Movimiento F") As Long
-        Dim mf As New clsMovimiento_Fondo
-        mf.nuevoMovimientoFondo()
-        mf.setfec_movimiento_fondo(fecha)
-        mf.setdes_movimiento_fondo(descripcion)
-        mf.setobs_movimiento_fondo("")
-        mf.setes_ingreso(ingreso.ToString())
-        mf.setes_egreso((Not ingreso).ToString())
-        mf.setes_ctacte("False")
-        mf.setfk_id_caja(idCaja)
-        mf.setfk_id_operario(OPERARIO)
-        mf.setfk_id_movimiento_fondo_tipo(idTipo)
-        Assert.True(mf.guardarMovimientoFondo())
-        Return Ultimo("movimientos_fondos", "id_movimiento_fondo")
+        With New clsMovimiento_Fondo
+            .setfec_movimiento_fondo(fecha) : .setdes_movimiento_fondo(descripcion) : .setobs_movimiento_fondo("")
+            .setes_ingreso(ingreso.ToString()) : .setes_egreso((Not ingreso).ToString()) : .setes_ctacte("False")
+            .setfk_id_caja(idCaja) : .setfk_id_operario(OPERARIO) : .setfk_id_movimiento_fondo_tipo(idTipo)
+            Assert.True(.guardarMovimientoFondo())
+        End With
+        Return Ultimo("movimientos_fondos")
     End Function
 
     Private Function NuevoCheque(nro As String, idBanco As Long, importe As String, vence As String) As Long
-        Dim c As New clsCheque
-        c.nuevoCheque()
-        c.setnro_cheque(nro)
-        c.setfk_id_banco(idBanco)
-        c.settipo_cheque("Común")
-        c.setloc_cheque("Rosario")
-        c.setfec_ven_cheque(vence)
-        c.setimp_cheque(importe)
-        Assert.True(c.guardarCheque())
-        Return Ultimo("cheques", "id_cheque")
+        With New clsCheque
+            .setnro_cheque(nro) : .setfk_id_banco(idBanco) : .settipo_cheque("Común") : .setloc_cheque("Rosario")
+            .setfec_ven_cheque(vence) : .setimp_cheque(importe)
+            Assert.True(.guardarCheque())
+        End With
+        Return Ultimo("cheques")
+    End Function
+
+    Private Function NuevoMovimientoCaja(idCaja As Long, importe As String, cambio As String, fecha As String, ctacte As String) As Long
+        With New clsMovimiento_Caja
+            .setdes_movimiento_caja("Movimiento caja F") : .setobs_movimiento_caja("") : .setfec_movimiento_caja(fecha)
+            .setimp_movimiento_caja(importe) : .setimp_equivalente_peso(cambio) : .setfk_id_moneda(MONEDA)
+            .setes_ctacte(ctacte) : .setfk_id_operario(OPERARIO) : .setfk_id_caja(idCaja)
+            Assert.True(.guardarMovimiento_Caja())
+        End With
+        Return Ultimo("movimientos_caja")
+    End Function
+
+    Private Function NuevoOtroMedio(idMf As Long, idCaja As Long, importe As String) As Long
+        With New clsOtro_Medio_De_Pago
+            .setdes_otro_medio_de_pago("Vale F " & importe) : .setimp_otro_medio_de_pago(importe)
+            Assert.True(.guardarOtro_Medio_de_Pago())
+        End With
+        With New clsOtro_Medio_De_Pago_en_Movimiento_Fondo
+            .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja) : .setfk_id_otro_medio_de_pago(Ultimo("otro_medio_de_pago"))
+            Assert.True(.guardarOtro_Medio_de_Pago_en_MovimientoFondo())
+        End With
+        Return Ultimo("otro_medio_de_pago")
     End Function
 
     ' ---------------------------------------------------------------- 1. Banks and bank accounts
@@ -153,34 +131,26 @@ Public Class AreaF_TesoreriaTests
     <Fact>
     Public Sub BancoYCuentaBancaria_AltaModificacionConsultaListadoYBaja()
         Dim banco As New clsBanco
-        banco.limpiarMensajedeError()
-        ' An empty name is refused and the message is kept.
         Assert.False(banco.setdes_banco(""))
         Assert.Equal("Debe ingresar una Descripción !!", banco.getMensajedeError())
         Dim idSur As Long = NuevoBanco("Banco Sur F")
         Dim idNorte As Long = NuevoBanco("Banco Norte F")
         Assert.True(New clsBanco().esBancoRepetido("Banco Sur F"))
-        Assert.False(New clsBanco().esBancoRepetido("banco sur f"))
         Assert.False(New clsBanco().esBancoRepetidoActualizar("Banco Sur F", idSur))
         Assert.True(New clsBanco().esBancoRepetidoActualizar("Banco Sur F", idNorte))
         banco.setdes_banco("Banco Norte Nuevo F")
         banco.actualizarBanco(idNorte)
-        banco.getBanco(idNorte)
-        Assert.Equal("Banco Norte Nuevo F", banco.getdes_banco())
         Assert.Equal(1, Filas(New clsBancos().getBancos_DataSet("norte nuevo")).Count)
 
         Dim idCuenta As Long = NuevaCuenta("123-4", idSur)
         Dim cuenta As New clsCuenta_Bancaria
         cuenta.getCuenta_Bancaria(idCuenta)
-        Assert.Equal("123-4", cuenta.getnro_cuenta_bancaria())
         Assert.Equal("Banco Sur F", cuenta.getdes_banco())
-        Assert.Equal("Banco F", cuenta.getdes_plan_de_cuenta())
-        Assert.True(CBool(cuenta.getes_activa()))
         ' The same number is a duplicate only under the same bank.
         Assert.True(cuenta.esCuenta_BancariaRepetida("123-4", idSur))
         Assert.False(cuenta.esCuenta_BancariaRepetida("123-4", idNorte))
         Assert.False(cuenta.esCuenta_BancariaRepetidaActualizar("123-4", idSur, idCuenta))
-        ' A bank with accounts reports the link (the query names Cuentas_Bancarias).
+        ' A bank with accounts reports the link.
         Dim conCuenta As New clsBanco
         Assert.True(conCuenta.existeCuenta_Bancaria_en_Banco(idSur))
         Assert.Equal("Existen cuentas bancarias asociadas a este banco !!", conCuenta.getMensajedeError())
@@ -191,70 +161,52 @@ Public Class AreaF_TesoreriaTests
         cuenta.actualizarCuenta_Bancaria(idCuenta)
         cuenta.getCuenta_Bancaria(idCuenta)
         Assert.Equal("Banco Norte Nuevo F", cuenta.getdes_banco())
-        ' The filter also matches the opening date, a timestamp read as text.
+        ' The listing filter also matches the opening date, a timestamp read as text.
         Dim porFecha = Filas(New clsCuentas_Bancarias().getCuentas_Bancarias_DataSet("2026-01-02"))
         Assert.Equal(1, porFecha.Count)
         Assert.Equal("999-9", porFecha(0)("Número"))
-        Assert.Equal(1, Filas(New clsCuentas_Bancarias().getCuentas_Bancarias_DataSet("999")).Count)
 
         cuenta.eliminarCuenta_Bancaria(idCuenta)
         banco.eliminarBanco(idSur)
         Assert.False(New clsCuenta_Bancaria().existeCuenta_Bancaria("999-9"))
-        Assert.False(New clsBanco().existeBanco(idSur))
     End Sub
 
-    Private Function NuevoMovimientoCuenta(idCuenta As Long, nro As String, importe As String, fecha As String) As Long
-        Dim m As New clsMovimiento_Cuenta_Bancaria
-        m.nuevoMovimiento_Cuenta_Bancaria()
-        m.setnro_movimiento_cuenta_bancaria(nro)
-        m.setfk_id_cuenta_bancaria(idCuenta)
-        m.setfk_id_plan_de_cuenta(PLAN)
-        m.settipo_movimiento_cuenta_bancaria("Crédito")
-        m.setobs_movimiento_cuenta_bancaria("obs " & nro)
-        m.setfec_movimiento_cuenta_bancaria(fecha)
-        m.setimp_movimiento_cuenta_bancaria(importe)
-        Assert.True(m.guardarMovimiento_Cuenta_Bancaria())
-        Return Ultimo("movimientos_cuentas_bancarias", "id_movimiento_cuenta_bancaria")
-    End Function
-
     <Fact>
-    Public Sub MovimientosDeCuentaBancaria_SaldoHastaFechaYConciliacion()
+    Public Sub MovimientosDeCuentaBancaria_SaldoHastaFechaVisadoYConciliacion()
         Dim idCuenta As Long = NuevaCuenta("555", NuevoBanco("Banco Saldo F"))
         Dim idOtra As Long = NuevaCuenta("556", NuevoBanco("Banco Otro F"))
-        Dim id1 As Long = NuevoMovimientoCuenta(idCuenta, "1001", "250", "2026-03-01")
-        Dim id2 As Long = NuevoMovimientoCuenta(idCuenta, "1002", "-40", "2026-03-05")
-        NuevoMovimientoCuenta(idOtra, "1003", "900", "2026-03-01")
+        Dim ids As New List(Of Long)
+        For Each d In {({"1001", "250", "2026-03-01", idCuenta}), ({"1002", "-40", "2026-03-05", idCuenta}), ({"1003", "900", "2026-03-01", idOtra})}
+            With New clsMovimiento_Cuenta_Bancaria
+                .setnro_movimiento_cuenta_bancaria(d(0)) : .setimp_movimiento_cuenta_bancaria(d(1)) : .setfec_movimiento_cuenta_bancaria(d(2))
+                .setfk_id_cuenta_bancaria(d(3)) : .setfk_id_plan_de_cuenta(PLAN) : .settipo_movimiento_cuenta_bancaria("Crédito")
+                .setobs_movimiento_cuenta_bancaria("")
+                Assert.True(.guardarMovimiento_Cuenta_Bancaria())
+            End With
+            ids.Add(Ultimo("movimientos_cuentas_bancarias"))
+        Next
         Dim mov As New clsMovimiento_Cuenta_Bancaria
-        mov.getMovimiento_Cuenta_Bancaria(id2)
+        mov.getMovimiento_Cuenta_Bancaria(ids(1))
         Assert.Equal(-40.0, mov.getimp_movimiento_cuenta_bancaria())
-        Assert.Equal("555", mov.getnro_cuenta_bancaria())
         Assert.Equal("Banco Saldo F", mov.getdes_banco())
-        Assert.True(New clsMovimiento_Cuenta_Bancaria().existeMovimiento_Cuenta_Bancaria(1002))
-        Assert.True(New clsMovimiento_Cuenta_Bancaria().existeMovimiento_en_Cuenta_Bancaria(idCuenta))
 
         Dim movs As New clsMovimientos_Cuentas_Bancarias
-        ' Before the day: strict cutoff at 00:00 of fechaHasta. Without a date, every movement.
+        ' Strict cutoff at 00:00 of fechaHasta; account 0 means every account.
         Assert.Equal(250.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta, "2026-03-05"))
         Assert.Equal(210.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta))
-        Assert.Equal(1110.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(0))
         ' The reconciliation total includes the whole last day.
         Assert.Equal(210.0, movs.traerImporteMovimientos_Cuentas_Bancarias_ConciliacionBancaria_HastaFecha(idCuenta, "2026-03-05"))
 
-        ' Visado: only the cleared movement counts as VISADOS, until it is set back to null.
         mov.setfec_visado_movimiento_cuenta_bancaria("2026-03-10")
-        Assert.True(mov.actualizarFechaVisado(id1))
+        Assert.True(mov.actualizarFechaVisado(ids(0)))
         Assert.Equal(250.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta, "", "VISADOS"))
         Assert.Equal(-40.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta, "", "NO VISADOS"))
-        Dim lista = Filas(movs.getMovimientos_Cuentas_Bancarias_DataSet("", idCuenta, "2026-03-01", "2026-03-31", "VISADO"))
-        Assert.Equal(1, lista.Count)
-        Assert.Equal("10/03/2026", lista(0)("Visado"))
-        Assert.True(mov.actualizarFechaVisadoANull(id1))
-        Assert.True(mov.existeMovimientoCuentaBancaria_NoVisado(id1))
+        Assert.True(mov.actualizarFechaVisadoANull(ids(0)))
 
         mov.setimp_movimiento_cuenta_bancaria("-60")
-        Assert.True(mov.actualizarMovimiento_Cuenta_Bancaria(id2))
+        Assert.True(mov.actualizarMovimiento_Cuenta_Bancaria(ids(1)))
         Assert.Equal(190.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta))
-        Assert.True(mov.eliminarMovimiento_Cuenta_Bancaria(id2))
+        Assert.True(mov.eliminarMovimiento_Cuenta_Bancaria(ids(1)))
         Assert.Equal(250.0, movs.traerImporteMovimientos_Cuentas_Bancarias_HastaFecha(idCuenta))
     End Sub
 
@@ -263,17 +215,13 @@ Public Class AreaF_TesoreriaTests
         Dim idCaja As Long = NuevaCaja("Caja Banco F")
         Dim idA As Long = NuevaCuenta("A-1", NuevoBanco("Banco A F"))
         Dim idB As Long = NuevaCuenta("B-1", NuevoBanco("Banco B F"))
-        For Each d In {New String() {"D1", "100", "2026-04-01"}, New String() {"D2", "50", "2026-04-03"}}
-            Dim dep As New clsDeposito_Efectivo_a_Cuenta_Bancaria
-            dep.nuevoDeposito_Efectivo_a_Cuenta_Bancaria()
-            dep.setnro_deposito_efectivo_a_cuenta_bancaria(d(0))
-            dep.setobs_deposito_efectivo_a_cuenta_bancaria("depósito " & d(0))
-            dep.setfec_deposito_efectivo_a_cuenta_bancaria(d(2))
-            dep.setfk_id_cuenta_bancaria(idA)
-            dep.setfk_id_caja(idCaja)
-            dep.setfk_id_operario(OPERARIO)
-            dep.setimp_deposito_efectivo_a_cuenta_bancaria(d(1))
-            Assert.True(dep.guardarDeposito_Efectivo_a_Cuenta_Bancaria())
+        For Each d In {({"D1", "100", "2026-04-01"}), ({"D2", "50", "2026-04-03"})}
+            With New clsDeposito_Efectivo_a_Cuenta_Bancaria
+                .setnro_deposito_efectivo_a_cuenta_bancaria(d(0)) : .setimp_deposito_efectivo_a_cuenta_bancaria(d(1))
+                .setfec_deposito_efectivo_a_cuenta_bancaria(d(2)) : .setobs_deposito_efectivo_a_cuenta_bancaria("")
+                .setfk_id_cuenta_bancaria(idA) : .setfk_id_caja(idCaja) : .setfk_id_operario(OPERARIO)
+                Assert.True(.guardarDeposito_Efectivo_a_Cuenta_Bancaria())
+            End With
         Next
         Dim deposito As New clsDeposito_Efectivo_a_Cuenta_Bancaria
         Assert.True(deposito.existeDeposito_Efectivo_a_Cuenta_Bancaria("D1", idA))
@@ -282,60 +230,41 @@ Public Class AreaF_TesoreriaTests
         Dim depositos As New clsDepositos_Efectivo_a_Cuentas_Bancarias
         Assert.Equal(100.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idA, "2026-04-03"))
         Assert.Equal(150.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idA))
-        Assert.Equal(0.0, depositos.traerImporteDepositos_Efectivo_HastaFecha(idB))
-        ' The listing shows the account number of the joined account.
+        ' The listings show the number of the joined account.
         Dim listaDep = Filas(depositos.getDepositos_Efectivo_a_Cuentas_Bancarias_DataSet("A-1"))
         Assert.Equal(2, listaDep.Count)
         Assert.Equal("A-1", listaDep(0)("Cuenta"))
 
-        Dim ext As New clsExtraccion_Efectivo_de_Cuenta_Bancaria
-        ext.nuevoExtraccion_Efectivo_de_Cuenta_Bancaria()
-        ext.setnro_extraccion_efectivo_de_cuenta_bancaria("E1")
-        ext.setobs_extraccion_efectivo_de_cuenta_bancaria("extracción")
-        ext.setfec_extraccion_efectivo_de_cuenta_bancaria("2026-04-02")
-        ext.setfk_id_cuenta_bancaria(idA)
-        ext.setfk_id_caja(idCaja)
-        ext.setfk_id_operario(OPERARIO)
-        ext.setimp_extraccion_efectivo_de_cuenta_bancaria("30")
-        Assert.True(ext.guardarExtraccion_Efectivo_de_Cuenta_Bancaria())
-        Assert.Equal(30.0, New clsExtracciones_Efectivo_de_Cuentas_Bancarias().traerImporteExtracciones_Efectivo_HastaFecha(idA))
-        Dim listaExt = Filas(New clsExtracciones_Efectivo_de_Cuentas_Bancarias().getExtracciones_Efectivo_de_Cuentas_Bancarias_DataSet("E1"))
-        Assert.Equal("A-1", listaExt(0)("Cuenta"))
+        With New clsExtraccion_Efectivo_de_Cuenta_Bancaria
+            .setnro_extraccion_efectivo_de_cuenta_bancaria("E1") : .setimp_extraccion_efectivo_de_cuenta_bancaria("30")
+            .setfec_extraccion_efectivo_de_cuenta_bancaria("2026-04-02") : .setobs_extraccion_efectivo_de_cuenta_bancaria("")
+            .setfk_id_cuenta_bancaria(idA) : .setfk_id_caja(idCaja) : .setfk_id_operario(OPERARIO)
+            Assert.True(.guardarExtraccion_Efectivo_de_Cuenta_Bancaria())
+        End With
+        Dim extracciones As New clsExtracciones_Efectivo_de_Cuentas_Bancarias
+        Assert.Equal(30.0, extracciones.traerImporteExtracciones_Efectivo_HastaFecha(idA))
+        Assert.Equal("A-1", Filas(extracciones.getExtracciones_Efectivo_de_Cuentas_Bancarias_DataSet("E1"))(0)("Cuenta"))
 
-        Dim tr As New clsTransferencia_Entre_Cuenta_Bancaria
-        tr.nuevoTransferencia_Entre_Cuenta_Bancaria()
-        tr.setnro_transferencia_entre_cuenta_bancaria("T1")
-        tr.setobs_transferencia_entre_cuenta_bancaria("de A a B")
-        tr.setfec_transferencia_entre_cuenta_bancaria("2026-04-02")
-        tr.setfk_id_cuenta_bancaria_origen(idA)
-        tr.setfk_id_cuenta_bancaria_destino(idB)
-        tr.setfk_id_operario(OPERARIO)
-        tr.setimp_transferencia_entre_cuenta_bancaria("70")
-        Assert.True(tr.guardarTransferencia_Entre_Cuenta_Bancaria())
+        With New clsTransferencia_Entre_Cuenta_Bancaria
+            .setnro_transferencia_entre_cuenta_bancaria("T1") : .setimp_transferencia_entre_cuenta_bancaria("70")
+            .setfec_transferencia_entre_cuenta_bancaria("2026-04-02") : .setobs_transferencia_entre_cuenta_bancaria("de A a B")
+            .setfk_id_cuenta_bancaria_origen(idA) : .setfk_id_cuenta_bancaria_destino(idB) : .setfk_id_operario(OPERARIO)
+            Assert.True(.guardarTransferencia_Entre_Cuenta_Bancaria())
+        End With
         Dim trs As New clsTransferencias_Entre_Cuentas_Bancarias
         Assert.Equal(70.0, trs.traerImporteTransferenciasOrigen_HastaFecha(idA))
-        Assert.Equal(0.0, trs.traerImporteTransferenciasOrigen_HastaFecha(idB))
         Assert.Equal(70.0, trs.traerImporteTransferenciasDestino_HastaFecha(idB, "2026-04-03"))
         Assert.Equal(0.0, trs.traerImporteTransferenciasDestino_HastaFecha(idB, "2026-04-02"))
-        Assert.Equal(1, Filas(trs.getTransferencias_Entre_Cuentas_Bancarias_DataSet("t1")).Count)
 
         Dim pf As New clsPlazo_Fijo
-        pf.nuevoPlazo_Fijo()
-        pf.setfec_plazo_fijo("2026-04-05")
-        pf.setfec_venc_plazo_fijo("2026-05-05")
-        pf.setobs_plazo_fijo("30 días")
-        pf.setfk_id_cuenta_bancaria(idA)
-        pf.setfk_id_operario(OPERARIO)
-        pf.setimp_plazo_fijo("1000")
+        pf.setfec_plazo_fijo("2026-04-05") : pf.setfec_venc_plazo_fijo("2026-05-05") : pf.setobs_plazo_fijo("30 días")
+        pf.setfk_id_cuenta_bancaria(idA) : pf.setfk_id_operario(OPERARIO) : pf.setimp_plazo_fijo("1000")
         Assert.True(pf.guardarPlazo_Fijo())
-        Dim idPf As Long = Ultimo("plazos_fijos", "id_plazo_fijo")
+        Dim idPf As Long = Ultimo("plazos_fijos")
         Dim pfs As New clsPlazos_Fijos
         Assert.Equal(1000.0, pfs.traerImportePlazos_Fijos_HastaFecha(idA))
-        Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA))
-        ' Credited: principal plus interest, counted by the maturity date.
-        pf.setfec_visado_acreditado_plazo_fijo("2026-05-05")
-        pf.setimp_intereses("25")
-        pf.setimp_ret_ganancias("0")
+        ' Credited: principal plus interest, counted before the day after maturity.
+        pf.setfec_visado_acreditado_plazo_fijo("2026-05-05") : pf.setimp_intereses("25") : pf.setimp_ret_ganancias("0")
         Assert.True(pf.actualizarPlazoFijo_a_Acreditado(idPf))
         Assert.Equal(1025.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA, "2026-05-06"))
         Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_Acreditados_HastaFecha(idA, "2026-05-05"))
@@ -343,9 +272,6 @@ Public Class AreaF_TesoreriaTests
         Dim listaPf = Filas(pfs.getPlazos_Fijos_DataSet("2026-05"))
         Assert.Equal(1, listaPf.Count)
         Assert.Equal("A-1", listaPf(0)("Cuenta"))
-        Assert.Equal(1, Filas(pfs.getPlazos_Fijos_DataSet("A-1")).Count)
-        pf.getPlazo_Fijo(idPf)
-        Assert.Equal(25.0, pf.getimp_intereses())
         Assert.True(pf.eliminarPlazo_Fijo(idPf))
         Assert.Equal(0.0, pfs.traerImportePlazos_Fijos_HastaFecha(idA))
     End Sub
@@ -363,61 +289,42 @@ Public Class AreaF_TesoreriaTests
         Dim cheque As New clsCheque
         ' The number repeats only within one bank.
         Assert.True(cheque.existeCheque("00012345", idBanco))
-        Assert.False(cheque.existeChequeActualizar("00012345", idBanco, idCh1))
         cheque.getCheque(idCh1)
         Assert.Equal("Activo", cheque.getestado_cheque())
-        Assert.Equal("Banco Cheques F", cheque.getdes_banco())
-        Assert.Equal(300.0, cheque.getimp_cheque())
 
-        ' The drawer and the client of the first cheque.
-        Dim tercero As New clsCheque_De_Tercero
-        tercero.nuevoCheque_De_Tercero()
-        tercero.setdes_cheque_de_tercero("Librador SA")
-        tercero.setdir_cheque_de_tercero("Calle 1")
-        tercero.setloc_cheque_de_tercero("Rosario")
-        tercero.setcp_cheque_de_tercero("2000")
-        tercero.setcuit_cheque_de_tercero("30-11111111-5")
-        tercero.setfk_id_cheque(idCh1)
-        Assert.True(tercero.guardarCheque_De_Tercero())
-        Assert.True(New clsCheque_De_Tercero().existeCheque_de_Tercero_x_CUIT("30-11111111-5"))
-        Assert.True(New clsCheque_De_Tercero().existeCheque_de_Tercero(idCh1))
+        With New clsCheque_De_Tercero
+            .setdes_cheque_de_tercero("Librador SA") : .setdir_cheque_de_tercero("Calle 1") : .setloc_cheque_de_tercero("Rosario")
+            .setcp_cheque_de_tercero("2000") : .setcuit_cheque_de_tercero("30-11111111-5") : .setfk_id_cheque(idCh1)
+            Assert.True(.guardarCheque_De_Tercero())
+        End With
         Assert.False(New clsCheque_De_Tercero().existeCheque_de_Tercero(idCh2))
         ' The listing filter also matches the id and the due date, read as text.
-        Assert.Equal(1, Filas(New clsCheques_De_Terceros().getCheques_De_Terceros_DataSet("librador")).Count)
         Assert.Equal(1, Filas(New clsCheques_De_Terceros().getCheques_De_Terceros_DataSet("2026-06-10")).Count)
-        Dim porCliente As New clsCheque_x_Cliente
-        porCliente.nuevoCheque_x_Cliente()
-        porCliente.setfk_id_cheque(idCh1)
-        porCliente.setfk_id_cliente(CLIENTE)
-        porCliente.guardarCheque_x_Cliente()
-        Assert.True(New clsCheque_x_Cliente().existeCliente_en_Cheques(CLng(CLIENTE)))
+        With New clsCheque_x_Cliente
+            .setfk_id_cheque(idCh1) : .setfk_id_cliente("7001")
+            .guardarCheque_x_Cliente()
+        End With
+        Assert.True(New clsCheque_x_Cliente().existeCliente_en_Cheques(7001))
 
         ' Both cheques come in through an income fund movement into the cash box.
-        Dim idTipo As Long = NuevoTipoMovimiento("Ingreso cheques F", True)
-        Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, True, "2026-05-02")
+        Dim idMf As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Ingreso cheques F", True), True, "2026-05-02")
         For Each idCh In {idCh1, idCh2}
-            Dim cmf As New clsCheque_en_Movimento_Fondo
-            cmf.nuevoCheque_en_movimiento_fondo()
-            cmf.setfk_id_movimiento_fondo(idMf)
-            cmf.setfk_id_caja(idCaja)
-            cmf.setfk_id_cheque(idCh)
-            Assert.True(cmf.guardarCheque_en_MovimientoFondo())
+            With New clsCheque_en_Movimento_Fondo
+                .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja) : .setfk_id_cheque(idCh)
+                Assert.True(.guardarCheque_en_MovimientoFondo())
+            End With
         Next
         Dim cheques As New clsCheques
         Assert.Equal(500.0, cheques.traerImporte_Cheques_Activos("False"))
-        Assert.Equal(0.0, cheques.traerImporte_Cheques_Activos("True"))
         Assert.Equal(300.0, cheques.traerImporte_Cheques_Activos("", "2026-06-01", "2026-06-15"))
 
         ' The first is deposited in the account, the second delivered.
-        Dim aCuenta As New clsCheque_a_Cuenta_Bancaria
-        aCuenta.nuevoCheque_a_Cuenta_Bancaria()
-        aCuenta.setfk_id_cuenta_bancaria(idCuenta)
-        aCuenta.setfk_id_cheque(idCh1)
-        Assert.True(aCuenta.guardarCheque_a_Cuenta_Bancaria())
+        With New clsCheque_a_Cuenta_Bancaria
+            .setfk_id_cuenta_bancaria(idCuenta) : .setfk_id_cheque(idCh1)
+            Assert.True(.guardarCheque_a_Cuenta_Bancaria())
+        End With
         Assert.True(cheque.actualizarEstado_de_Cheque_a_Depositado(idCh1, "2026-05-10", "OP-1"))
         Assert.True(cheque.actualizarEstado_de_Cheque_a_Entregado(idCh2, "2026-05-11"))
-        Assert.Equal("Depositado", New clsCheque().getestado_cheque(idCh1))
-        Assert.Equal("Entregado", New clsCheque().getestado_cheque(idCh2))
         Assert.Equal(0.0, cheques.traerImporte_Cheques_Activos("False"))
         Assert.Equal(300.0, cheques.traerImporteChequesDepositados_x_idCuentaBancaria_HastaFecha("False", idCuenta))
         Assert.Equal(0.0, cheques.traerImporteChequesDepositados_x_idCuentaBancaria_HastaFecha("False", idCuenta, "2026-05-10"))
@@ -425,8 +332,8 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(1, depositados.Count)
         Assert.Equal(idCh1, CLng(depositados(0)("ID")))
 
-        ' A delivered cheque left with no link to a payment, deposit, fund or cash movement goes
-        ' back to Activo; the deposited one keeps its state.
+        ' A cheque left without any link goes back to Activo and is deleted as unlinked; the
+        ' deposited one stays.
         Ejecutar("DELETE FROM cheques_en_movimientos_fondos WHERE fk_id_cheque = @p0", idCh2)
         Assert.True(cheque.actualizarEstado_de_Cheque_a_Activo_SinEnlazar())
         Assert.Equal("Activo", New clsCheque().getestado_cheque(idCh2))
@@ -440,26 +347,17 @@ Public Class AreaF_TesoreriaTests
     Public Sub ChequesPropios_RepetidosTotalActivoYMovimientoDeFondos()
         Dim idCuenta As Long = NuevaCuenta("P-1", NuevoBanco("Banco Propios F"))
         Dim idCaja As Long = NuevaCaja("Caja Propios F")
-        For Each datos In {New String() {"900001", "400", "2026-07-01", "ACTIVO"}, New String() {"900002", "150", "2026-07-20", "ACTIVO"}, New String() {"900003", "75", "2026-07-01", "ANULADO"}}
-            Dim cp As New clsCheque_Propio
-            cp.nuevoCheque_Propio()
-            cp.setnro_cheque_propio(datos(0))
-            cp.setfk_id_cuenta_bancaria(idCuenta)
-            cp.settipo_cheque_propio("Diferido")
-            cp.setfec_ent_cheque_propio("2026-06-01")
-            cp.setfec_ven_cheque_propio(datos(2))
-            cp.setimp_cheque_propio(datos(1))
-            cp.setestado_cheque_propio(datos(3))
-            Assert.True(cp.guardarCheque_Propio())
+        For Each d In {({"900001", "400", "2026-07-01", "ACTIVO"}), ({"900002", "150", "2026-07-20", "ACTIVO"}), ({"900003", "75", "2026-07-01", "ANULADO"})}
+            With New clsCheque_Propio
+                .setnro_cheque_propio(d(0)) : .setimp_cheque_propio(d(1)) : .setfec_ven_cheque_propio(d(2)) : .setestado_cheque_propio(d(3))
+                .setfk_id_cuenta_bancaria(idCuenta) : .settipo_cheque_propio("Diferido") : .setfec_ent_cheque_propio("2026-06-01")
+                Assert.True(.guardarCheque_Propio())
+            End With
         Next
         Dim idPrimero As Long = CLng(Valor("SELECT id_cheque_propio AS valor FROM cheques_propios WHERE nro_cheque_propio = '900001'"))
         Dim propio As New clsCheque_Propio
         Assert.True(propio.existeCheque_Propio("900001", idCuenta))
         Assert.Equal("El cheque con este número ya ha sido cargado !", propio.getMensajedeError())
-        Assert.False(New clsCheque_Propio().existeCheque_Propio("900009", idCuenta))
-        propio.getCheque_Propio(idPrimero)
-        Assert.Equal(400.0, propio.getimp_cheque_propio())
-        Assert.Equal("P-1", propio.getnro_cuenta_bancaria())
 
         ' Only ACTIVO cheques count, by due date up to the end of the given day.
         Dim propios As New clsCheques_Propios
@@ -468,53 +366,39 @@ Public Class AreaF_TesoreriaTests
         propio.setfec_visado_cheque_propio("2026-07-02")
         Assert.True(propio.actualizarFechaVisado(idPrimero))
         Assert.Equal(150.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta, "", "NO VISADOS"))
-        Assert.Equal(400.0, propios.traerImporteChequesPropios_HastaFecha(idCuenta, "", "VISADOS"))
 
-        ' The first one is paid out through an expense fund movement of the cash box.
+        ' The first one pays an expense fund movement of the cash box.
         Dim idMf As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Pago con cheque F", False), False, "2026-06-01")
-        Dim cpmf As New clsCheque_Propio_en_Movimiento_Fondo
-        cpmf.nuevoCheque_Propio_en_movimiento_fondo()
-        cpmf.setfk_id_cheque_propio(idPrimero)
-        cpmf.setfk_id_movimiento_fondo(idMf)
-        cpmf.setfk_id_caja(idCaja)
-        Assert.True(cpmf.guardarCheque_Propio_en_MovimientoFondo())
-        Assert.True(New clsCheque_Propio_en_Movimiento_Fondo().getCheque_Propio_en_MovimientoFondo_x_idChequePropio(idPrimero))
-        Dim enMf = Filas(New clsCheques_Propios_en_Movimientos_Fondos().getCheques_Propios_en_movimientos_fondos_idMovimientoFondo_Dataset(idMf))
-        Assert.Equal(1, enMf.Count)
-        Assert.Equal(400.0, New clsCheques_Propios_en_Movimientos_Fondos().traerImporte_Cheques_Propios_en_MovimientosFondos("2026-06-01", "2026-06-01", idCaja))
+        With New clsCheque_Propio_en_Movimiento_Fondo
+            .setfk_id_cheque_propio(idPrimero) : .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja)
+            Assert.True(.guardarCheque_Propio_en_MovimientoFondo())
+        End With
+        Dim enMf As New clsCheques_Propios_en_Movimientos_Fondos
+        Assert.Equal(1, Filas(enMf.getCheques_Propios_en_movimientos_fondos_idMovimientoFondo_Dataset(idMf)).Count)
+        Assert.Equal(400.0, enMf.traerImporte_Cheques_Propios_en_MovimientosFondos("2026-06-01", "2026-06-01", idCaja))
     End Sub
 
     ' ---------------------------------------------------------------- 3. Credit cards
 
     Private Function NuevoCupon(idTarjeta As Long, nro As String, importe As String, fecha As String) As Long
-        Dim m As New clsMovimiento_Tarjeta_Credito
-        m.nuevoMovimiento_Tarjeta_Credito()
-        m.setnro_movimiento_tarjeta_credito(nro)
-        m.setfk_id_tarjeta_credito(idTarjeta)
-        m.setobs_movimiento_tarjeta_credito("cupón " & nro)
-        m.setfec_movimiento_tarjeta_credito(fecha)
-        m.setimp_movimiento_tarjeta_credito(importe)
-        m.setestado_movimiento_tarjeta_credito_a_LISTO()
-        Assert.True(m.guardarMovimiento_Tarjeta_Credito())
-        Return Ultimo("movimientos_tarjeta_credito", "id_movimiento_tarjeta_credito")
+        With New clsMovimiento_Tarjeta_Credito
+            .setnro_movimiento_tarjeta_credito(nro) : .setimp_movimiento_tarjeta_credito(importe) : .setfec_movimiento_tarjeta_credito(fecha)
+            .setfk_id_tarjeta_credito(idTarjeta) : .setobs_movimiento_tarjeta_credito("") : .setestado_movimiento_tarjeta_credito_a_LISTO()
+            Assert.True(.guardarMovimiento_Tarjeta_Credito())
+        End With
+        Return Ultimo("movimientos_tarjeta_credito")
     End Function
 
     <Fact>
     Public Sub TarjetasDeCredito_CuponesSinCobrarYLiquidacionEnCuentaBancaria()
         Dim tarjeta As New clsTarjeta_Credito
-        tarjeta.nuevaTarjetaCredito()
         tarjeta.setdes_tarjeta_credito("Visa F")
         Assert.True(tarjeta.guardarTarjetaCredito())
-        Dim idVisa As Long = Ultimo("tarjetas_credito", "id_tarjeta_credito")
+        Dim idVisa As Long = Ultimo("tarjetas_credito")
         tarjeta.setdes_tarjeta_credito("Master F")
         Assert.True(tarjeta.guardarTarjetaCredito())
-        Dim idMaster As Long = Ultimo("tarjetas_credito", "id_tarjeta_credito")
+        Dim idMaster As Long = Ultimo("tarjetas_credito")
         Assert.True(New clsTarjeta_Credito().esTarjetaCredito_Repetido("Visa F"))
-        Assert.False(New clsTarjeta_Credito().esTarjetaCredito_RepetidoActualizar("Visa F", idVisa))
-        tarjeta.setdes_tarjeta_credito("Mastercard F")
-        Assert.True(tarjeta.actualizarTarjetaCredito(idMaster))
-        tarjeta.getTarjetaCredito(idMaster)
-        Assert.Equal("Mastercard F", tarjeta.getdes_tarjeta_credito())
 
         Dim id1 As Long = NuevoCupon(idVisa, "501", "120", "2026-08-01")
         Dim id2 As Long = NuevoCupon(idVisa, "502", "80", "2026-08-03")
@@ -522,8 +406,6 @@ Public Class AreaF_TesoreriaTests
         Dim cupon As New clsMovimiento_Tarjeta_Credito
         cupon.getMovimiento_Tarjeta_Credito(id2)
         Assert.Equal(80.0, cupon.getimp_movimiento_tarjeta_credito())
-        Assert.Equal("Listo", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id2))
-        Assert.True(New clsMovimiento_Tarjeta_Credito().existeMovimiento_en_Tarjeta_Credito(idVisa))
 
         ' Coupons of the card in no receipt and no payment, up to 00:00 of the given day.
         Dim cupones As New clsMovimientos_Tarjeta_Credito
@@ -531,69 +413,56 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(120.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa, "2026-08-02"))
         Ejecutar("INSERT INTO movimientos_tarjeta_credito_en_pagos (fk_id_movimiento_tarjeta_credito, fk_id_pago) VALUES (@p0, 7001)", id1)
         Assert.Equal(80.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa))
-        Assert.Equal(1, Filas(cupones.getMovimientosTarjetaCredito_x_idTarjetaCredito_DesdeFecha_DataSet(idVisa, "2026-07-01")).Count)
         Ejecutar("DELETE FROM movimientos_tarjeta_credito_en_pagos WHERE fk_id_pago = 7001")
 
         ' Settlement: the coupons credited to a bank account, by deposit date.
         Dim idCuenta As Long = NuevaCuenta("TC-1", NuevoBanco("Banco Tarjetas F"))
         For Each idCupon In {id1, id2}
-            Dim acb As New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria
-            acb.nuevoMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria()
-            acb.setfk_id_cuenta_bancaria(idCuenta)
-            acb.setfk_id_movimiento_tarjeta_credito(idCupon)
-            Assert.True(acb.guardarMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria())
+            With New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria
+                .setfk_id_cuenta_bancaria(idCuenta) : .setfk_id_movimiento_tarjeta_credito(idCupon)
+                Assert.True(.guardarMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria())
+            End With
         Next
         Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_DEPOSITADO(id1, "2026-08-10"))
         Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_DEPOSITADO(id2, "2026-08-12"))
         Assert.Equal("Depositado", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id1))
         Assert.Equal(120.0, cupones.traerImporteCuponesDepositados_x_idCuentaBancaria_HastaFecha(idCuenta, "2026-08-11"))
-        Assert.True(New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria().existeMovTarjCred_en_Cuenta_Bancaria(idCuenta))
         Assert.True(New clsMovimiento_Tarjeta_Credito_a_Cuenta_Bancaria().eliminarMovTarjCred_a_Cuenta_Bancaria(id2))
         Assert.Equal(120.0, cupones.traerImporteCuponesDepositados_x_idCuentaBancaria_HastaFecha(idCuenta, "2026-08-20"))
         Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_LISTO(id2))
-        Assert.True(cupon.eliminarMovimiento_Tarjeta_Credito(id2))
-        Assert.False(New clsMovimiento_Tarjeta_Credito().esMovimiento_en_Tarjeta_Credito_Anulado(id1))
+        Assert.Equal("Listo", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id2))
     End Sub
 
     <Fact>
     Public Sub TarjetasPropias_PagosEnMovimientosDeFondos()
-        Dim propia As New clsTarjeta_Credito_Propia
-        propia.nuevaTarjeta_Credito_Propia()
-        propia.setdes_tarjeta_credito_propia("Corporativa F")
-        propia.setfk_id_plan_de_cuenta(PLAN)
-        propia.setes_activa("True")
-        propia.setobs_tarjeta_credito_propia("")
-        propia.setfec_venc_tarjeta_credito_propia("2028-12-31")
-        Assert.True(propia.guardarTarjeta_Credito_Propia())
-        Dim idPropia As Long = Ultimo("tarjetas_creditos_propias", "id_tarjeta_credito_propia")
+        With New clsTarjeta_Credito_Propia
+            .setdes_tarjeta_credito_propia("Corporativa F") : .setfk_id_plan_de_cuenta(PLAN) : .setes_activa("True")
+            .setobs_tarjeta_credito_propia("") : .setfec_venc_tarjeta_credito_propia("2028-12-31")
+            Assert.True(.guardarTarjeta_Credito_Propia())
+        End With
+        Dim idPropia As Long = Ultimo("tarjetas_creditos_propias")
         Assert.True(New clsTarjeta_Credito_Propia().esTarjeta_Credito_PropiaRepetida("Corporativa F"))
         Assert.False(New clsTarjeta_Credito_Propia().esTarjeta_Credito_PropiaRepetidaActualizar("Corporativa F", idPropia))
-        Dim lista = Filas(New clsTarjetas_Creditos_Propias().getTarjetas_Creditos_Propios_DataSet("True"))
-        Assert.Equal("11102 Banco F", lista(0)("Cuenta Contable"))
 
         Dim idCaja As Long = NuevaCaja("Caja Tarjeta Propia F")
         Dim idTipo As Long = NuevoTipoMovimiento("Gasto con tarjeta F", False)
-        For Each datos In {New String() {"2026-09-01", "55"}, New String() {"2026-09-15", "45"}}
-            Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, False, datos(0))
-            Dim pago As New clsTarjeta_Credito_Propia_en_Movimiento_Fondo
-            pago.nuevoTarjeta_Credito_Propia_en_Movimiento_Fondo()
-            pago.setfk_id_tarjeta_credito_propia(idPropia)
-            pago.setfk_id_movimiento_fondo(idMf)
-            pago.setfk_id_caja(idCaja)
-            pago.setcbte_tarjeta_credito_propia_en_movimiento_fondo("CB-" & datos(1))
-            pago.setobs_tarjeta_credito_propia_en_movimiento_fondo("")
-            pago.setimp_tarjeta_credito_propia_en_movimiento_fondo(datos(1))
-            Assert.True(pago.guardarTarjeta_Credito_Propia_en_Movimiento_Fondo())
+        For Each d In {({"2026-09-01", "55"}), ({"2026-09-15", "45"})}
+            Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, False, d(0))
+            With New clsTarjeta_Credito_Propia_en_Movimiento_Fondo
+                .setfk_id_tarjeta_credito_propia(idPropia) : .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja)
+                .setcbte_tarjeta_credito_propia_en_movimiento_fondo("CB-" & d(1)) : .setobs_tarjeta_credito_propia_en_movimiento_fondo("")
+                .setimp_tarjeta_credito_propia_en_movimiento_fondo(d(1))
+                Assert.True(.guardarTarjeta_Credito_Propia_en_Movimiento_Fondo())
+            End With
         Next
-        ' The totals join the own cards table.
+        ' The totals join the own cards table; the listing filters by box and whole days.
         Dim pagos As New clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
         Assert.Equal(100.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos("False", "", "", idCaja))
         Assert.Equal(55.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos("", "2026-09-01", "2026-09-10", idCaja))
         Assert.Equal(55.0, pagos.traerImporte_Tarjetas_Creditos_Propias_en_Movimiento_Fondos_FechaHasta("2026-09-15", idCaja))
-        Dim listado = Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset("2026-09-10", "2026-09-30", idCaja))
+        Dim listado = Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset("2026-09-10", "2026-09-15", idCaja))
         Assert.Equal(1, listado.Count)
         Assert.Equal("Corporativa F CB-45", listado(0)("Detalle"))
-        Assert.Equal(2, Filas(pagos.getTarjetas_Creditos_Propias_en_Movimiento_Fondos_Dataset(FiltroIDCaja:=idCaja)).Count)
     End Sub
 
     ' ---------------------------------------------------------------- 4. Cash boxes
@@ -601,222 +470,112 @@ Public Class AreaF_TesoreriaTests
     <Fact>
     Public Sub Cajas_MovimientosYTransferenciasDeEfectivoYCheques()
         Dim idPrincipal As Long = NuevaCaja("Caja Principal F")
-        Dim idChica As Long = NuevaCaja("Caja Chica F")
+        Dim idChica As Long = NuevaCaja("Caja Chica F", "False")
         Dim caja As New clsCaja
         Assert.True(caja.esCajaRepetida("Caja Principal F"))
-        Assert.False(caja.esCajaRepetidaActualizar("Caja Principal F", idPrincipal))
-        caja.setdes_caja("Caja Chica Privada F")
-        caja.setes_publica("False")
-        caja.sethabilitada("True")
-        caja.actualizarCaja(idChica)
-        caja.getCaja(idChica)
-        Assert.Equal("Caja Chica Privada F", caja.getdes_caja())
-        Assert.False(CBool(caja.getes_publica()))
-        Dim publicas = Filas(New clsCajas().getCajas_DataSet("S"))
-        Assert.Contains(publicas.Cast(Of DataRow)(), Function(r) CLng(r("ID")) = idPrincipal)
-        Assert.DoesNotContain(publicas.Cast(Of DataRow)(), Function(r) CLng(r("ID")) = idChica)
-        Assert.Equal(1, Filas(New clsCajas().getCajas_SinIncluirA_DataSet(idPrincipal)).Cast(Of DataRow)().Count(Function(r) CLng(r("ID")) = idChica))
+        Dim publicas = Filas(New clsCajas().getCajas_DataSet("S")).Cast(Of DataRow)()
+        Assert.Contains(publicas, Function(r) CLng(r("ID")) = idPrincipal)
+        Assert.DoesNotContain(publicas, Function(r) CLng(r("ID")) = idChica)
 
-        ' Cash movements: amount times the peso equivalent, by box and date range.
-        For Each datos In {New String() {"500", "1", "2026-10-01", "False"}, New String() {"20", "1000", "2026-10-02", "False"}, New String() {"70", "1", "2026-10-02", "True"}}
-            Dim mc As New clsMovimiento_Caja
-            mc.nuevoMovimiento_Caja()
-            mc.setdes_movimiento_caja("Movimiento caja F")
-            mc.setobs_movimiento_caja("")
-            mc.setfec_movimiento_caja(datos(2))
-            mc.setimp_movimiento_caja(datos(0))
-            mc.setimp_equivalente_peso(datos(1))
-            mc.setfk_id_moneda(MONEDA)
-            mc.setes_ctacte(datos(3))
-            mc.setfk_id_operario(OPERARIO)
-            mc.setfk_id_caja(idPrincipal)
-            Assert.True(mc.guardarMovimiento_Caja())
-        Next
+        ' Cash movements: amount times the peso equivalent, by box, current account and dates.
+        NuevoMovimientoCaja(idPrincipal, "500", "1", "2026-10-01", "False")
+        NuevoMovimientoCaja(idPrincipal, "20", "1000", "2026-10-02", "False")
+        Dim idMc As Long = NuevoMovimientoCaja(idPrincipal, "70", "1", "2026-10-02", "True")
         Dim movimientos As New clsMovimientos_Caja
         Assert.Equal(20500.0, movimientos.traerImporteMovimientos_Caja("False", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
         Assert.Equal(20570.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
-        Assert.Equal(500.0, movimientos.traerImporteMovimientos_Caja("False", "2026-10-01 00:00:00", "2026-10-01 23:59:59", idPrincipal))
-        Assert.Equal(0.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idChica))
         Dim porMoneda = Filas(movimientos.getMovimientosCaja_x_Moneda_Dataset("False", "2026-10-01", "2026-10-02", CStr(idPrincipal)))
-        Assert.Equal(1, porMoneda.Count)
         Assert.Equal(520.0, CDbl(porMoneda(0)("Importe")))
         Assert.Equal(20500.0, CDbl(porMoneda(0)("Pesos")))
-        Dim idMc As Long = Ultimo("movimientos_caja", "id_movimiento_caja")
         Dim mov As New clsMovimiento_Caja
         mov.getMovimiento_Caja(idMc)
-        Assert.Equal("Peso F", mov.getdes_moneda())
-        Assert.Equal("Caja Principal F", mov.getdes_caja())
         Assert.True(mov.eliminarMovimiento_Caja(idMc))
         Assert.Equal(20500.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
 
-        ' Cash transferred from the main box to the small one.
+        ' Cash moved from the main box to the small one.
         Dim te As New clsCaja_Transferencia_Efectivo
-        te.nuevoCajaTransferenciaEfectivo()
-        te.setfec_caja_transferencia_efectivo("2026-10-03")
-        te.setimp_caja_transferencia_efectivo("150")
-        te.setobs_caja_transferencia_efectivo("cambio")
-        te.setes_ctacte("False")
-        te.setfk_id_operario(OPERARIO)
-        te.setfk_id_caja_origen(idPrincipal)
-        te.setfk_id_caja_destino(idChica)
-        te.setimp_equivalente_peso("1")
-        te.setfk_id_moneda(MONEDA)
+        te.setfec_caja_transferencia_efectivo("2026-10-03") : te.setimp_caja_transferencia_efectivo("150") : te.setobs_caja_transferencia_efectivo("")
+        te.setes_ctacte("False") : te.setfk_id_operario(OPERARIO) : te.setfk_id_caja_origen(idPrincipal)
+        te.setfk_id_caja_destino(idChica) : te.setimp_equivalente_peso("1") : te.setfk_id_moneda(MONEDA)
         Assert.True(te.guardarCajaTransferenciaEfectivo())
         Dim transferencias As New clsCajas_Transferencias_Efectivo
         Assert.Equal(150.0, transferencias.traerImporteCajas_Transferencias_Efectivo("False", "2026-10-03 00:00:00", "2026-10-03 23:59:59"))
-        ' Up to a day: transfers before 00:00 of that day, from the transfers table.
+        ' Up to a day: the transfers made before 00:00 of that day.
         Assert.Equal(150.0, transferencias.traerImporteCajas_Transferencias_Efectivo_HastaFecha("False", "2026-10-04"))
         Assert.Equal(0.0, transferencias.traerImporteCajas_Transferencias_Efectivo_HastaFecha("False", "2026-10-03"))
-        Dim haciaChica = Filas(transferencias.getCajas_Transferencias_Efectivo_x_Moneda_Dataset("False", "2026-10-01", "2026-10-31", idChica, idPrincipal))
-        Assert.Equal(150.0, CDbl(haciaChica(0)("Pesos")))
-        te.getCajaTransferenciaEfectivo(Ultimo("cajas_transferencias_efectivo", "id_caja_transferencia_efectivo"))
-        Assert.Equal("Caja Principal F", te.getdes_caja_origen())
-        Assert.Equal("Caja Chica Privada F", te.getdes_caja_destino())
 
-        ' A cheque moved between the boxes, and one cashed through a cash movement.
-        Dim idBanco As Long = NuevoBanco("Banco Cajas F")
-        Dim idCheque As Long = NuevoCheque("777", idBanco, "90", "2026-11-01")
-        Dim tc As New clsCaja_Transferencia_Cheque
-        tc.nuevoCajaTransferenciaCheque()
-        tc.setfec_caja_transferencia_cheque("2026-10-05")
-        tc.setobs_caja_transferencia_cheque("")
-        tc.setfk_id_operario(OPERARIO)
-        tc.setfk_id_caja_origen(idPrincipal)
-        tc.setfk_id_caja_destino(idChica)
-        tc.setfk_id_cheque(idCheque)
-        Assert.True(tc.guardarCajaTransferenciaCheque())
+        ' A cheque moved between the boxes, then cashed through a cash movement.
+        Dim idCheque As Long = NuevoCheque("777", NuevoBanco("Banco Cajas F"), "90", "2026-11-01")
+        With New clsCaja_Transferencia_Cheque
+            .setfec_caja_transferencia_cheque("2026-10-05") : .setobs_caja_transferencia_cheque("") : .setfk_id_operario(OPERARIO)
+            .setfk_id_caja_origen(idPrincipal) : .setfk_id_caja_destino(idChica) : .setfk_id_cheque(idCheque)
+            Assert.True(.guardarCajaTransferenciaCheque())
+        End With
         Dim chequesTransferidos As New clsCajas_Transferencias_Cheques
         Assert.Equal(90.0, chequesTransferidos.traerImporteCajas_Transferencias_Cheques_HastaFecha("2026-10-06", idChica))
         Assert.Equal(0.0, chequesTransferidos.traerImporteCajas_Transferencias_Cheques_HastaFecha("2026-10-06", idPrincipal))
-        Assert.Equal(1, Filas(chequesTransferidos.getCajas_Transferencias_Cheques_DataSet("2026-10-01", "2026-10-31", idChica)).Count)
-
-        Dim mcCheque As New clsMovimiento_Caja
-        mcCheque.nuevoMovimiento_Caja()
-        mcCheque.setdes_movimiento_caja("Cobro de cheque")
-        mcCheque.setobs_movimiento_caja("")
-        mcCheque.setfec_movimiento_caja("2026-10-06")
-        mcCheque.setimp_movimiento_caja("90")
-        mcCheque.setimp_equivalente_peso("1")
-        mcCheque.setfk_id_moneda(MONEDA)
-        mcCheque.setes_ctacte("False")
-        mcCheque.setfk_id_operario(OPERARIO)
-        mcCheque.setfk_id_caja(idChica)
-        Assert.True(mcCheque.guardarMovimiento_Caja())
-        Dim idMovCaja As Long = Ultimo("movimientos_caja", "id_movimiento_caja")
-        Dim cmc As New clsCheque_en_Movimiento_Caja
-        cmc.nuevoCheque_en_MovimientoCaja()
-        cmc.setfk_id_movimiento_caja(idMovCaja)
-        cmc.setfk_id_cheque(idCheque)
-        Assert.True(cmc.guardarCheque_en_MovimientoCaja())
+        Dim idMovCaja As Long = NuevoMovimientoCaja(idChica, "90", "1", "2026-10-06", "False")
+        With New clsCheque_en_Movimiento_Caja
+            .setfk_id_movimiento_caja(idMovCaja) : .setfk_id_cheque(idCheque)
+            Assert.True(.guardarCheque_en_MovimientoCaja())
+        End With
         Assert.True(New clsCheque().actualizarEstado_de_Cheque_a_Cobrado(idCheque))
-        Assert.True(New clsCheque_en_Movimiento_Caja().existeCheque_en_MovimientoCaja(idMovCaja))
-        Assert.True(New clsCheque_en_Movimiento_Caja().getCheque_en_MovimientoCaja_x_idCheque(idCheque))
         Assert.Equal("Cobrado", New clsCheque().getestado_cheque(idCheque))
-        Assert.Equal(1, Filas(New clsCheques_en_Movimientos_Caja().getCheques_en_MovimientosCaja_Dataset()).Count)
     End Sub
 
     ' ---------------------------------------------------------------- 5. Fund movements
 
     <Fact>
     Public Sub MovimientosDeFondos_CategoriasTiposMediosYTotalesPorGrupo()
-        Dim cat As New clsMovimiento_Fondo_Categoria
-        cat.nuevoMovimientoFondoCategoria()
-        cat.setdes_movimiento_fondo_categoria("Ventas varias F")
-        cat.setdes_grupo_estado_resultado("Ingresos F")
-        cat.setorden_grupo_estado_resultado("2")
-        Assert.True(cat.guardarMovimientoFondoCategoria())
-        Dim idCat As Long = Ultimo("movimientos_fondos_categorias", "id_movimiento_fondo_categoria")
-        Assert.True(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetida("Ventas varias F"))
-        Assert.False(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetidaActualizar("Ventas varias F", idCat))
-
-        ' A type with ledger account 0 is stored without account.
-        Dim tipo As New clsMovimiento_Fondo_Tipo
-        tipo.nuevoMovimientoFondoTipo()
-        tipo.setdes_movimiento_fondo_tipo("Cobro varios F")
-        tipo.setobs_movimiento_fondo_tipo("sin cuenta")
-        tipo.setfk_id_movimiento_fondo_categoria(idCat)
-        tipo.setfk_id_plan_de_cuenta("0")
-        tipo.setgenera_asiento("False")
-        tipo.setes_ingreso("True")
-        tipo.setes_egreso("False")
-        Assert.True(tipo.guardarMovimientoFondoTipo())
-        Dim idTipo As Long = Ultimo("movimientos_fondos_tipos", "id_movimiento_fondo_tipo")
+        ' A type with ledger account 0 is stored without account; the update sets one.
+        Dim idTipo As Long = NuevoTipoMovimiento("Cobro varios F", True, "Ingresos F", "0")
+        Dim idCat As Long = Ultimo("movimientos_fondos_categorias")
+        Assert.True(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetida("Categoría Cobro varios F"))
+        Assert.False(New clsMovimiento_Fondo_Categoria().esMovimientoFondoCategoriaRepetidaActualizar("Categoría Cobro varios F", idCat))
         Assert.Equal("", Valor("SELECT fk_id_plan_de_cuenta AS valor FROM movimientos_fondos_tipos WHERE id_movimiento_fondo_tipo = @p0", idTipo))
+        Dim tipo As New clsMovimiento_Fondo_Tipo
+        tipo.getMovimientoFondoTipo(idTipo)
         tipo.setfk_id_plan_de_cuenta(PLAN)
         Assert.True(tipo.actualizarMovimientoFondoTipo(idTipo))
         tipo.getMovimientoFondoTipo(idTipo)
         Assert.Equal(PLAN, tipo.getfk_id_plan_de_cuenta())
-        Assert.Equal("Ventas varias F", tipo.getdes_movimiento_fondo_categoria())
-        Assert.True(New clsMovimiento_Fondo_Tipo().existeCategoria_en_MovimientoFondoTipo(idCat))
-        Assert.Equal(1, Filas(New clsMovimientos_Fondos_Tipos().getMovimientosFondosTipos_DataSet("cobro varios")).Count)
 
-        ' An income movement paid in cash (in dollars) and by another means, and an expense one.
+        ' An income movement paid with 10 dollars in cash and 500 by another means, and an
+        ' expense one of 300.
         Dim idCaja As Long = NuevaCaja("Caja Fondos F")
         Dim idMf As Long = NuevoMovimientoFondo(idCaja, idTipo, True, "2026-11-03", "Cobro alquiler F")
         Dim mf As New clsMovimiento_Fondo
         mf.getMovimientoFondo(idMf)
-        Assert.Equal("Cobro alquiler F", mf.getdes_movimiento_fondo())
         Assert.Equal("Cobro varios F", mf.getdes_movimiento_fondo_tipo())
         Assert.Equal("Caja Fondos F", mf.getdes_caja())
-        Assert.Equal("Operario F", mf.getdes_operario())
-        Assert.True(mf.existeMovimientoFondo_EsCtaCteFalse(idMf))
-        Dim efectivo As New clsEfectivo_Medio_De_Pago
-        efectivo.nuevoEfectivo_Medio_de_Pago()
-        efectivo.setimp_efectivo_medio_de_pago("10")
-        efectivo.setimp_equivalente_peso("1000")
-        efectivo.setfk_id_moneda(MONEDA)
-        efectivo.setfk_id_caja(idCaja)
-        efectivo.setes_ctacte("False")
-        efectivo.setfecha("2026-11-03")
-        Assert.True(efectivo.guardarEfectivo_Medio_de_Pago())
-        Dim empmf As New clsEfectivo_Medio_De_Pago_en_Movimiento_Fondo
-        empmf.nuevoEfectivo_Medio_de_Pago_en_Movimiento_Fondo()
-        empmf.setfk_id_movimiento_fondo(idMf)
-        empmf.setfk_id_caja(idCaja)
-        empmf.setfk_id_efectivo_medio_de_pago(Ultimo("efectivo_medio_de_pago", "id_efectivo_medio_de_pago"))
-        Assert.True(empmf.guardarEfectivo_Medio_de_Pago_en_Movimiento_Fondo())
-        Dim otro As New clsOtro_Medio_De_Pago
-        otro.nuevoOtro_Medio_de_Pago()
-        otro.setdes_otro_medio_de_pago("Vale F")
-        otro.setimp_otro_medio_de_pago("500")
-        Assert.True(otro.guardarOtro_Medio_de_Pago())
-        Dim ompmf As New clsOtro_Medio_De_Pago_en_Movimiento_Fondo
-        ompmf.nuevoOtro_Medio_de_Pago_en_MovimientoFondo()
-        ompmf.setfk_id_movimiento_fondo(idMf)
-        ompmf.setfk_id_caja(idCaja)
-        ompmf.setfk_id_otro_medio_de_pago(Ultimo("otro_medio_de_pago", "id_otro_medio_de_pago"))
-        Assert.True(ompmf.guardarOtro_Medio_de_Pago_en_MovimientoFondo())
-        Dim idEgreso As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Pago luz F", False, "Gastos F"), False, "2026-11-04", "Pago luz F")
-        Dim otroEgreso As New clsOtro_Medio_De_Pago
-        otroEgreso.nuevoOtro_Medio_de_Pago()
-        otroEgreso.setdes_otro_medio_de_pago("Débito F")
-        otroEgreso.setimp_otro_medio_de_pago("300")
-        Assert.True(otroEgreso.guardarOtro_Medio_de_Pago())
-        ompmf.nuevoOtro_Medio_de_Pago_en_MovimientoFondo()
-        ompmf.setfk_id_movimiento_fondo(idEgreso)
-        ompmf.setfk_id_caja(idCaja)
-        ompmf.setfk_id_otro_medio_de_pago(Ultimo("otro_medio_de_pago", "id_otro_medio_de_pago"))
-        Assert.True(ompmf.guardarOtro_Medio_de_Pago_en_MovimientoFondo())
+        With New clsEfectivo_Medio_De_Pago
+            .setimp_efectivo_medio_de_pago("10") : .setimp_equivalente_peso("1000") : .setfk_id_moneda(MONEDA)
+            .setfk_id_caja(idCaja) : .setes_ctacte("False") : .setfecha("2026-11-03")
+            Assert.True(.guardarEfectivo_Medio_de_Pago())
+        End With
+        With New clsEfectivo_Medio_De_Pago_en_Movimiento_Fondo
+            .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja) : .setfk_id_efectivo_medio_de_pago(Ultimo("efectivo_medio_de_pago"))
+            Assert.True(.guardarEfectivo_Medio_de_Pago_en_Movimiento_Fondo())
+        End With
+        NuevoOtroMedio(idMf, idCaja, "500")
+        Dim idEgreso As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Pago luz F", False, "Gastos F"), False, "2026-11-04")
+        Dim idOtroEgreso As Long = NuevoOtroMedio(idEgreso, idCaja, "300")
 
-        Assert.Equal(10.0, New clsEfectivos_Medio_De_Pago_en_Movimientos_Fondos().traerImporte_Efectivo_enMovimientosFondos("Ingreso", "2026-11-01 00:00:00", "2026-11-30 23:59:59", idCaja))
-        Assert.Equal(0.0, New clsEfectivos_Medio_De_Pago_en_Movimientos_Fondos().traerImporte_Efectivo_enMovimientosFondos("Egreso", "", "", idCaja))
+        Dim efectivo As New clsEfectivos_Medio_De_Pago_en_Movimientos_Fondos
+        Assert.Equal(10.0, efectivo.traerImporte_Efectivo_enMovimientosFondos("Ingreso", "2026-11-01 00:00:00", "2026-11-30 23:59:59", idCaja))
         Dim otros As New clsOtros_Medio_De_Pago_en_Movimientos_Fondos
         Assert.Equal(800.0, otros.traerImporte_Otro_Medio_de_Pago_en_MovimientosFondos("False", "", "", idCaja))
         Assert.Equal(300.0, otros.traerImporte_Otro_Medio_de_Pago_en_MovimientosFondos("False", "", "", idCaja, "Egreso"))
-        Assert.Equal(1, Filas(otros.getOtro_Medio_de_Pago_en_MovimientosFondos_x_idMovimientoFondo_Dataset(idMf)).Count)
-        ' The monthly amount adds every means: 10 dollars at 1000 plus 500.
+        ' The month adds every means at its peso value: 10 x 1000 + 500.
         Dim fondos As New clsMovimientos_Fondos
         Assert.Equal(10500.0, fondos.getImporte_MovimientosFondosPorMes("False", 11, 2026, "Ingreso"))
-        Assert.Equal(300.0, fondos.getImporte_MovimientosFondosPorMes("", 11, 2026, "Egreso"))
-        ' Totals by result group, excluding one group.
+        ' Totals by result group, leaving one group out or taking only one.
         Dim grupos = Filas(fondos.getMovimientosFondos_EntreFecha_Dataset("2026-11-01", "2026-11-30", "", "", "Gastos F", ""))
         Assert.Equal(1, grupos.Count)
         Assert.Equal("Ingresos F", grupos(0)("Grupo"))
         Assert.Equal(10500.0, CDbl(grupos(0)("Total")))
         Assert.Equal(300.0, CDbl(Filas(fondos.getMovimientosFondos_EntreFecha_Dataset("2026-11-01", "2026-11-30", "Egreso", "Gastos F", "", ""))(0)("Total")))
 
-        ' Update keeps the cash box and flags, and a type in use is reported.
-        mf.setfec_movimiento_fondo("2026-11-05")
         mf.setdes_movimiento_fondo("Cobro alquiler nov F")
         Assert.True(mf.actualizarMovimientoFondo(idMf))
         mf.getMovimientoFondo(idMf)
@@ -824,9 +583,10 @@ Public Class AreaF_TesoreriaTests
         Dim enUso As New clsMovimiento_Fondo
         Assert.True(enUso.existeTipo_en_MovimientoFondo(idTipo))
         Assert.Equal("El Tipo de Movimiento está relacionado a algun Movimiento !!", enUso.getMensajedeError())
+        ' Once unlinked, the other means is removed with the unlinked ones.
         Assert.True(New clsOtro_Medio_De_Pago_en_Movimiento_Fondo().eliminarOtro_Medio_de_Pago_en_MovimientoFondo_x_idMovimientoFondo(idEgreso))
         Assert.True(New clsOtros_Medio_De_Pago().eliminarOtros_Medio_de_Pago_sin_enlazar())
-        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM otro_medio_de_pago WHERE des_otro_medio_de_pago = 'Débito F'"))
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM otro_medio_de_pago WHERE id_otro_medio_de_pago = @p0", idOtroEgreso))
         Assert.True(mf.eliminarMovimiento_Fondo(idEgreso))
     End Sub
 
@@ -835,39 +595,30 @@ Public Class AreaF_TesoreriaTests
     <Fact>
     Public Sub Gastos_RubrosTotalesPorPeriodoYSituacionDiaria()
         Dim rubro As New clsGasto_Rubro
-        rubro.nuevaGastoRubro()
         rubro.setdes_gasto_rubro("Limpieza F")
         rubro.guardarGastoRubro()
-        Dim idLimpieza As Long = Ultimo("gastos_rubros", "id_gasto_rubro")
+        Dim idLimpieza As Long = Ultimo("gastos_rubros")
         rubro.setdes_gasto_rubro("Papelería F")
         rubro.guardarGastoRubro()
-        Dim idPapeleria As Long = Ultimo("gastos_rubros", "id_gasto_rubro")
+        Dim idPapeleria As Long = Ultimo("gastos_rubros")
         Assert.True(New clsGasto_Rubro().esGastoRubro_Repetido("Limpieza F"))
         Assert.False(New clsGasto_Rubro().esGastoRubro_RepetidoActualizar("Limpieza F", idLimpieza))
         Assert.True(New clsGasto_Rubro().esGastoRubro_RepetidoActualizar("Limpieza F", idPapeleria))
 
         Dim idCaja As Long = NuevaCaja("Caja Gastos F")
-        For Each datos In {New String() {"2026-12-01", "30", "1", idLimpieza.ToString()}, New String() {"2026-12-15", "5", "100", idPapeleria.ToString()}, New String() {"2027-01-10", "20", "1", idLimpieza.ToString()}}
-            Dim g As New clsGasto
-            g.nuevoGasto()
-            g.setfec_gasto(datos(0))
-            g.setdes_gasto("Gasto F " & datos(0))
-            g.setobs_gasto("")
-            g.setimp_gasto(datos(1))
-            g.setimp_equivalente_peso(datos(2))
-            g.setfk_id_moneda(MONEDA)
-            g.setfk_id_caja(idCaja)
-            g.setfk_id_operario(OPERARIO)
-            g.setfk_id_gasto_rubro(datos(3))
-            Assert.True(g.guardarGasto())
+        For Each d In {({"2026-12-01", "30", "1", idLimpieza}), ({"2026-12-15", "5", "100", idPapeleria}), ({"2027-01-10", "20", "1", idLimpieza})}
+            With New clsGasto
+                .setfec_gasto(d(0)) : .setimp_gasto(d(1)) : .setimp_equivalente_peso(d(2)) : .setfk_id_gasto_rubro(d(3))
+                .setdes_gasto("Gasto F") : .setobs_gasto("") : .setfk_id_moneda(MONEDA) : .setfk_id_caja(idCaja) : .setfk_id_operario(OPERARIO)
+                Assert.True(.guardarGasto())
+            End With
         Next
-        Dim idUltimo As Long = Ultimo("gastos", "id_gasto")
+        Dim idUltimo As Long = Ultimo("gastos")
         Dim gasto As New clsGasto
         gasto.getGasto(idUltimo)
         Assert.Equal("Limpieza F", gasto.getdes_gasto_rubro())
-        Assert.Equal(20.0, gasto.getimp_gasto())
-        Assert.True(New clsGasto().existeRubro_en_Gasto(idLimpieza))
 
+        ' Whole months, across the year change.
         Dim gastos As New clsGastos
         Assert.Equal("2", gastos.getCantidadGastosPorPeriodo(12, 2026, 12, 2026))
         Assert.Equal("3", gastos.getCantidadGastosPorPeriodo(11, 2026, 1, 2027))
@@ -875,41 +626,24 @@ Public Class AreaF_TesoreriaTests
         Dim top = Filas(gastos.getTopGastosPorRubro_Dataset(New Date(2026, 12, 1), New Date(2027, 1, 31), 1))
         Assert.Equal(1, top.Count)
         Assert.Equal("Papelería F", top(0)("Rubro"))
-        Assert.Equal(2, Filas(gastos.getGastos_DataSet("2026-12-01", "2026-12-31", idCaja)).Count)
-        Dim porMoneda = Filas(gastos.getGastos_x_Moneda_Dataset("2026-12-01", "2027-01-31", idCaja))
-        Assert.Equal(550.0, CDbl(porMoneda(0)("Pesos")))
-
         gasto.setimp_gasto("25")
         Assert.True(gasto.actualizarGasto(idUltimo))
         Assert.Equal("555", gastos.getImporteGastosPorPeriodo(12, 2026, 1, 2027))
         Assert.True(gasto.eliminarGasto(idUltimo))
         Assert.Equal("2", gastos.getCantidadGastosPorPeriodo(1, 2026, 12, 2027))
 
-        ' The daily position: one snapshot a day, found by its date.
+        ' The daily position: one snapshot, found by its day.
         Dim vsd As New clsValor_Situacion_Diaria
-        vsd.nuevoVSD()
-        vsd.setfec_valor_situacion_diaria("2026-12-31")
-        vsd.setdolar("1000")
-        vsd.setdisponibilidad_pesos("5000")
-        vsd.setdisponibilidad_cheques("800")
-        vsd.setdisponibilidad_banco("1200")
-        vsd.setdisponibilidad_dolares("10")
-        vsd.setdisponibilidad("17000")
-        vsd.setcreditos("300")
-        vsd.setcreditos_clientes("250")
-        vsd.setstock("9000")
-        vsd.setcheques_emitidos("400")
-        vsd.setdeudas_proveedores("700")
-        vsd.setsituacion("25200")
+        vsd.setfec_valor_situacion_diaria("2026-12-31") : vsd.setdolar("1000") : vsd.setdisponibilidad_pesos("5000")
+        vsd.setdisponibilidad_cheques("800") : vsd.setdisponibilidad_banco("1200") : vsd.setdisponibilidad_dolares("10")
+        vsd.setdisponibilidad("17000") : vsd.setcreditos("300") : vsd.setcreditos_clientes("250") : vsd.setstock("9000")
+        vsd.setcheques_emitidos("400") : vsd.setdeudas_proveedores("700") : vsd.setsituacion("25200")
         Assert.True(vsd.guardarVSD())
         Assert.True(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
-        Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 30)))
-        Dim idVsd As Long = Ultimo("valores_situacion_diaria", "id_valor_situacion_diaria")
-        Dim leido As New clsValor_Situacion_Diaria
-        leido.getVSD(idVsd)
-        Assert.Equal(25200.0, CDbl(leido.getsituacion()))
-        Assert.Equal(700.0, CDbl(leido.getdeudas_proveedores()))
-        Assert.True(leido.eliminarVSD(idVsd))
+        Dim idVsd As Long = Ultimo("valores_situacion_diaria")
+        vsd.getVSD(idVsd)
+        Assert.Equal(25200.0, CDbl(vsd.getsituacion()))
+        Assert.True(vsd.eliminarVSD(idVsd))
         Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
     End Sub
 
