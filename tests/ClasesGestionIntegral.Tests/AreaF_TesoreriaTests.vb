@@ -413,7 +413,13 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(120.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa, "2026-08-02"))
         Ejecutar("INSERT INTO movimientos_tarjeta_credito_en_pagos (fk_id_movimiento_tarjeta_credito, fk_id_pago) VALUES (@p0, 7001)", id1)
         Assert.Equal(80.0, cupones.traerImporteMovimientosTarjetaCredito_HastaFecha(idVisa))
+        ' The coupons paid to a supplier show its name.
+        Ejecutar("INSERT INTO proveedores (id_proveedor, raz_soc_proveedor) VALUES (7001, 'Proveedor F')")
+        Ejecutar("INSERT INTO pagos (id_pago, fk_id_proveedor) VALUES (7001, 7001)")
+        Assert.Equal("Proveedor F", Filas(cupones.getMovimientosTarjetaCredito_en_Pagos_x_idTarjetaCredito_DesdeFecha_DataSet(idVisa, "2026-07-01"))(0)("raz_soc_proveedor"))
         Ejecutar("DELETE FROM movimientos_tarjeta_credito_en_pagos WHERE fk_id_pago = 7001")
+        Ejecutar("DELETE FROM pagos WHERE id_pago = 7001")
+        Ejecutar("DELETE FROM proveedores WHERE id_proveedor = 7001")
 
         ' Settlement: the coupons credited to a bank account, by deposit date.
         Dim idCuenta As Long = NuevaCuenta("TC-1", NuevoBanco("Banco Tarjetas F"))
