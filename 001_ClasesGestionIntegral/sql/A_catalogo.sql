@@ -515,3 +515,5 @@ CREATE TABLE productos_x_promociones (
 
 -- added by area G for joins
 -- clsUtilidades.EnviarMail reads its SMTP settings from this single-row table.
+
+-- added by area F for joins

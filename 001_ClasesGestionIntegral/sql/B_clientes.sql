@@ -186,3 +186,7 @@ CREATE TABLE presupuestos (
     id_presupuesto BIGSERIAL PRIMARY KEY,
     fk_id_operario BIGINT
 );
+
+-- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area F for joins

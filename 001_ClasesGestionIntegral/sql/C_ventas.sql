@@ -271,10 +271,6 @@ CREATE TABLE tipos_documentos (
     en_uso BOOLEAN,
     can_caracteres_tipo_documento NUMERIC
 );
-CREATE TABLE cuentas_imputacion_items_ventas (
-    id_cuenta_imputacion_item_venta BIGSERIAL PRIMARY KEY,
-    des_cuenta_imputacion_item_venta TEXT
-);
 
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
@@ -287,3 +283,7 @@ CREATE TABLE cuentas_imputacion_items_ventas (
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area G for joins
+
+-- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area F for joins

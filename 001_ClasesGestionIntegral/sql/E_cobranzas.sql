@@ -129,3 +129,7 @@ CREATE TABLE ajustes_cuenta_corriente_clientes_en_recibos (
     fk_id_caja BIGINT,
     fk_id_comprobante_venta BIGINT
 );
+
+-- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area F for joins

@@ -186,3 +186,7 @@ CREATE TABLE garantias_items (
     fk_id_operario BIGINT,
     fk_id_garantia BIGINT
 );
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area F for joins
