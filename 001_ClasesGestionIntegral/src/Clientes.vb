@@ -302,10 +302,10 @@ Public Class clsClientes_Descuentos_x_Rubros
     Function MaximoValor() As String
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
-        query = "SELECT MAX(id_producto_descuento_x_rubro) AS idP FROM Productos_Descuentos_x_Rubros"
+        query = "SELECT MAX(id_cliente_descuento_x_rubro) AS idP FROM clientes_descuentos_x_rubros"
         conPostgreSQL.consultas(query)
         conPostgreSQL.closeConection()
-        Return conPostgreSQL.getCampo("idProducto")
+        Return conPostgreSQL.getCampo("idP")
     End Function
     Function getClientesDescuentos_x_Rubros_DataSet(ByVal idCliente As Long) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL()
