@@ -84,7 +84,7 @@ CREATE TABLE clientes_domicilios (
     predeterminado BOOLEAN,
     predeterminado_remitos BOOLEAN,
     tel_cliente TEXT,
-    clave_cliente NUMERIC
+    clave_cliente TEXT
 );
 
 CREATE TABLE clientes_tipos (

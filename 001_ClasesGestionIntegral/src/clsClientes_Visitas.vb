@@ -5,6 +5,8 @@ Public Class clsClientes_Visitas
     ''' Trae todos los clientes visitados por un idVendedor en una fecha
     ''' </summary>
     Public Function getClientesVisitas_DataSet(ByVal idVendedor As Long, ByVal dtFecha As Date) As DataSet
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         query = "SELECT cv.id_cliente_visita AS ""ID"", "
         query &= "cv.fk_id_cliente AS ""IDCliente"", "

@@ -41,6 +41,13 @@ Public Class AreaB_ClientesTests
 
     ''' <summary>A full client as the client screen fills it, saved through guardarCliente.</summary>
     Private Function NuevoCliente(ByVal doc As String, ByVal razSoc As String) As clsCliente
+        Dim c As clsCliente = Llenar(doc, razSoc)
+        Assert.True(c.guardarCliente())
+        Assert.True(c.esDocumentoRepetido(c.getdoc_cliente()))
+        Return c
+    End Function
+
+    Private Function Llenar(ByVal doc As String, ByVal razSoc As String) As clsCliente
         Dim c As New clsCliente
         c.nuevoCliente()
         c.setdoc_cliente(doc)
@@ -59,8 +66,6 @@ Public Class AreaB_ClientesTests
         c.setporcentaje_comision_ventas("2") : c.setporcentaje_descuento_valor_declarado_rv("0")
         c.setprimer_control_dias_credito("30") : c.setsegundo_control_dias_credito("60") : c.sethorario_cliente("")
         c.setlimite_credito("1000") : c.setcodigo_verificador_cliente("") : c.setfk_id_tipo_iva("9001")
-        Assert.True(c.guardarCliente())
-        Assert.True(c.esDocumentoRepetido(c.getdoc_cliente()))
         Return c
     End Function
 
@@ -148,6 +153,205 @@ Public Class AreaB_ClientesTests
         Dim logs As DataSet = New clsLogs_Pedidos_Remotos().getLogs_DataSet(Date.Today.ToString(), Date.Today.ToString(), "enviado", "web")
         Assert.Equal(1, logs.Tables(0).Rows.Count)
         Assert.Equal(0, New clsLogs_Pedidos_Remotos().getLogs_DataSet("", "", "otro").Tables(0).Rows.Count)
+        Limpiar()
+    End Sub
+
+    <Fact>
+    Public Sub ClienteGuardarActualizarConsultarYEliminar()
+        Maestros()
+        Dim c As clsCliente = NuevoCliente("30-22222222-7", "FERRETERIA O'HARA")
+        Dim idCliente As Long = CLng(c.getid_cliente())
+        NuevoCliente("30-33333333-1", "OTRO CLIENTE")
+
+        ' Duplicate checks: same name and phone, same document; an update of the same client is no duplicate.
+        Dim chk As New clsCliente
+        Assert.True(chk.esClienteRepetido("FERRETERIA O'HARA", "4550000"))
+        Assert.Contains("Nombre y Tel", chk.getMensajedeError())
+        Assert.False(chk.esClienteRepetido("FERRETERIA O'HARA", "999"))
+        Assert.False(chk.esClienteRepetidoActualizar("FERRETERIA O'HARA", "4550000", idCliente))
+        Assert.True(chk.esDocumentoRepetidoActualizar("30333333331", idCliente))
+        Assert.False(chk.esDocumentoRepetido("99999999999"))
+        Assert.True(chk.existeClientePorRazSoc("OTRO CLIENTE"))
+
+        ' Look up one with its joins, then update and look up again.
+        Dim leido As New clsCliente
+        leido.getCliente(idCliente)
+        Assert.Equal("30222222227", leido.getdoc_cliente())
+        Assert.Equal("FERRETERIA O'HARA", leido.getraz_soc_cliente())
+        Assert.Equal("ZONA B", leido.getdes_cliente_zona())
+        Assert.Equal("TIPO B", leido.getdes_cliente_tipo())
+        Assert.Equal("MUNI B", leido.getdes_cliente_tipo_contribuyente_muni())
+        Assert.Equal(1.5, CDbl(leido.getporc_alicuota_percepcion()))
+        Assert.Equal("PROV B", leido.getdes_provincia())
+        Assert.Equal("TRANS B", leido.getdes_transporte())
+        Assert.Equal("CONTADO B", leido.getdes_condicion_venta())
+        Assert.Equal(30.0, CDbl(leido.getdias_condicion_venta()))
+        Assert.Equal("RI B", leido.getdes_tipo_iva())
+        Assert.Equal("A", leido.getletra_comprobante_venta())
+        Assert.Equal("OPERARIO B", leido.getdes_operario())
+        Assert.Equal("SANTA FE", leido.getloc_cliente())
+        Assert.Equal(New Date(2024, 3, 1), CDate(leido.getfec_ing_cliente()))
+        Assert.Equal(21.0, leido.getTasa_General_IVA(idCliente))
+        Assert.Equal(10.5, leido.getTasa_Diferencial_IVA(idCliente))
+        Assert.Equal(9001L, leido.getSituacion_IVA(idCliente))
+        Assert.True(leido.existeCliente(idCliente))
+        Assert.False(leido.existeCliente(idCliente + 1000))
+        Assert.True(leido.existeZona_en_Cliente(9001))
+
+        Dim cambio As clsCliente = Llenar("30-22222222-7", "FERRETERIA NUEVA")
+        cambio.setfec_nac_cliente("1980-05-20") : cambio.setfec_caducidad_desc_gral("2030-01-31")
+        cambio.setporcentaje_descuento_items("3")
+        Assert.True(cambio.actualizarCliente(idCliente))
+        Assert.True(leido.actualizarMail1(idCliente, "nuevo@b.com"))
+        Assert.True(leido.actualizarLocalidad(idCliente, "RAFAELA"))
+        Dim otra As New clsCliente
+        otra.getCliente(idCliente)
+        Assert.Equal("FERRETERIA NUEVA", otra.getraz_soc_cliente())
+        Assert.Equal("nuevo@b.com", otra.getmail1_cliente())
+        Assert.Equal("RAFAELA", otra.getloc_cliente())
+        Assert.Equal(New Date(1980, 5, 20), CDate(otra.getfec_nac_cliente()))
+        Assert.Equal(New Date(2030, 1, 31), CDate(otra.getFechaCaducidadDescuentoGeneral(idCliente)))
+        Assert.Equal(3.0, CDbl(otra.getporcentaje_descuento_items()))
+
+        ' List to a DataSet: all, a text filter (quote inside) and the filter by active flag.
+        Dim lista As New clsClientes
+        Assert.Equal(2, lista.getClientes_DataSet().Tables(0).Rows.Count)
+        Dim filtrado As DataTable = lista.getClientes_DataSet("rafaela").Tables(0)
+        Assert.Equal(1, filtrado.Rows.Count)
+        Assert.Equal(idCliente, CLng(filtrado.Rows(0).Item("ID")))
+        Assert.Equal(0, lista.getClientes_DataSet("O'HARA").Tables(0).Rows.Count)
+        Assert.Equal(0, lista.getClientes_DataSet(strEsClienteActivo:="False").Tables(0).Rows.Count)
+        Assert.Equal(2, lista.getClientes_Combo_DataSet(False, "", False, 9001).Tables(0).Rows.Count)
+        Assert.Equal(2L, lista.traerCantidadClientesActivos(9001))
+
+        ' Delete one.
+        Assert.True(c.eliminarCliente(idCliente))
+        Assert.False(c.esDocumentoRepetido("30222222227"))
+        Assert.Equal(1, lista.getClientes_DataSet().Tables(0).Rows.Count)
+        Limpiar()
+    End Sub
+
+    <Fact>
+    Public Sub ClienteDomiciliosVisitasYDescuentosPorRubro()
+        Maestros()
+        Dim idCliente As Long = CLng(NuevoCliente("20-44444444-4", "CLIENTE DOMICILIOS").getid_cliente())
+
+        ' Two addresses: the first is the invoice default, the second the delivery-note default.
+        Dim d As New clsCliente_Domicilio
+        For Each datos As String() In {New String() {"CASA CENTRAL", "True", "False"}, New String() {"DEPOSITO", "False", "True"}}
+            d.nuevoClienteDomicilio()
+            d.setfk_id_cliente(idCliente) : d.setdes_cliente_domicilio(datos(0)) : d.setcalle_cliente("SAN MARTIN")
+            d.setnro_casa_cliente("100") : d.setpiso_cliente("") : d.setdpto_cliente("") : d.setbarrio_cliente("")
+            d.setmail1_cliente("X@Y.COM") : d.setcp_cliente("3000") : d.setloc_cliente("SANTA FE") : d.setcel_cliente("")
+            d.settel_cliente("") : d.setfk_id_provincia("9001") : d.setpredeterminado(datos(1)) : d.setpredeterminado_remitos(datos(2))
+            Assert.True(d.guardarClienteDomicilio())
+        Next
+        Dim idFactura As Long = d.getIDClienteDomicilioPredeterminado(idCliente)
+        Dim idRemitos As Long = d.getIDClienteDomicilioPredeterminadoRemitos(idCliente)
+        Assert.NotEqual(0L, idFactura)
+        Assert.NotEqual(idFactura, idRemitos)
+        Assert.Equal("DEPOSITO", d.getdes_cliente_domicilio())
+        Assert.True(d.existeClienteDomicilio_Predeterminado_Diferente(idRemitos, idCliente))
+        Assert.False(d.existeClienteDomicilio_Predeterminado_Diferente(idFactura, idCliente))
+        Assert.True(d.actualizarLocalidad(idCliente, "ESPERANZA"))
+        d.getClienteDomicilio(idFactura)
+        Assert.Equal("ESPERANZA", d.getloc_cliente())
+        d.setdes_cliente_domicilio("NO CAMBIA") : d.setpredeterminado("")
+        Assert.True(d.actualizarClienteDomicilio(idFactura, False))
+        d.getClienteDomicilio(idFactura)
+        Assert.Equal("CASA CENTRAL", d.getdes_cliente_domicilio())
+        Assert.Equal("True", d.getpredeterminado())
+        Dim doms As DataTable = New clsClientes_Domicilios().getClientesDomicilios_DataSet(idCliente).Tables(0)
+        Assert.Equal(2, doms.Rows.Count)
+
+        ' Visits: one per day, listed by the client's salesman and date.
+        Dim v As New clsCliente_Visita
+        v.nuevoClienteVisita()
+        v.setfk_id_cliente(idCliente) : v.setfec_cliente_visita("2024-06-10") : v.setobs_cliente_visita("llevar catalogo")
+        Assert.True(v.guardarClienteVisita())
+        Assert.True(v.existeClienteVisita(idCliente, New Date(2024, 6, 10, 15, 0, 0)))
+        Assert.False(v.existeClienteVisita(idCliente, New Date(2024, 6, 11)))
+        Dim visitas As DataTable = New clsClientes_Visitas().getClientesVisitas_DataSet(9001, New Date(2024, 6, 10)).Tables(0)
+        Assert.Equal(1, visitas.Rows.Count)
+        Assert.Equal("llevar catalogo", visitas.Rows(0).Item("Obs."))
+        Assert.True(v.eliminarClienteVisita_x_IDCliente(idCliente))
+        Assert.False(v.existeClienteVisita(idCliente, New Date(2024, 6, 10)))
+
+        ' Discounts per rubro, marca and tipo: save, duplicate check, the discount of a product.
+        Dim desc As New clsCliente_Descuento_x_Rubro
+        desc.nuevoClienteDescuento_x_Rubro()
+        desc.setfk_id_cliente(idCliente) : desc.setporcentaje("7.5") : desc.setfk_id_producto_rubro("9001")
+        desc.setfk_id_producto_marca("9001") : desc.setfk_id_producto_tipo("9001")
+        Assert.True(desc.guardarClienteDescuento_x_Rubro())
+        Assert.True(desc.esRubroClienteRepetido(9001, 9001, 9001, idCliente))
+        Assert.Contains("Ya existe", desc.getMensajedeError())
+        Dim idDesc As Long = CLng(desc.getid_cliente_descuento_x_rubro())
+        Assert.Equal(CStr(idDesc), New clsClientes_Descuentos_x_Rubros().MaximoValor())
+        Assert.False(desc.esRubroClienteRepetidoActualizar(9001, 9001, 9001, idCliente, idDesc))
+        Dim descuentos As New clsClientes_Descuentos_x_Rubros
+        Assert.Equal(7.5, descuentos.getPorcentaje(idCliente, 9001))
+        Assert.Equal(0.0, descuentos.getPorcentaje(idCliente + 1, 9001))
+        Assert.Equal("RUBRO B", descuentos.getClientesDescuentos_x_Rubros_DataSet(idCliente).Tables(0).Rows(0).Item("Rubro"))
+        desc.setporcentaje("10")
+        Assert.True(desc.actualizarClienteDescuento_x_Rubro(idDesc))
+        Assert.Equal(10.0, descuentos.getPorcentaje(idCliente, 9001))
+        Assert.True(desc.eliminarClienteDescuento_x_Rubro_x_idCliente(idCliente))
+        Assert.Equal(0.0, descuentos.getPorcentaje(idCliente, 9001))
+        Limpiar()
+    End Sub
+
+    <Fact>
+    Public Sub ZonasTiposContribuyentesMuniYCuentaCorrienteTemporal()
+        Maestros()
+        Dim z As New clsCliente_Zona
+        z.nuevaZona() : z.setdes_cliente_zona("NORTE B")
+        Assert.True(z.guardarZona())
+        Assert.True(z.esZonaRepetida("NORTE B"))
+        Assert.Contains("Zona", z.getMensajedeError())
+        Assert.False(z.esZonaRepetida("SUR B"))
+        Dim idZona As Long = CLng(z.getid_cliente_zona())
+        Assert.False(z.esZonaRepetidaActualizar("NORTE B", idZona))
+        Assert.True(z.esZonaRepetidaActualizar("ZONA B", idZona))
+        z.setdes_cliente_zona("NORTE B2") : z.actualizarZona(idZona)
+        z.getZona(idZona)
+        Assert.Equal("NORTE B2", z.getdes_cliente_zona())
+        Dim zonas As DataTable = New clsClientes_Zonas().getZonas_DataSet().Tables(0)
+        Assert.Equal(2, zonas.Rows.Count)
+        z.eliminarZona(idZona)
+        Assert.False(z.esZonaRepetida("NORTE B2"))
+
+        Dim t As New clsCliente_Tipo
+        t.nuevaTipo() : t.setdes_cliente_tipo("MAYORISTA B")
+        Assert.True(t.guardarTipo())
+        Assert.True(t.esTipoRepetida("MAYORISTA B"))
+        Assert.True(t.guardarTipoConID(9002))
+        t.getTipo(9002)
+        Assert.Equal("MAYORISTA B", t.getdes_cliente_tipo())
+
+        Dim m As New clsCliente_Tipo_Contribuyente_Muni
+        m.nuevoCliente_Tipo_Contribuyente_Muni()
+        m.setdes_cliente_tipo_contribuyente_muni("CONVENIO B") : m.setpredeterminado("False")
+        m.setporc_alicuota_retencion("3.5") : m.setporc_alicuota_percepcion("1")
+        m.guardarCliente_Tipo_Contribuyente_Muni()
+        Assert.True(m.existeCliente_Tipo_Contribuyente_Muni("CONVENIO B"))
+        Assert.False(m.existeCliente_Tipo_Contribuyente_Muni("OTRO"))
+
+        ' Temporary current account: two movements saved, then all removed.
+        Dim idCliente As Long = CLng(NuevoCliente("20-55555555-5", "CLIENTE CTA CTE").getid_cliente())
+        Dim cc As New clsCta_Cte_Cliente_Temp
+        For Each nro As String In {"10", "11"}
+            cc.nuevaCtaCteCliente()
+            cc.setfecha_comp("2024-01-10") : cc.setfecha_venc("2024-02-10") : cc.setfecha_generacion("2024-01-10 10:30:00")
+            cc.setletra("A") : cc.settipo("FACTURA") : cc.setimporte("121.5") : cc.setsaldo("100") : cc.setid_tipo("1")
+            cc.setnro_comprobante(nro) : cc.setnro_suc_comprobante("2") : cc.setfk_id_cliente(idCliente)
+            Assert.True(cc.guardarCtaCteCliente())
+        Next
+        Assert.Equal("200", Valor("SELECT SUM(saldo)::int AS valor FROM ctas_ctes_clientes_temp WHERE fk_id_cliente = @p0", idCliente))
+        Assert.True(cc.eliminarCtasCtesClientes())
+        Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM ctas_ctes_clientes_temp"))
+        Ejecutar("DELETE FROM clientes_zonas WHERE des_cliente_zona LIKE 'NORTE%'")
+        Ejecutar("DELETE FROM clientes_tipos WHERE des_cliente_tipo = 'MAYORISTA B'")
+        Ejecutar("DELETE FROM clientes_tipos_contribuyentes_muni WHERE des_cliente_tipo_contribuyente_muni = 'CONVENIO B'")
         Limpiar()
     End Sub
 
