@@ -355,4 +355,112 @@ Public Class AreaB_ClientesTests
         Limpiar()
     End Sub
 
+    <Fact>
+    Public Sub ProveedoresViajantesTransportesProvinciasYCondiciones()
+        Maestros()
+        Ejecutar("INSERT INTO retenciones_ganancias_alicuotas (id_retencion_ganancia_alicuota, porc_insc_retencion_ganancia_alicuota, porc_no_insc_retencion_ganancia_alicuota, imp_minimo_retencion_ganancia_alicuota) VALUES (9001, 2, 28, 400)")
+        Ejecutar("INSERT INTO cuentas_imputacion_items_compras (id_cuenta_imputacion_item_compra, des_cuenta_imputacion_item_compra) VALUES (9001, 'MERCADERIA B')")
+        Ejecutar("INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta) VALUES (9001, 'PROVEEDORES B')")
+
+        ' Sale and purchase conditions: save, duplicate name, the default one, list.
+        Dim cv As New clsCondicion_Venta
+        cv.nuevaCondicionVenta()
+        cv.setdes_condicion_venta("CTA CTE 60") : cv.setctacte("True") : cv.setcargar_recibo_efectivo_automatico("False")
+        cv.setcargar_recibo_tarjeta_automatico("False") : cv.setadvertir_venta_sin_descuento("False")
+        cv.setpredeterminado("True") : cv.setdias_condicion_venta("60")
+        Assert.True(cv.guardarCondicionVenta())
+        Assert.True(cv.esCondicionVentaRepetido("CTA CTE 60"))
+        Dim idCV As Long = cv.getIDCondicionVentaPredeterminado()
+        Assert.False(cv.esCondicionVentaRepetidoActualizar("CTA CTE 60", idCV))
+        cv.getCondicionVenta(idCV)
+        Assert.Equal(60.0, CDbl(cv.getdias_condicion_venta()))
+        Assert.Equal(2, New clsCondiciones_Venta().getCondiciones_Venta_DataSet().Tables(0).Rows.Count)
+        Assert.True(cv.eliminarCondicionVenta(idCV))
+
+        Dim cc As New clsCondicion_Compra
+        cc.nuevaCondicionCompra()
+        cc.setdes_condicion_compra("CONTADO COMPRA") : cc.setctacte("False") : cc.setgenera_cta_cte("False")
+        cc.setpredeterminado("True") : cc.setdias_condicion_compra("0")
+        Assert.True(cc.guardarCondicionCompra())
+        Assert.True(cc.esCondicionCompraRepetido("CONTADO COMPRA"))
+        Dim idCC As Long = cc.getIDCondicionCompraPredeterminado()
+        Assert.NotEqual(0L, idCC)
+        Assert.Equal(1, New clsCondiciones_Compra().getCondiciones_Compra_DataSet().Tables(0).Rows.Count)
+
+        ' Transports and provinces.
+        Dim t As New clsTransporte
+        t.nuevoTrasnporte()
+        t.setdes_transporte("EXPRESO B") : t.setdir_transporte("RUTA 1") : t.setloc_transporte("PARANA")
+        t.settel_transporte("343") : t.setprov_transporte("ENTRE RIOS") : t.setobs_transporte("")
+        t.guardarTransporte()
+        Assert.True(t.esTransporteRepetido("EXPRESO B"))
+        Assert.False(t.esTransporteRepetido("EXPRESO C"))
+        Assert.Equal(1, New clsTransportes().getTransportes_DataSet("expreso").Tables(0).Rows.Count)
+        Dim prov As New clsProvincia
+        Assert.True(prov.existeProvincia(91))
+        Assert.Equal("9001", prov.getid_provincia())
+        Assert.False(prov.existeProvincia(92))
+        Assert.Equal("PROV B", New clsProvincias().getProvincias_Dataset("True").Tables(0).Rows(0).Item("Descripción"))
+
+        ' Travelling salesman and supplier.
+        Dim via As New clsProveedor_Viajante
+        via.nuevoProveedorViajante()
+        via.setdes_proveedor_viajante("JUAN VIAJANTE") : via.setinfo_proveedor_viajante("cel 123")
+        Assert.True(via.guardarProveedorViajante())
+        Assert.True(via.esProveedorViajanteRepetido("JUAN VIAJANTE"))
+        Dim idVia As Long = CLng(New clsProveedores_Viajantes().MaximoValor())
+
+        Dim p As New clsProveedor
+        p.nuevoProveedor()
+        p.setcuit_proveedor("30-71111111-9") : p.setraz_soc_proveedor("DISTRIBUIDORA SUR") : p.setnom_fan_proveedor("SUR")
+        p.setcalle_proveedor("BELGRANO") : p.setnro_casa_proveedor("50") : p.setpiso_proveedor("") : p.setdpto_proveedor("")
+        p.setbarrio_proveedor("") : p.setmail1_proveedor("") : p.setmail2_proveedor("") : p.setcp_proveedor("2000")
+        p.setloc_proveedor("ROSARIO") : p.setprov_proveedor("SANTA FE") : p.setcel_proveedor("") : p.setfax_proveedor("")
+        p.setib_proveedor("") : p.setfec_ing_proveedor("2024-02-01") : p.settel_proveedor("341") : p.setcont1_proveedor("")
+        p.setcont2_proveedor("") : p.setweb_proveedor("") : p.setobs_proveedor("") : p.setes_activo("True")
+        p.setincluir_en_reportes_de_deudas("True") : p.setgenera_retencion_ganancia("True")
+        p.setporcentaje_descuento_pago_termino("0") : p.setporc_bon_1_proveedor("10") : p.setporc_bon_2_proveedor("5")
+        p.setporc_bon_3_proveedor("0") : p.setporc_bon_4_proveedor("0") : p.setporc_bon_total_escalonado_proveedor("14.5")
+        p.setfk_id_tipo_comprobante_compra("0") : p.setfk_id_transporte("9001") : p.setfk_id_plan_de_cuenta("9001")
+        p.setfk_id_tipo_documento("9001") : p.setfk_id_condicion_compra(idCC) : p.setfk_id_retencion_ganancia_alicuota("9001")
+        p.setfk_id_proveedor_viajante(idVia) : p.setfk_id_cuenta_imputacion_item_compra("9001") : p.setfk_id_tipo_iva("9001")
+        p.setcbu_proveedor("") : p.setcbu_tit_proveedor("") : p.setcbu_doc_proveedor("")
+        Assert.True(p.guardarProveedor())
+        Assert.True(p.esProveedorRepetido("DISTRIBUIDORA SUR", "341"))
+        Assert.True(p.esDocumentoRepetido("30711111119"))
+        Dim idProv As Long = CLng(New clsProveedores().MaximoValor())
+        Assert.False(p.esDocumentoRepetidoActualizar("30711111119", idProv))
+        Assert.True(p.existeViajante_en_Proveedores(idVia))
+
+        Dim leido As New clsProveedor
+        leido.getProveedor(idProv)
+        Assert.Equal("DISTRIBUIDORA SUR", leido.getraz_soc_proveedor())
+        Assert.Equal("CONTADO COMPRA", leido.getdes_condicion_compra())
+        Assert.Equal("JUAN VIAJANTE", leido.getdes_proveedor_viajante())
+        Assert.Equal("MERCADERIA B", leido.getdes_cuenta_imputacion_item_compra())
+        Assert.Equal(400.0, CDbl(leido.getimp_minimo_retencion_ganancia_alicuota()))
+        Assert.Equal(14.5, CDbl(leido.getporc_bon_total_escalonado_proveedor()))
+        Assert.Equal(21.0, leido.getTasa_General_IVA(idProv))
+
+        p.setraz_soc_proveedor("DISTRIBUIDORA NORTE")
+        p.actualizarProveedor(idProv)
+        Assert.True(p.actualizarProveedorporc_bon_total_escalonado_proveedor(idProv, 20))
+        leido.getProveedor(idProv)
+        Assert.Equal("DISTRIBUIDORA NORTE", leido.getraz_soc_proveedor())
+        Assert.Equal(20.0, CDbl(leido.getporc_bon_total_escalonado_proveedor()))
+        Dim lista As DataTable = New clsProveedores().getProveedores_DataSet("norte").Tables(0)
+        Assert.Equal(1, lista.Rows.Count)
+        Assert.Equal(0, New clsProveedores().getProveedores_DataSet("sur", strEsProveedorActivo:="False").Tables(0).Rows.Count)
+
+        Assert.True(p.eliminarProveedor(idProv))
+        Assert.False(p.existeProveedor(idProv))
+        Assert.True(via.eliminarProveedorViajante(idVia))
+        Assert.True(t.eliminarTransporte(CLng(Valor("SELECT id_transporte AS valor FROM transportes WHERE des_transporte = 'EXPRESO B'"))))
+        Ejecutar("DELETE FROM condiciones_compra")
+        Ejecutar("DELETE FROM retenciones_ganancias_alicuotas WHERE id_retencion_ganancia_alicuota = 9001")
+        Ejecutar("DELETE FROM cuentas_imputacion_items_compras WHERE id_cuenta_imputacion_item_compra = 9001")
+        Ejecutar("DELETE FROM planes_de_cuentas WHERE id_plan_de_cuenta = 9001")
+        Limpiar()
+    End Sub
+
 End Class
