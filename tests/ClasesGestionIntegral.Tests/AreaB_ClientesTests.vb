@@ -21,19 +21,22 @@ Public Class AreaB_ClientesTests
         Ejecutar("INSERT INTO tipos_pedidos (id_tipo_pedido, des_tipo_pedido, es_ctacte, es_activo) VALUES (9001, 'PEDIDO B', True, True)")
         Ejecutar("INSERT INTO productos_rubros (id_producto_rubro, des_producto_rubro) VALUES (9001, 'RUBRO B')")
         Ejecutar("INSERT INTO productos_marcas (id_producto_marca, des_producto_marca) VALUES (9001, 'MARCA B')")
+        Ejecutar("INSERT INTO monedas (id_moneda, des_moneda, imp_moneda) VALUES (9001, 'PESOS B', 1)")
         Ejecutar("INSERT INTO productos_tipos (id_producto_tipo, des_producto_tipo) VALUES (9001, 'PTIPO B')")
         Ejecutar("INSERT INTO productos (id_producto, cod_producto, des_producto, fk_id_producto_rubro, fk_id_producto_marca, fk_id_producto_tipo) VALUES (9001, 'P1', 'TORNILLO', 9001, 9001, 9001), (9002, 'P2', 'TUERCA', 9001, 9001, 9001)")
     End Sub
 
     Private Sub Limpiar()
         For Each t As String In {"productos_x_items_pedidos", "conceptos_x_items_pedidos", "items_pedidos", "pedidos", "pedidos_carrito", "log_pedidos_remotos",
+                                 "productos_x_items_presupuestos", "conceptos_x_items_presupuesto", "items_presupuesto", "presupuestos_adjuntos",
+                                 "presupuestos_x_clientes", "presupuestos", "conceptos_presupuestos",
                                  "clientes_descuentos_x_rubros", "clientes_visitas", "clientes_domicilios", "clientes", "ctas_ctes_clientes_temp"}
             Ejecutar("DELETE FROM " & t)
         Next
         Ejecutar("DELETE FROM productos WHERE id_producto >= 9000")
         For Each t As String In {"provincias", "transportes", "clientes_zonas", "clientes_tipos", "clientes_tipos_contribuyentes_muni", "condiciones_venta",
                                  "tipos_documentos", "tipos_iva", "listas_precios", "operarios", "productos_depositos", "tipos_pedidos",
-                                 "productos_rubros", "productos_marcas", "productos_tipos"}
+                                 "productos_rubros", "productos_marcas", "productos_tipos", "monedas"}
             Dim id As String = Valor("SELECT a.attname AS valor FROM pg_index i JOIN pg_attribute a ON a.attrelid = i.indrelid AND a.attnum = ANY(i.indkey) WHERE i.indrelid = '" & t & "'::regclass AND i.indisprimary")
             Ejecutar("DELETE FROM " & t & " WHERE " & id & " >= 9000")
         Next
@@ -460,6 +463,97 @@ Public Class AreaB_ClientesTests
         Ejecutar("DELETE FROM retenciones_ganancias_alicuotas WHERE id_retencion_ganancia_alicuota = 9001")
         Ejecutar("DELETE FROM cuentas_imputacion_items_compras WHERE id_cuenta_imputacion_item_compra = 9001")
         Ejecutar("DELETE FROM planes_de_cuentas WHERE id_plan_de_cuenta = 9001")
+        Limpiar()
+    End Sub
+
+    <Fact>
+    Public Sub PresupuestoConItemsProductosConceptosAdjuntosYCliente()
+        Maestros()
+        Dim idCliente As Long = CLng(NuevoCliente("20-66666666-6", "CLIENTE PRESUPUESTO").getid_cliente())
+        Dim pre As New clsPresupuesto
+        pre.nuevoPresupuesto()
+        pre.setfec_presupuesto("2024-07-01") : pre.setfec_vig_presupuesto("2024-07-31") : pre.setfec_cambio_estado_presupuesto("2024-07-01 09:00:00")
+        pre.setcliente_presupuesto("CLIENTE PRESUPUESTO") : pre.setobs_presupuesto("obs") : pre.setnota_presupuesto("")
+        pre.setsumarizar_presupuesto("False") : pre.setstock("False") : pre.setporc_desc_presupuesto("-10")
+        pre.setestado_presupuesto("PENDIENTE") : pre.setfk_id_moneda("9001") : pre.setfk_id_operario("9001")
+        Assert.True(pre.guardarPresupuesto())
+        Dim idPre As Long = CLng(New clsPresupuestos().MaximoValor())
+
+        ' A concept, then two items: 2 x 100 with 10% surcharge and 21% VAT (product), 1 x 50 at 10.5% (concept).
+        Dim con As New clsConcepto_Presupuesto
+        con.nuevoConcepto_Presupuesto() : con.setdes_concepto_presupuesto("FLETE")
+        Assert.True(con.guardarConcepto_Presupuesto())
+        Dim idCon As Long = CLng(New clsConceptos_Presupuestos().MaximoValor())
+        Assert.Equal("FLETE", con.getdes_concepto(idCon))
+        Dim items As New clsItems_Presupuestos
+        For Each datos As Double() In {New Double() {2, 100, 10, 21, 5}, New Double() {1, 50, 0, 10.5, 0}}
+            Dim it As New clsItem_Presupuesto
+            it.nuevoItem_Presupuesto()
+            it.setcan_item_presupuesto(datos(0)) : it.setimp_neto_item_presupuesto(datos(1)) : it.setporc_desc_item_presupuesto(datos(2))
+            it.setporc_iva_item_presupuesto(datos(3)) : it.setimp_int_item_presupuesto(datos(4)) : it.setfk_id_presupuesto(idPre)
+            Assert.True(it.guardarItem_Presupuesto())
+        Next
+        Dim idItem1 As Long = CLng(items.MaximoValor()) - 1
+        Dim pxi As New clsProducto_x_Item_Presupuesto
+        pxi.nuevoProducto_x_Item_Presupuesto() : pxi.setfk_id_producto("9001") : pxi.setfk_id_item_presupuesto(idItem1)
+        Assert.True(pxi.guardarProducto_x_Item_Presupuesto())
+        Dim cxi As New clsConcepto_x_Item_Presupuesto
+        cxi.nuevoConcepto_x_Item_Presupuesto() : cxi.setfk_id_concepto_presupuesto(idCon) : cxi.setfk_id_item_presupuesto(idItem1 + 1)
+        Assert.True(cxi.guardarConcepto_x_Item_Presupuesto())
+        Assert.True(pxi.existeProducto_x_Item_en_Presupuestos(idItem1))
+        Assert.False(pxi.existeProducto_x_Item_en_Presupuestos(idItem1 + 1))
+        Assert.True(cxi.existeConcepto_x_Item_Presupuesto(idItem1 + 1))
+        Assert.True(pxi.existeProducto_en_Item_Presupuesto(9001))
+
+        ' Totals: net 220 + 50 = 270, surcharge 20, VAT 46.2 + 5.25, internal tax 10, total 331.45.
+        Dim suma As New clsItem_Presupuesto
+        suma.getSumaItems(idPre)
+        Assert.Equal(270.0, suma.getimporteNeto(), 6)
+        Assert.Equal(20.0, suma.getimporteDescuentoRecargo(), 6)
+        Assert.Equal(51.45, suma.getimporteIVA(), 6)
+        Assert.Equal(10.0, suma.getimporteImpuestosInternos(), 6)
+        Assert.Equal(331.45, suma.getimporteTotal(), 6)
+        Assert.Equal(331.45, items.getImporteTotalPresupuesto(idPre), 6)
+        Assert.Equal(2, items.getItems_Presupuestos_DataSet(idPre).Tables(0).Rows.Count)
+
+        ' Attachment and client link.
+        Dim adj As New clsPresupuesto_Adjunto
+        adj.nuevaPresupuesto_Adjunto() : adj.setpath_presupuesto_adjunto("C:\docs\plano 'A'.pdf") : adj.setfk_id_presupuesto(idPre)
+        Assert.True(adj.guardarPresupuesto_Adjunto())
+        Dim adjuntos As New clsPresupuestos_Adjuntos
+        Assert.True(adjuntos.existenAdjuntosEnPresupuesto(idPre))
+        Assert.Equal("C:\docs\plano 'A'.pdf", adjuntos.getPresupuestosAdjuntos(idPre).Tables(0).Rows(0).Item("Archivo"))
+        Dim pxc As New clsPresupuesto_x_Cliente
+        pxc.nuevoPresupuesto_x_Cliente() : pxc.setfk_id_cliente(idCliente) : pxc.setfk_id_presupuesto(idPre)
+        Assert.True(pxc.guardarPresupuesto_x_Cliente())
+        Assert.True(pxc.existePresupuesto_x_Cliente_x_idPresupuesto(idPre))
+        Assert.Equal("a@b.com", pxc.getmail1_cliente())
+        Assert.True(pxc.existeCliente_en_Presupuestos(idCliente))
+
+        ' Look up, list (a product filter keeps only that item; the budget-level -10% applies) and update the state.
+        Dim leido As New clsPresupuesto
+        leido.getPresupuesto(idPre)
+        Assert.Equal("CLIENTE PRESUPUESTO", leido.getcliente_presupuesto())
+        Assert.Equal("OPERARIO B", leido.getdes_operario())
+        Assert.Equal("PENDIENTE", leido.getestado_presupuesto())
+        Dim lista As DataTable = New clsPresupuestos().getPresupuestos_DataSet(FiltroProducto:="tornillo").Tables(0)
+        Assert.Equal(1, lista.Rows.Count)
+        Assert.Equal(198.0, CDbl(lista.Rows(0).Item("Neto")), 6)
+        Assert.Equal("TIPO B", lista.Rows(0).Item("Tipo Cliente"))
+        Assert.Equal(0, New clsPresupuestos().getPresupuestos_DataSet(FiltroEstado:="ACEPTADO").Tables(0).Rows.Count)
+        Assert.Equal(1, New clsPresupuestos().getPresupuestos_DataSet(FiltroConcepto:="flete").Tables(0).Rows.Count)
+        pre.setestado_presupuesto("ACEPTADO")
+        Assert.True(pre.actualizarPresupuesto(idPre))
+        Assert.Equal(1, New clsPresupuestos().getPresupuestos_DataSet(FiltroEstado:="ACEPTADO").Tables(0).Rows.Count)
+
+        ' Delete with its children.
+        Assert.True(adj.eliminarPresupuestoAdjuntos(idPre))
+        Assert.True(pxc.eliminarPresupuesto_x_Cliente(idPre))
+        Assert.True(pxi.eliminarProducto_x_Item_Presupuesto(idItem1))
+        Assert.True(cxi.eliminarConcepto_x_Item_Presupuesto(idItem1 + 1))
+        Assert.True(suma.eliminarItem_Presupuesto_x_idPresupuesto(idPre))
+        Assert.True(pre.eliminarPresupuesto(idPre))
+        Assert.False(pre.existePresupuesto(idPre))
         Limpiar()
     End Sub
 
