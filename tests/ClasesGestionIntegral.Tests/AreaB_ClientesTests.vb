@@ -30,13 +30,17 @@ Public Class AreaB_ClientesTests
         For Each t As String In {"productos_x_items_pedidos", "conceptos_x_items_pedidos", "items_pedidos", "pedidos", "pedidos_carrito", "log_pedidos_remotos",
                                  "productos_x_items_presupuestos", "conceptos_x_items_presupuesto", "items_presupuesto", "presupuestos_adjuntos",
                                  "presupuestos_x_clientes", "presupuestos", "conceptos_presupuestos",
+                                 "productos_x_items_remitos_ventas", "conceptos_x_items_remitos_ventas", "items_remitos_ventas", "remitos_ventas",
+                                 "productos_x_items_remitos_compras", "conceptos_x_items_remitos_compras", "items_remitos_compras", "remitos_compras",
+                                 "productos_x_items_remitos_transito", "conceptos_x_items_remitos_transito", "items_remitos_transito", "remitos_transito",
+                                 "conceptos_remitos_transito", "proveedores",
                                  "clientes_descuentos_x_rubros", "clientes_visitas", "clientes_domicilios", "clientes", "ctas_ctes_clientes_temp"}
             Ejecutar("DELETE FROM " & t)
         Next
         Ejecutar("DELETE FROM productos WHERE id_producto >= 9000")
         For Each t As String In {"provincias", "transportes", "clientes_zonas", "clientes_tipos", "clientes_tipos_contribuyentes_muni", "condiciones_venta",
                                  "tipos_documentos", "tipos_iva", "listas_precios", "operarios", "productos_depositos", "tipos_pedidos",
-                                 "productos_rubros", "productos_marcas", "productos_tipos", "monedas"}
+                                 "productos_rubros", "productos_marcas", "productos_tipos", "monedas", "conceptos_ventas", "conceptos_compras"}
             Dim id As String = Valor("SELECT a.attname AS valor FROM pg_index i JOIN pg_attribute a ON a.attrelid = i.indrelid AND a.attnum = ANY(i.indkey) WHERE i.indrelid = '" & t & "'::regclass AND i.indisprimary")
             Ejecutar("DELETE FROM " & t & " WHERE " & id & " >= 9000")
         Next
@@ -554,6 +558,133 @@ Public Class AreaB_ClientesTests
         Assert.True(suma.eliminarItem_Presupuesto_x_idPresupuesto(idPre))
         Assert.True(pre.eliminarPresupuesto(idPre))
         Assert.False(pre.existePresupuesto(idPre))
+        Limpiar()
+    End Sub
+
+    <Fact>
+    Public Sub RemitosDeVentaCompraYTransitoConItems()
+        Maestros()
+        Ejecutar("INSERT INTO conceptos_ventas (id_concepto_venta, des_concepto_venta) VALUES (9001, 'ARMADO B')")
+        Ejecutar("INSERT INTO conceptos_compras (id_concepto_compra, des_concepto_compra) VALUES (9001, 'FLETE COMPRA B')")
+        Dim idCliente As Long = CLng(NuevoCliente("20-77777777-7", "CLIENTE REMITO").getid_cliente())
+        Dim dom As New clsCliente_Domicilio
+        dom.nuevoClienteDomicilio()
+        dom.setfk_id_cliente(idCliente) : dom.setdes_cliente_domicilio("LOCAL") : dom.setcalle_cliente("MITRE") : dom.setnro_casa_cliente("1")
+        dom.setpiso_cliente("") : dom.setdpto_cliente("") : dom.setbarrio_cliente("") : dom.setmail1_cliente("") : dom.setcp_cliente("")
+        dom.setloc_cliente("SANTO TOME") : dom.setcel_cliente("") : dom.settel_cliente("") : dom.setfk_id_provincia("9001")
+        dom.setpredeterminado("True") : dom.setpredeterminado_remitos("True")
+        Assert.True(dom.guardarClienteDomicilio())
+        Dim idDom As Long = dom.getIDClienteDomicilioPredeterminadoRemitos(idCliente)
+
+        ' Sale note: saved without number (0 -> NULL), numbered later, two items (product, concept).
+        Dim rv As New clsRemito_Venta
+        rv.nuevoRemito_Venta()
+        rv.setfec_remito_venta("2024-08-05 11:00:00") : rv.setnro_suc_remito_venta("3") : rv.setnro_remito_venta("0")
+        rv.setobs_remito_venta("fragil") : rv.setnota_remito_venta("") : rv.setestado_remito_venta("PENDIENTE")
+        rv.setdescuenta_stock("True") : rv.settipo_bulto_remito_venta("CAJA") : rv.setorden_compra_remito_venta("OC-1")
+        rv.setfactura_de_venta("") : rv.setturno_entrega("") : rv.setfk_id_producto_deposito("9001") : rv.setfk_id_transporte("9001")
+        rv.setvalor_declarado("1500") : rv.setcantidad_bultos("2") : rv.setfk_id_operario("9001")
+        rv.setfk_id_cliente_domicilio(idDom) : rv.setfk_id_cliente(idCliente)
+        Assert.True(rv.guardarRemito_Venta())
+        Dim idRV As Long = CLng(New clsRemitos_Ventas().MaximoValor())
+        Assert.Equal("", Valor("SELECT nro_remito_venta AS valor FROM remitos_ventas WHERE id_remito_venta = @p0", idRV))
+        rv.actualizarNumero_Remito_Venta(idRV, 3, 125)
+        Dim itemsRV As New clsItems_Remitos_Ventas
+        For Each cant As String In {"4", "1"}
+            Dim it As New clsItem_Remito_Venta
+            it.nuevoItem_Remito_Venta()
+            it.setcan_item_remito_venta(cant) : it.setbul_item_remito_venta("1") : it.setimp_item_remito_venta("10") : it.setfk_id_remito_venta(idRV)
+            Assert.True(it.guardarItem_Remito_Venta())
+        Next
+        Dim idItemRV As Long = CLng(itemsRV.MaximoValor()) - 1
+        Dim pxrv As New clsProducto_x_Item_Remito_Venta
+        pxrv.nuevoProducto_x_Item_Remito_Venta() : pxrv.setfk_id_producto("9001") : pxrv.setfk_id_item_remito_venta(idItemRV) : pxrv.setfk_id_pedido("0")
+        Assert.True(pxrv.guardarProducto_x_Item_Remito_Venta())
+        Dim cxrv As New clsConcepto_x_Item_Remito_Venta
+        cxrv.nuevoConcepto_x_Item_Remito_Venta() : cxrv.setfk_id_concepto_venta("9001") : cxrv.setfk_id_item_remito_venta(idItemRV + 1)
+        Assert.True(cxrv.guardarConcepto_x_Item_Remito_Venta())
+        Assert.True(pxrv.existeProducto_x_Item_Remito_Venta(idItemRV))
+        Assert.True(cxrv.existeConcepto_x_Item_Remito_Venta(idItemRV + 1))
+
+        rv.getRemito_Venta(idRV)
+        Assert.Equal("125", rv.getnro_remito_venta())
+        Assert.Equal("CLIENTE REMITO", rv.getraz_soc_cliente())
+        Assert.Equal("TRANS B", rv.getdes_transporte())
+        Assert.Equal("DEPOSITO B", rv.getdes_producto_deposito())
+        Dim lista As DataTable = New clsRemitos_Ventas().getRemitos_Ventas_DataSet(FiltroTexto:="oc-1").Tables(0)
+        Assert.Equal(1, lista.Rows.Count)
+        Assert.Equal("0003-00000125", lista.Rows(0).Item("Remito"))
+        Assert.Equal(2L, CLng(lista.Rows(0).Item("Items")))
+        Assert.Equal("LOCAL MITRE 1 SANTO TOME PROV B", lista.Rows(0).Item("Domicilio"))
+        ' Stock counts only the product item of notes not cancelled, and not for a non-account call.
+        Assert.Equal(4.0, itemsRV.traerCantidad_Vendida_HastaFecha("True", 9001, 9001))
+        Assert.Equal(0.0, itemsRV.traerCantidad_Vendida_HastaFecha("False", 9001, 9001))
+        Assert.True(rv.pasarRemitoVenta_a_ANULADO(idRV))
+        Assert.Equal(0.0, itemsRV.traerCantidad_Vendida_HastaFecha("True", 9001, 9001))
+        Assert.Equal(1, New clsRemitos_Ventas().getRemitos_Ventas_DataSet(MostrarSoloAnulados:=True).Tables(0).Rows.Count)
+
+        ' Purchase note from a supplier: number check, item with product and concept, cancel once.
+        Ejecutar("INSERT INTO proveedores (id_proveedor, raz_soc_proveedor, nom_fan_proveedor) VALUES (9001, 'PROVEEDOR REMITO', 'PR')")
+        Dim rc As New clsRemito_Compra
+        rc.nuevoRemito_Compra()
+        rc.setfec_remito_compra("2024-08-06 08:00:00") : rc.setnro_suc_remito_compra("1") : rc.setnro_remito_compra("77")
+        rc.setobs_remito_compra("") : rc.setsuma_stock("True") : rc.setfk_id_producto_deposito("9001") : rc.setfk_id_proveedor("9001")
+        Assert.True(rc.guardarRemito_Compra())
+        Assert.True(rc.existeRemito_Compra(1, 77))
+        Assert.False(rc.existeRemito_Compra(1, 78))
+        Dim idRC As Long = CLng(New clsRemitos_Compras().MaximoValor())
+        Assert.Equal(77L, rc.getMayor_Nro_Remito(1))
+        Dim irc As New clsItem_Remito_Compra
+        irc.nuevoItem_Remito_Compra() : irc.setcan_item_remito_compra("12") : irc.setfk_id_remito_compra(idRC)
+        Assert.True(irc.guardarItem_Remito_Compra())
+        Dim idIRC As Long = CLng(New clsItems_Remitos_Compras().MaximoValor())
+        Dim pxrc As New clsProducto_x_Item_Remito_Compra
+        pxrc.nuevoProducto_x_Item_Remito_Compra() : pxrc.setfk_id_producto("9002") : pxrc.setfk_id_item_remito_compra(idIRC)
+        Assert.True(pxrc.guardarProducto_x_Item_Remito_Compra())
+        Dim cxrc As New clsConcepto_x_Item_Remito_Compra
+        cxrc.nuevoConcepto_x_Item_Remito_Compra() : cxrc.setfk_id_concepto_compra("9001") : cxrc.setfk_id_item_remito_compra(idIRC)
+        Assert.True(cxrc.guardarConcepto_x_Item_Remito_Compra())
+        Assert.True(cxrc.existeConcepto_x_Item_Remito_Compra(idIRC))
+        Assert.Equal(12.0, New clsItems_Remitos_Compras().traerCantidad_Comprada_HastaFecha("True", 9002, 9001))
+        rc.getRemito_Compra(idRC)
+        Assert.Equal("PROVEEDOR REMITO", rc.getraz_soc_proveedor())
+        Assert.Equal("activo", rc.getestado_remito_compra())
+        Assert.Equal("1-77", New clsRemitos_Compras().getRemitos_Compras_DataSet(FiltroProveedor:="remito").Tables(0).Rows(0).Item("Remito"))
+        Assert.True(rc.esPosible_Anular_Remito_Compra(idRC))
+        rc.anularRemito_Compra(idRC)
+        Assert.False(rc.esPosible_Anular_Remito_Compra(idRC))
+        Assert.Contains("anulado", rc.getMensajedeError())
+
+        ' Transit note with a concept of its own and an item.
+        Dim crt As New clsConcepto_Remito_Transito
+        crt.nuevoConcepto_Venta() : crt.setdes_concepto_remito_transito("TRASLADO")
+        Assert.True(crt.guardarConcepto_Venta())
+        Dim idCRT As Long = CLng(New clsConceptos_Remitos_Transito().MaximoValor())
+        Assert.Equal("TRASLADO", crt.getdes_concepto(idCRT))
+        Dim rt As New clsRemito_Transito
+        rt.nuevoRemito_Transito()
+        rt.setfec_remito_transito("2024-08-07 10:00:00") : rt.setnro_suc_remito_transito("2") : rt.setnro_remito_transito("5")
+        rt.setobs_remito_transito("") : rt.setdes_destinatario_remito_transito("SUCURSAL NORTE") : rt.setdir_destinatario_remito_transito("RUTA 11")
+        rt.setsit_iva_destinatario_remito_transito("RI") : rt.setdoc_destinatario_remito_transito("30-1") : rt.setstock("False")
+        rt.settipo_bulto_remito_transito("") : rt.setorden_compra_remito_transito("") : rt.setfactura_de_venta("")
+        rt.setfk_id_producto_deposito("9001") : rt.setfk_id_transporte("9001") : rt.setvalor_declarado("0") : rt.setcantidad_bultos("1")
+        rt.setes_ingreso("False") : rt.setfk_id_operario("9001")
+        Assert.True(rt.guardarRemito_Transito())
+        Dim idRT As Long = CLng(New clsRemitos_Transito().MaximoValor())
+        Dim irt As New clsItem_Remito_Transito
+        irt.nuevoItem_Remito_Transito() : irt.setcan_item_remito_transito("3") : irt.setbul_item_remito_transito("1")
+        irt.setimp_item_remito_transito("0") : irt.setfk_id_remito_transito(idRT)
+        Assert.True(irt.guardarItem_Remito_Transito())
+        Dim idIRT As Long = CLng(New clsItems_Remitos_Transito().MaximoValor())
+        Dim cxrt As New clsConcepto_x_Item_Remito_Transito
+        cxrt.nuevoConcepto_x_Item_Remito_Transito() : cxrt.setfk_id_concepto_remito_transito(idCRT) : cxrt.setfk_id_item_remito_transito(idIRT)
+        Assert.True(cxrt.guardarConcepto_x_Item_Remito_Transito())
+        Assert.True(cxrt.existeConcepto_x_Item_Remito_Transito(idIRT))
+        rt.getRemito_Transito(idRT)
+        Assert.Equal("SUCURSAL NORTE", rt.getdes_destinatario_remito_transito())
+        Assert.Equal("OPERARIO B", rt.getdes_operario())
+        Assert.Equal(1, New clsRemitos_Transito().getRemitos_Transito_DataSet(FiltroDestinatario:="norte").Tables(0).Rows.Count)
+        Assert.Equal(1, New clsItems_Remitos_Transito().getItems_Remitos_Transito_DataSet(idRT).Tables(0).Rows.Count)
         Limpiar()
     End Sub
 
