@@ -688,4 +688,85 @@ Public Class AreaB_ClientesTests
         Limpiar()
     End Sub
 
+    <Fact>
+    Public Sub PedidoActualizarEstadosConceptosTiposYEliminar()
+        Maestros()
+        Ejecutar("INSERT INTO conceptos_ventas (id_concepto_venta, des_concepto_venta) VALUES (9001, 'ARMADO B')")
+        Ejecutar("INSERT INTO tipos_pedidos (id_tipo_pedido, des_tipo_pedido, es_ctacte, es_activo) VALUES (9002, 'CONTADO B', False, True), (9003, 'INACTIVO B', True, False)")
+        Dim idCliente As Long = CLng(NuevoCliente("20-88888888-8", "CLIENTE PEDIDO").getid_cliente())
+        Dim pedido As New clsPedido
+        pedido.nuevoPedido()
+        pedido.setfec_fac_pedido("2024-09-02 10:00:00") : pedido.setfec_pedido("2024-09-02 10:00:00") : pedido.setfk_id_cliente(idCliente)
+        pedido.setfk_id_condicion_venta(9001) : pedido.setfk_id_operario(9001) : pedido.setfk_id_producto_deposito(9001)
+        pedido.setfk_id_tipo_pedido(9001) : pedido.setnro_pedido(40) : pedido.setnro_suc_pedido(2) : pedido.setrepetir(False)
+        pedido.setrepetir_dia(0) : pedido.setporc_desc_pedido("0") : pedido.setobs_pedido("") : pedido.setorden_compra_pedido("")
+        Assert.True(pedido.guardarPedido())
+        Dim idPedido As Long = CLng(New clsPedidos().MaximoValor(False))
+        Assert.True(pedido.existePedido(2, 40, 9001))
+        Assert.Contains("ya ha sido cargado", pedido.getMensajedeError())
+        Assert.False(pedido.existePedido(2, 41, 0))
+        Assert.False(pedido.existePedido_Actualizar(2, 40, idPedido))
+        Assert.True(pedido.existeCliente_en_Pedidos(idCliente))
+
+        ' One item with a concept and one with a product; the product quantity is found by date.
+        For Each cant As String In {"1", "6"}
+            Dim it As New clsItem_Pedido
+            it.nuevoItem_Pedido()
+            it.setcan_item_pedido(cant) : it.setimp_int_item_pedido("0") : it.setimp_neto_item_pedido("100")
+            it.setporc_desc_item_pedido("0") : it.setporc_iva_item_pedido("21") : it.setfk_id_pedido(idPedido)
+            Assert.True(it.guardarItem_Pedido())
+        Next
+        Dim idItem As Long = CLng(New clsItems_Pedidos().MaximoValor())
+        Dim cxi As New clsConcepto_x_Item_Pedido
+        cxi.nuevoConcepto_x_item_pedido() : cxi.setfk_id_concepto_venta("9001") : cxi.setfk_id_item_pedido(idItem - 1)
+        Assert.True(cxi.guardarConcepto_x_item_pedido())
+        Assert.True(cxi.existeConcepto_x_item_pedido(idItem - 1))
+        Assert.Equal("ARMADO B", New clsConceptos_x_Items_Pedidos().getConceptos_x_Items_Pedidos_DataSet().Tables(0).Rows(0).Item("des_concepto_venta"))
+        Dim pxi As New clsProducto_x_Item_Pedido
+        pxi.nuevoProducto_x_Item_Pedido() : pxi.setfk_id_producto("9002") : pxi.setfk_id_item_pedido(idItem)
+        Assert.True(pxi.guardarProducto_x_Item_Pedido())
+        Assert.True(pxi.existeProducto_en_Item_Pedido(9002))
+        Dim ppp As New clsProductos_x_Items_Pedidos
+        Assert.Equal(6.0, ppp.traerCantidadPedidaPorProducto("2024-09-01", "2024-09-30", 9002))
+        Assert.Equal(0.0, ppp.traerCantidadPedidaPorProducto("2024-10-01", "2024-10-31", 9002))
+        Dim enPedidos As DataTable = ppp.getProductosEnPedidos_DataSet("2024-09-01", "2024-09-30", "tuerca").Tables(0)
+        Assert.Equal(1, enPedidos.Rows.Count)
+        Assert.Equal(600.0, CDbl(enPedidos.Rows(0).Item("Total Neto")), 6)
+        Assert.Equal(1, New clsItems_Pedidos().getItems_Pedidos_DataSet(idPedido, True).Tables(0).Rows.Count)
+        Assert.Equal(2, New clsItems_Pedidos().traerTotalItemsPorPedido(idPedido))
+
+        ' Update, read flag and state.
+        pedido.getPedido(idPedido)
+        pedido.setfec_pedido("2024-09-03 12:00:00") : pedido.setfec_fac_pedido("2024-09-03 12:00:00")
+        pedido.setobs_pedido("cambiado") : pedido.setnro_pedido(41)
+        Assert.True(pedido.actualizarPedido(idPedido))
+        pedido.getPedido(idPedido)
+        Assert.Equal("cambiado", pedido.getobs_pedido())
+        Assert.Equal("41", pedido.getnro_pedido())
+        Assert.False(pedido.esPedidoLeido(idPedido))
+        Assert.True(pedido.actualizarPedidoALeido(idPedido, "2024-09-04 08:00:00", 9001))
+        Assert.True(pedido.esPedidoLeido(idPedido))
+        Assert.True(pedido.actualizarPedidoANoLeido(idPedido))
+        Assert.False(pedido.esPedidoLeido(idPedido))
+        Assert.True(pedido.actualizarEstadoPedido(idPedido, "ENTREGADO"))
+        Assert.True(pedido.existePedidoEnEstado(idPedido, "ENTREGADO"))
+        Assert.False(pedido.existePedidoEnEstado(idPedido, "PENDIENTE"))
+
+        ' Order types: only active ones, optionally by current account.
+        Dim tipos As New clsTipos_Pedidos
+        Assert.Equal(2, tipos.getTipos_Pedidos_DataSet("").Tables(0).Rows.Count)
+        Assert.Equal("CONTADO B", tipos.getTipos_Pedidos_DataSet("False").Tables(0).Rows(0).Item("Comprobante"))
+        Dim tipo As New clsTipo_Pedido
+        tipo.getTipo_Pedido(9001)
+        Assert.Equal("PEDIDO B", tipo.getdes_tipo_pedido())
+
+        ' Delete with its children.
+        Assert.True(cxi.eliminarConcepto_x_item_pedido(idItem - 1))
+        Assert.True(pxi.eliminarProducto_x_Item_Pedido(idItem))
+        Assert.True(New clsItem_Pedido().eliminarItem_Pedido_x_idPedido(idPedido))
+        Assert.True(pedido.eliminarPedido(idPedido))
+        Assert.False(pedido.existeCliente_en_Pedidos(idCliente))
+        Limpiar()
+    End Sub
+
 End Class
