@@ -517,3 +517,5 @@ CREATE TABLE productos_x_promociones (
 -- clsUtilidades.EnviarMail reads its SMTP settings from this single-row table.
 
 -- added by area F for joins
+
+-- added by area B for joins

@@ -245,11 +245,6 @@ CREATE TABLE alicuotas_iva (
     ventas BOOLEAN,
     compras BOOLEAN
 );
-CREATE TABLE tipos_iva (
-    id_tipo_iva BIGSERIAL PRIMARY KEY,
-    des_tipo_iva TEXT,
-    requiere_cuit BOOLEAN
-);
 CREATE TABLE actividades_liquidacion_iva (
     id_actividad_liquidacion_iva BIGSERIAL PRIMARY KEY,
     des_actividad_liquidacion_iva TEXT,
@@ -287,3 +282,16 @@ CREATE TABLE tipos_documentos (
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area F for joins
+
+-- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area B for joins
+CREATE TABLE tipos_iva (
+    id_tipo_iva BIGSERIAL PRIMARY KEY,
+    des_tipo_iva TEXT,
+    letra_comprobante_venta TEXT,
+    tas_dif_iva NUMERIC,
+    tas_gen_iva NUMERIC,
+    requiere_cuit BOOLEAN,
+    discrimina_iva NUMERIC
+);

@@ -322,3 +322,7 @@ CREATE TABLE movimientos_tarjeta_credito_en_pagos (
     fk_id_movimiento_tarjeta_credito BIGINT,
     fk_id_pago BIGINT
 );
+
+-- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area B for joins

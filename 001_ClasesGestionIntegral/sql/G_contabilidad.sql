@@ -190,3 +190,7 @@ CREATE TABLE garantias_items (
 -- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 -- added by area F for joins
+
+-- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+
+-- added by area B for joins
