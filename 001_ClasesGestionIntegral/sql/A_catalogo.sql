@@ -6,12 +6,6 @@ CREATE TABLE productos_marcas (
     porc_precio_producto_marca NUMERIC DEFAULT 0
 );
 
--- added by area D for joins
-
--- added by area C for joins
-
--- added by area E for joins
-
 CREATE TABLE productos_rubros (
     id_producto_rubro BIGSERIAL PRIMARY KEY,
     des_producto_rubro TEXT,
@@ -513,9 +507,4 @@ CREATE TABLE productos_x_promociones (
     fk_id_producto BIGINT
 );
 
--- added by area G for joins
 -- clsUtilidades.EnviarMail reads its SMTP settings from this single-row table.
-
--- added by area F for joins
-
--- added by area B for joins

@@ -1,10 +1,5 @@
 -- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area C for joins
 CREATE TABLE clientes_tipos (
     id_cliente_tipo BIGSERIAL PRIMARY KEY,
     des_cliente_tipo TEXT
@@ -14,28 +9,11 @@ CREATE TABLE clientes_zonas (
     des_cliente_zona TEXT
 );
 
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
-
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area A for joins
 CREATE TABLE items_remitos_compras (
     id_item_remito_compra BIGSERIAL PRIMARY KEY,
     can_item_remito_compra NUMERIC DEFAULT 0,
     fk_id_remito_compra BIGINT
 );
-
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area G for joins
-
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area F for joins
-
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 CREATE TABLE clientes_descuentos_x_rubros (
     id_cliente_descuento_x_rubro BIGSERIAL PRIMARY KEY,

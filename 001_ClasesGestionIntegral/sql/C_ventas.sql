@@ -1,9 +1,5 @@
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
 -- Sale vouchers and their parts
 
 CREATE TABLE comprobantes_ventas (
@@ -267,25 +263,6 @@ CREATE TABLE tipos_documentos (
     can_caracteres_tipo_documento NUMERIC
 );
 
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area A for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area G for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area F for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area B for joins
 CREATE TABLE tipos_iva (
     id_tipo_iva BIGSERIAL PRIMARY KEY,
     des_tipo_iva TEXT,

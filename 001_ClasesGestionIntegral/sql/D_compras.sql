@@ -307,22 +307,7 @@ CREATE TABLE tipos_regimenes_compras (
     des_tipo_regimen_compra TEXT
 );
 
--- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
-
--- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area A for joins
-
--- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area F for joins
 CREATE TABLE movimientos_tarjeta_credito_en_pagos (
     fk_id_movimiento_tarjeta_credito BIGINT,
     fk_id_pago BIGINT
 );
-
--- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area B for joins

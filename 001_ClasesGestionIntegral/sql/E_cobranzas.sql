@@ -1,13 +1,5 @@
 -- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area C for joins
-
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
-
 -- Receipts and their types
 CREATE TABLE tipos_recibos (
     id_tipo_recibo BIGSERIAL PRIMARY KEY,
@@ -129,7 +121,3 @@ CREATE TABLE ajustes_cuenta_corriente_clientes_en_recibos (
     fk_id_caja BIGINT,
     fk_id_comprobante_venta BIGINT
 );
-
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area F for joins

@@ -1,6 +1,5 @@
 -- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
 CREATE TABLE bancos (
     id_banco BIGSERIAL PRIMARY KEY,
     des_banco TEXT
@@ -16,15 +15,10 @@ CREATE TABLE tarjeta_credito_propia (
     id_tarjeta_credito_propia BIGSERIAL PRIMARY KEY
 );
 
--- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
 CREATE TABLE tarjetas_credito (
     id_tarjeta_credito BIGSERIAL PRIMARY KEY,
     des_tarjeta_credito TEXT
 );
-
--- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.
 
 CREATE TABLE cajas (
     id_caja BIGSERIAL PRIMARY KEY,

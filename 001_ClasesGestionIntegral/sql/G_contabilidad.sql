@@ -1,21 +1,5 @@
 -- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area C for joins
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area A for joins
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
 -- Plan de cuentas (clsPlan_de_Cuenta, clsPlanes_de_Cuentas)
 CREATE TABLE planes_de_cuentas (
     id_plan_de_cuenta BIGSERIAL PRIMARY KEY,
@@ -186,11 +170,3 @@ CREATE TABLE garantias_items (
     fk_id_operario BIGINT,
     fk_id_garantia BIGINT
 );
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area F for joins
-
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area B for joins
