@@ -1,9 +1,5 @@
 -- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
 -- Sale vouchers and their parts
 
 CREATE TABLE comprobantes_ventas (
@@ -245,11 +241,6 @@ CREATE TABLE alicuotas_iva (
     ventas BOOLEAN,
     compras BOOLEAN
 );
-CREATE TABLE tipos_iva (
-    id_tipo_iva BIGSERIAL PRIMARY KEY,
-    des_tipo_iva TEXT,
-    requiere_cuit BOOLEAN
-);
 CREATE TABLE actividades_liquidacion_iva (
     id_actividad_liquidacion_iva BIGSERIAL PRIMARY KEY,
     des_actividad_liquidacion_iva TEXT,
@@ -271,15 +262,13 @@ CREATE TABLE tipos_documentos (
     en_uso BOOLEAN,
     can_caracteres_tipo_documento NUMERIC
 );
-CREATE TABLE cuentas_imputacion_items_ventas (
-    id_cuenta_imputacion_item_venta BIGSERIAL PRIMARY KEY,
-    des_cuenta_imputacion_item_venta TEXT
+
+CREATE TABLE tipos_iva (
+    id_tipo_iva BIGSERIAL PRIMARY KEY,
+    des_tipo_iva TEXT,
+    letra_comprobante_venta TEXT,
+    tas_dif_iva NUMERIC,
+    tas_gen_iva NUMERIC,
+    requiere_cuit BOOLEAN,
+    discrimina_iva NUMERIC
 );
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area E for joins
-
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area A for joins

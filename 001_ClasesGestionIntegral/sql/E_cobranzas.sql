@@ -1,13 +1,5 @@
 -- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
 
--- added by area D for joins
-
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
-
--- added by area C for joins
-
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
-
 -- Receipts and their types
 CREATE TABLE tipos_recibos (
     id_tipo_recibo BIGSERIAL PRIMARY KEY,

@@ -21,7 +21,7 @@ Public Class AreaC_VentasTests
             "INSERT INTO condiciones_venta (id_condicion_venta, des_condicion_venta, ctacte) VALUES (9001, 'CTA CTE C', True)",
             "INSERT INTO provincias (id_provincia, des_provincia) VALUES (9001, 'PROVINCIA C')",
             "INSERT INTO alicuotas_iva (id_alicuota_iva, des_alicuota_iva, cod_alicuota_iva, imp_alicuota_iva, ventas, compras) VALUES (9001, '21 % C', '5', 21, True, True), (9002, '27 % C', '6', 27, False, True)",
-            "INSERT INTO planes_de_cuentas (id_plan_de_cuenta, cod_plan_de_cuenta, des_plan_de_cuenta) VALUES (9001, '4.1', 'VENTAS C')",
+            "INSERT INTO planes_de_cuentas (id_plan_de_cuenta, cod_plan_de_cuenta, des_plan_de_cuenta) VALUES (9001, '41', 'VENTAS C')",
             "INSERT INTO cuentas_imputacion_items_ventas (id_cuenta_imputacion_item_venta, des_cuenta_imputacion_item_venta) VALUES (9001, 'MERCADERIA C')",
             "INSERT INTO actividades_liquidacion_iva (id_actividad_liquidacion_iva, des_actividad_liquidacion_iva, cod_actividad_liquidacion_iva, activo, predeterminada) VALUES (9001, 'COMERCIO C', '9001', True, False)",
             "INSERT INTO actividades_liquidacion_dgr (id_actividad_liquidacion_dgr, des_actividad_liquidacion_dgr, cod_actividad_liquidacion_dgr, activo, predeterminada) VALUES (9001, 'COMERCIO DGR C', '9001', True, False)",

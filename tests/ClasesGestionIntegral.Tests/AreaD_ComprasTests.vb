@@ -34,7 +34,7 @@ Public Class AreaD_ComprasTests
         Ejecutar("INSERT INTO productos_depositos (id_producto_deposito, des_producto_deposito) VALUES (4001, 'CENTRAL')")
         Ejecutar("INSERT INTO condiciones_compra (id_condicion_compra, des_condicion_compra) VALUES (4001, 'CONTADO')")
         Ejecutar("INSERT INTO monedas (id_moneda, des_moneda) VALUES (4001, 'PESO')")
-        Ejecutar("INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta, cod_plan_de_cuenta) VALUES (4001, 'COMPRAS', '5.1')")
+        Ejecutar("INSERT INTO planes_de_cuentas (id_plan_de_cuenta, des_plan_de_cuenta, cod_plan_de_cuenta) VALUES (4001, 'COMPRAS', '51')")
         Ejecutar("INSERT INTO productos (id_producto, cod_producto, des_producto) VALUES (4001, 'P1', 'TORNILLO'), (4002, 'P2', 'TUERCA')")
         Ejecutar("INSERT INTO tipos_comprobantes_compras (id_tipo_comprobante_compra, des_tipo_comprobante_compra, letra, es_nc, es_ctacte, stock, en_cuenta_corriente_suma, discrimina_iva, se_incluye_en_libro_iva) " &
                  "VALUES (4001, 'FACTURA A', 'A', false, true, true, true, true, true), (4002, 'NOTA CREDITO A', 'A', true, true, true, false, true, true)")
