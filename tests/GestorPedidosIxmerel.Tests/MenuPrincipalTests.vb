@@ -39,7 +39,7 @@ Public Class MenuPrincipalTests
     End Sub
 
     Private Shared Sub Limpiar()
-        For Each tabla In {"productos", "productos_marcas", "productos_rubros", "listas_precios", "monedas"}
+        For Each tabla In {"pedidos_carrito", "productos", "productos_marcas", "productos_rubros", "listas_precios", "monedas"}
             Ejecutar("DELETE FROM " & tabla)
         Next
     End Sub
@@ -155,6 +155,8 @@ Public Class MenuPrincipalTests
 
     <Fact>
     Public Sub RelojVuelveAVerificarLaConexionYElCarrito()
+        Ejecutar("INSERT INTO pedidos_carrito (fk_id_cliente, fk_id_producto, can_pedido) VALUES (7001, 7001, 1), (7001, 7002, 3)")
+        Global_idCliente = 7001
         frm.lblConexion.Text = ""
         Dim contador = GetType(frmMenuPrincipal).GetField("contadorSegundos", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim tic = GetType(frmMenuPrincipal).GetMethod("Reloj_Tick", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -163,7 +165,7 @@ Public Class MenuPrincipalTests
         Assert.Equal("", frm.lblConexion.Text)
         tic.Invoke(frm, {frm.Reloj, EventArgs.Empty})
         Assert.EndsWith("Base: Conectado", frm.lblConexion.Text)
-        Assert.Equal("          Carrito  (0)", frm.btnPedidos.Text)
+        Assert.Equal("          Carrito  (2)", frm.btnPedidos.Text)
         Assert.Equal(0, contador.GetValue(frm))
     End Sub
 
