@@ -306,3 +306,8 @@ CREATE TABLE tipos_regimenes_compras (
     id_tipo_regimen_compra BIGSERIAL PRIMARY KEY,
     des_tipo_regimen_compra TEXT
 );
+
+CREATE TABLE movimientos_tarjeta_credito_en_pagos (
+    fk_id_movimiento_tarjeta_credito BIGINT,
+    fk_id_pago BIGINT
+);
