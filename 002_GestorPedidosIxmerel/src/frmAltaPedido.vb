@@ -209,6 +209,8 @@ Public Class frmAltaPedido
             Dim frm As New frmListadoPedidos
             frm.StartPosition = FormStartPosition.CenterScreen
             frm.ShowDialog()
+            ' An item of an old order may have been added to the cart there.
+            llenarGrillaPedidos()
         Catch ex As Exception
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "btnPedidosAnteriores_Click")
         End Try
