@@ -20,10 +20,6 @@ Public Module Pantallas
     ''' Retry/Cancel is answered Cancel. Forms left undisposed crash Mono's finalizer at exit.
     ''' </summary>
     Public Function AbrirMenuPrincipal() As frmMenuPrincipal
-        ' mdlSistema reads config.ini beside the executable (Application.StartupPath), which here
-        ' is the test runner's folder: the tests' config.ini is copied there when none is.
-        Dim config = IO.Path.Combine(Application.StartupPath, "config.ini")
-        If Not IO.File.Exists(config) Then IO.File.Copy("config.ini", config)
         Dim frm As New frmMenuPrincipal
         Dim fin = GetType(frmMenuPrincipal).GetMethod("frmMenuPrincipal_Disposed", BindingFlags.NonPublic Or BindingFlags.Instance)
         RemoveHandler frm.Disposed, CType([Delegate].CreateDelegate(GetType(EventHandler), frm, fin), EventHandler)
