@@ -209,6 +209,8 @@ Public Class frmAltaPedido
             Dim frm As New frmListadoPedidos
             frm.StartPosition = FormStartPosition.CenterScreen
             frm.ShowDialog()
+            ' Disposed here: under Mono the finalizer of an undisposed dialog ends the process.
+            frm.Dispose()
             ' An item of an old order may have been added to the cart there.
             llenarGrillaPedidos()
         Catch ex As Exception
@@ -248,6 +250,7 @@ Public Class frmAltaPedido
                 frmAux.esAlta = False
                 frmAux.idPedidoCarrito = CLng(GrillaPedidosPendientes.Rows.Item(GrillaPedidosPendientes.CurrentCell.RowIndex).Cells.Item("ID").Value)
                 frmAux.ShowDialog()
+                frmAux.Dispose()
                 ' The grid is reloaded whatever the edit dialog returned, because the cart row may
                 ' have changed or been removed.
                 llenarGrillaPedidos()

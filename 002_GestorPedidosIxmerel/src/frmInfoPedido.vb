@@ -121,6 +121,8 @@ Public Class frmInfoPedido
                 oFrmAltaEditarPedidoCarrito.strDesProducto = CStr(dgv.Rows(dgv.CurrentCell.RowIndex).Cells("Detalle").Value)
 
                 oFrmAltaEditarPedidoCarrito.ShowDialog()
+                ' Disposed here: under Mono the finalizer of an undisposed dialog ends the process.
+                oFrmAltaEditarPedidoCarrito.Dispose()
             End If
         Catch ex As Exception
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "Grilla_DoubleClick")

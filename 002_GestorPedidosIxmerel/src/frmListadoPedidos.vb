@@ -35,6 +35,7 @@ Public Class frmListadoPedidos
                 frmInfoPedido.StartPosition = FormStartPosition.CenterScreen
                 frmInfoPedido.IDPedido = CLng(Grilla.Rows(Grilla.CurrentCell.RowIndex).Cells("ID").Value)
                 frmInfoPedido.ShowDialog()
+                frmInfoPedido.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
