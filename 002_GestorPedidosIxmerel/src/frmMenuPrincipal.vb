@@ -104,6 +104,7 @@ CheckConexion:
                 Dim frmLogin As New frmLogin
                 frmLogin.StartPosition = FormStartPosition.CenterScreen
                 frmLogin.ShowDialog()
+                frmLogin.Dispose()
 
                 ' A non-zero Global_idCliente after the dialog closes marks a logged-in client.
                 If Global_idCliente <> 0 Then
@@ -590,6 +591,7 @@ CheckConexion:
             Dim frmSplash As New frmSplashScreen
             frmSplash.StartPosition = FormStartPosition.CenterScreen
             frmSplash.ShowDialog()
+            frmSplash.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -644,6 +646,7 @@ CheckConexion:
                         frmAltaEditarPedidoCarrito.strDesProducto = grilla.Rows(grilla.CurrentCell.RowIndex).Cells("Detalle").Value
 
                         frmAltaEditarPedidoCarrito.ShowDialog()
+                        frmAltaEditarPedidoCarrito.Dispose()
 
                         Me.TxtBuscar.Focus()
 
@@ -667,6 +670,7 @@ CheckConexion:
                 Dim frmLogin As New frmLogin
                 frmLogin.StartPosition = FormStartPosition.CenterScreen
                 frmLogin.ShowDialog()
+                frmLogin.Dispose()
 
                 'Actualizar
 
@@ -721,6 +725,7 @@ CheckConexion:
             Dim frmAltaPedido As New frmAltaPedido
             frmAltaPedido.StartPosition = FormStartPosition.CenterScreen
             frmAltaPedido.ShowDialog()
+            frmAltaPedido.Dispose()
 
         Catch ex As Exception
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "MenuConfirmarPedido_Click")
@@ -735,6 +740,7 @@ CheckConexion:
             Dim frmCambiarContraseña As New frmCambiarContrasena
             frmCambiarContraseña.StartPosition = FormStartPosition.CenterScreen
             frmCambiarContraseña.ShowDialog()
+            frmCambiarContraseña.Dispose()
 
         Catch ex As Exception
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "MenuCambiarContraseña_Click")
@@ -815,6 +821,7 @@ CheckConexion:
             Dim frmAltaPedido As New frmAltaPedido
             frmAltaPedido.StartPosition = FormStartPosition.CenterScreen
             frmAltaPedido.ShowDialog()
+            frmAltaPedido.Dispose()
 
             actualizarCarrito()
 
@@ -1094,6 +1101,7 @@ CheckConexion:
 
             frmListadoPedidos.StartPosition = FormStartPosition.CenterScreen
             frmListadoPedidos.ShowDialog()
+            frmListadoPedidos.Dispose()
 
             actualizarCarrito()
 
@@ -1110,6 +1118,7 @@ CheckConexion:
             Dim frmCambiarPorcGanancia As New frmCambiarPorcGanancia
             frmCambiarPorcGanancia.StartPosition = FormStartPosition.CenterScreen
             frmCambiarPorcGanancia.ShowDialog()
+            frmCambiarPorcGanancia.Dispose()
 
             ' Refills the grid so Precio Público is recomputed with the current
             ' Global_PorcGanancia.
