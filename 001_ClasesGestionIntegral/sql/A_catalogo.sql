@@ -394,6 +394,8 @@ CREATE TABLE productos_depositos (
     es_predeterminado_produccion BOOLEAN DEFAULT False,
     es_predeterminado_materia_prima BOOLEAN DEFAULT False
 );
+-- The deposit config.ini names (IDDeposito=1) for the program's orders.
+INSERT INTO productos_depositos (des_producto_deposito) VALUES ('Depósito central');
 CREATE TABLE productos_stocks (
     id_producto_stock BIGSERIAL PRIMARY KEY,
     stock_producto NUMERIC DEFAULT 0,

@@ -432,6 +432,8 @@ CREATE TABLE tipos_pedidos (
     es_ctacte BOOLEAN,
     es_activo BOOLEAN
 );
+-- The order type config.ini names (IDTipoPedido=1): orders are numbered within their type.
+INSERT INTO tipos_pedidos (des_tipo_pedido, es_ctacte, es_activo) VALUES ('Pedido remoto', True, True);
 CREATE TABLE provincias (
     id_provincia BIGSERIAL PRIMARY KEY,
     des_provincia TEXT,

@@ -112,6 +112,8 @@ CREATE TABLE operarios (
     mail_usuario TEXT,
     contrasena_mail_usuario TEXT
 );
+-- The operator config.ini names (IDOperario=1) for the program's orders.
+INSERT INTO operarios (des_operario) VALUES ('Pedidos remotos');
 -- Areas, acciones y permisos por operario (clsArea*, clsAreas*)
 CREATE TABLE areas (
     id_area BIGSERIAL PRIMARY KEY,

@@ -83,6 +83,7 @@ CheckConexion:
             Global_MostrarStockDetalle = clsConfiguracionSistema.getmostrar_stock_detalle_productos_remotos
             Global_MostrarStockNumero = clsConfiguracionSistema.getmostrar_stock_productos_remotos
             Global_MostrarColumnaProductoSinIVA = clsConfiguracionSistema.getmostrar_columna_producto_sin_iva
+            Global_PorcDescuentoPagoTermino = clsConfiguracionSistema.getporcentaje_descuento_clientes_pago_termino
 
 
             'llenar Combos

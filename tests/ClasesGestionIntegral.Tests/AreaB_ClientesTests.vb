@@ -699,9 +699,10 @@ Public Class AreaB_ClientesTests
         Assert.True(pedido.actualizarEstadoPedido(idPedido, "ENTREGADO"))
         Assert.True(pedido.existePedidoEnEstado(idPedido, "ENTREGADO"))
 
-        ' Order types: only active ones, optionally by current account.
+        ' Order types: only active ones (the shipped remote order type and two here), optionally by
+        ' current account.
         Dim tipos As New clsTipos_Pedidos
-        Assert.Equal(2, tipos.getTipos_Pedidos_DataSet("").Tables(0).Rows.Count)
+        Assert.Equal(3, tipos.getTipos_Pedidos_DataSet("").Tables(0).Rows.Count)
         Assert.Equal("CONTADO B", tipos.getTipos_Pedidos_DataSet("False").Tables(0).Rows(0).Item("Comprobante"))
         Dim tipo As New clsTipo_Pedido
         tipo.getTipo_Pedido(9001)

@@ -18,7 +18,8 @@ Public Class MenuPrincipalTests
         Ejecutar("UPDATE configuracion_sistema SET nombre_fantasia_empresa = 'Ferretería Sur', pedidos_remotos = false, " &
                  "identificarse_en_pedidos_remotos = false, utilizar_marcas_rubros_en_pedidos_remotos = true, " &
                  "mostrar_imagenes_productos_remotos = true, mostrar_stock_productos_remotos = false, " &
-                 "mostrar_stock_detalle_productos_remotos = false, redondear_precios_productos = false")
+                 "mostrar_stock_detalle_productos_remotos = false, redondear_precios_productos = false, " &
+                 "porcentaje_descuento_clientes_pago_termino = 5")
         Ejecutar("INSERT INTO monedas (id_moneda, des_moneda, imp_moneda_precio) VALUES (7001, 'PESO', 1)")
         Ejecutar("INSERT INTO listas_precios (id_lista_precio, des_lista_precio, porc_lista_precio, lista_predeterminada, utiliza_porc_producto, utiliza_porc_iva) VALUES (7001, 'GENERAL', 20, true, false, false)")
         Ejecutar("INSERT INTO productos_marcas (id_producto_marca, des_producto_marca, porc_precio_producto_marca) VALUES (7001, 'ACME', 0), (7002, 'BETA', 0), (7003, 'SIN USO', 0)")
@@ -68,13 +69,12 @@ Public Class MenuPrincipalTests
     <Fact>
     Public Sub BusquedaCalculaCostoFinalPrecioPublicoYSinIVA()
         Global_DescuentoClienteItems = 10
-        Global_PorcDescuentoPagoTermino = 5
         Global_PorcGanancia = 30
         Buscar("TORNILLO")
         Assert.Equal({"TORNILLO CHICO", "TORNILLO GRANDE", "TUERCA PARA TORNILLO"}, Columna("Detalle"))
         ' Precio Sin IVA with the default list's 20%: 1200, 2400, 600.
         Assert.Equal({1200.0, 2400.0, 600.0}, Columna("Precio Sin IVA").Select(Function(v) CDbl(v)))
-        ' Less 10% then 5%: 1200 x 0.9 x 0.95 = 1026.
+        ' Less the client's 10% per item, then the settings' 5% for prompt payment: 1200 x 0.9 x 0.95 = 1026.
         Assert.Equal({1026.0, 2052.0, 513.0}, Columna("Costo Final").Select(Function(v) Math.Round(CDbl(v), 4)))
         Assert.Equal({1333.8, 2667.6, 666.9}, Columna("Precio Público").Select(Function(v) Math.Round(CDbl(v), 4)))
         Assert.Equal({847.9339, 1857.0136, 423.9669}, Columna("Costo Final Sin IVA").Select(Function(v) Math.Round(CDbl(v), 4)))
@@ -136,8 +136,9 @@ Public Class MenuPrincipalTests
             Assert.Equal({"CODIGO", "DETALLE", "RUBRO", "MARCA", "NETO", "FINAL"}, hoja.GetRow(0).Cells.Select(Function(c) c.StringCellValue))
             Assert.Equal("TORNILLO GRANDE", hoja.GetRow(2).GetCell(1).StringCellValue)
             Assert.Equal("BETA", hoja.GetRow(2).GetCell(3).StringCellValue)
-            Assert.Equal(2400 / 1.105, hoja.GetRow(2).GetCell(4).NumericCellValue, 6)
-            Assert.Equal(2400.0, hoja.GetRow(2).GetCell(5).NumericCellValue, 6)
+            ' Costo Final less the settings' 5% for prompt payment, and without its 10.5% VAT.
+            Assert.Equal(2400 * 0.95 / 1.105, hoja.GetRow(2).GetCell(4).NumericCellValue, 6)
+            Assert.Equal(2400 * 0.95, hoja.GetRow(2).GetCell(5).NumericCellValue, 6)
             Assert.Equal("U1", hoja.GetRow(3).GetCell(0).StringCellValue)
             Assert.Equal(4, hoja.PhysicalNumberOfRows)
             Assert.Equal("Terminado", frm.lblProgreso.Text)
