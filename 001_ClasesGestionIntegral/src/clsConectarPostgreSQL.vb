@@ -50,10 +50,11 @@ Namespace Global.ClasesConexionGestionIntegral
         End Sub
 
         ''' <summary>
-        ''' The values in parametros are bound in order to @p0, @p1, ... of the query.
+        ''' The values in parametros are bound in order to @p0, @p1, ... of the query. A query on
+        ''' an instance that is not open (never opened, or closed by an earlier call) opens it.
         ''' </summary>
         Private Function comando(ByVal query As String, ByVal parametros() As Object) As NpgsqlCommand
-            If conexion Is Nothing Then openConection()
+            If conexion Is Nothing OrElse conexion.State = ConnectionState.Closed Then openConection()
             Dim cmd As New NpgsqlCommand(query, conexion, If(conexion Is conexionTransaccion, transaccion, Nothing))
             For i As Integer = 0 To parametros.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, parametros(i))

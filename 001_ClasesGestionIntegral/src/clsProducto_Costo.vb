@@ -110,8 +110,6 @@ Public Class clsProducto_Costo
                 ' This is an exact Double comparison, so any difference at all writes a new
                 ' history row. Products whose cost did not change get no extra history row.
                 If impPF <> impPF_Nuevo Then
-                    ' traerImporteProductosFormulasItems left conPostgreSQL on its own, closed connection.
-                    conPostgreSQL.openConection("")
 
                     'Cargo el último costo en histórico
                     query = "INSERT INTO productos_costos "
@@ -146,7 +144,6 @@ Public Class clsProducto_Costo
                     query += "WHERE (id_producto = " & idPFI_PP & ")"
 
                     boolRetorno = conPostgreSQL.actualizacion(query)
-                    conPostgreSQL.closeConection()
 
                 End If
 
