@@ -1,4 +1,4 @@
--- Area A of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Catálogo, precios, stock y configuración. The tables its classes insert into, and those only they read.
 
 CREATE TABLE productos_marcas (
     id_producto_marca BIGSERIAL PRIMARY KEY,

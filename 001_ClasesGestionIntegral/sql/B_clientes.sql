@@ -1,4 +1,4 @@
--- Area B of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Clientes, proveedores, pedidos, presupuestos y remitos. The tables its classes insert into, and those only they read.
 
 CREATE TABLE clientes_tipos (
     id_cliente_tipo BIGSERIAL PRIMARY KEY,

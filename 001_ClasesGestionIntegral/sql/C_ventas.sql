@@ -1,4 +1,4 @@
--- Area C of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Ventas: comprobantes, notas, percepciones, tributos, IVA. The tables its classes insert into, and those only they read.
 
 -- Sale vouchers and their parts
 

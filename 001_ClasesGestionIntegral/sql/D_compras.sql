@@ -1,4 +1,4 @@
--- Area D of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Compras, órdenes de compra y pagos. The tables its classes insert into, and those only they read.
 CREATE TABLE ajustes_cuenta_corriente_proveedores (
     id_ajuste_cuenta_corriente_proveedor BIGSERIAL PRIMARY KEY,
     des_ajuste_cuenta_corriente_proveedor TEXT,

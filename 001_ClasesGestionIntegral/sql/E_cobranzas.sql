@@ -1,4 +1,4 @@
--- Area E of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Cobranzas: recibos, retenciones sufridas, ajustes de clientes. The tables its classes insert into, and those only they read.
 
 -- Receipts and their types
 CREATE TABLE tipos_recibos (

@@ -1,4 +1,4 @@
--- Area F of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Tesorería: bancos, cheques, tarjetas, cajas, fondos y gastos. The tables its classes insert into, and those only they read.
 
 CREATE TABLE bancos (
     id_banco BIGSERIAL PRIMARY KEY,

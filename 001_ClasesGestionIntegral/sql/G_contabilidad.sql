@@ -1,4 +1,4 @@
--- Area G of shared/jobs.md: the tables its classes insert into, and those only they read.
+-- Contabilidad, operarios y permisos, garantías, utilidades. The tables its classes insert into, and those only they read.
 
 -- Plan de cuentas (clsPlan_de_Cuenta, clsPlanes_de_Cuentas)
 CREATE TABLE planes_de_cuentas (

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports NPOI.HSSF.UserModel
 
 ''' <summary>
-''' The main window's own jobs (P1, P3, P4, P10, P11, P12, P13 of shared/jobs.md) through
+''' The main window's own jobs through
 ''' frmMenuPrincipal as the program opens it, against the test database. Two brands and two rubros
 ''' with three cart products, one brand without any, and a default price list of 20%.
 ''' </summary>

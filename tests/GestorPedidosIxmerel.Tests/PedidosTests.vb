@@ -58,7 +58,7 @@ Friend Class Respuestas
 End Class
 
 ''' <summary>
-''' The cart and order jobs (P2, P5 to P9 of shared/jobs.md) through the program's own forms,
+''' The cart and order jobs through the program's own forms,
 ''' against the test database. Each test makes its own client and products.
 ''' </summary>
 Public Class PedidosTests
