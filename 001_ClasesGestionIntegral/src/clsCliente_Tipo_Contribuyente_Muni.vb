@@ -153,12 +153,12 @@ Public Class clsCliente_Tipo_Contribuyente_Muni
         Return v_id_cliente_tipo_contribuyente_muni
 
     End Function
-    Function getporc_alicuota_retencion() As Long
+    Function getporc_alicuota_retencion() As String
 
         Return v_porc_alicuota_retencion
 
     End Function
-    Function getporc_alicuota_percepcion() As Long
+    Function getporc_alicuota_percepcion() As String
 
         Return v_porc_alicuota_percepcion
 

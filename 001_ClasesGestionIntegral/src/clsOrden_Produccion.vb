@@ -333,7 +333,7 @@ Public Class clsOrden_Produccion
         getobs_orden_produccion = v_obs_orden_produccion
     End Function
 
-    Public Function getfec_cambio_estado_orden_produccion() As Long
+    Public Function getfec_cambio_estado_orden_produccion() As String
         getfec_cambio_estado_orden_produccion = v_fec_cambio_estado_orden_produccion
     End Function
 

@@ -489,6 +489,7 @@ Public Class AreaA_CatalogoTests
             Assert.True(opi.guardarOrdenProduccionItem())
             orden.getOrdenProduccion(idOrden)
             Assert.Equal("ZA PAN", orden.getdes_producto())
+            Assert.Equal(New Date(2024, 4, 5, 9, 0, 0), CDate(orden.getfec_cambio_estado_orden_produccion()))
             ' 5 orders x 2 breads made; 5 x 3 flour used.
             Assert.Equal(10.0, p.getStock("True", idPan, idDeposito))
             Assert.Equal(-15.0, p.getStock("True", idHarina, idDeposito))

@@ -321,9 +321,13 @@ Public Class AreaB_ClientesTests
         Dim m As New clsCliente_Tipo_Contribuyente_Muni
         m.nuevoCliente_Tipo_Contribuyente_Muni()
         Poner(m, "des_cliente_tipo_contribuyente_muni=CONVENIO B;predeterminado=False;porc_alicuota_retencion=3.5;" &
-              "porc_alicuota_percepcion=1")
+              "porc_alicuota_percepcion=1.5")
         m.guardarCliente_Tipo_Contribuyente_Muni()
         Assert.True(m.existeCliente_Tipo_Contribuyente_Muni("CONVENIO B"))
+        m.getCliente_Tipo_Contribuyente_Muni(CLng(Valor("SELECT id_cliente_tipo_contribuyente_muni AS valor FROM clientes_tipos_contribuyentes_muni " &
+                                                        "WHERE des_cliente_tipo_contribuyente_muni = 'CONVENIO B'")))
+        Assert.Equal(3.5, CDbl(m.getporc_alicuota_retencion()))
+        Assert.Equal(1.5, CDbl(m.getporc_alicuota_percepcion()))
 
         ' Temporary current account: two movements saved, then all removed.
         Dim idCliente As Long = CLng(NuevoCliente("20-55555555-5", "CLIENTE CTA CTE").getid_cliente())
