@@ -2,7 +2,8 @@ Imports ClasesConexionGestionIntegral
 
 ''' <summary>
 ''' Holds one income-tax withholding as text fields. The setters fill the fields and
-''' guardarRetencionGanancia inserts them. getRetencion_Ganancia loads the fields plus the supplier
+''' guardarRetencionGanancia inserts them, guardarRetencion_Ganancia_SinPago without the payment.
+''' getRetencion_Ganancia loads the fields plus the supplier
 ''' name, address and formatted payment number. Every database method opens its own connection and
 ''' closes it before returning.
 ''' </summary>
@@ -103,12 +104,35 @@ Public Class clsRetencion_Ganancia
         conPostgreSQL.closeConection()
         Return resultado
     End Function
+    ''' <summary>
+    ''' Inserts the same columns as guardarRetencionGanancia except fk_id_pago, which stays NULL, so
+    ''' v_fk_id_pago is not read. The other fields follow the same conversion rules.
+    ''' </summary>
     Public Function guardarRetencion_Ganancia_SinPago() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        query = "INSERT INTO Retenciones_Ganancias "
+        query = query & "(fec_retencion_ganancia, "
+        query = query & "imp_retencion, "
+        query = query & "imp_presente_pago, "
+        query = query & "imp_neto_presente_pago, "
+        query = query & "imp_pagos_anteriores, "
+        query = query & "imp_minimo_imponible, "
+        query = query & "imp_base_calculo, "
+        query = query & "porc_retencion_ganancia, "
+        query = query & "imp_retenciones_anteriores, "
+        query = query & "imp_a_retener, "
+        query = query & "nro_retencion_ganancia, "
+        query = query & "fk_id_proveedor) "
+        query = query & "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11)"
+
         Dim resultado As Boolean
-        resultado = conPostgreSQL.insercion(query)
+        resultado = conPostgreSQL.insercion(query, CDate(v_fec_retencion_ganancia), CDbl(v_imp_retencion), _
+            CDbl(v_imp_presente_pago), CDbl(v_imp_neto_presente_pago), CDbl(v_imp_pagos_anteriores), _
+            CDbl(v_imp_minimo_imponible), CDbl(v_imp_base_calculo), CDbl(v_porc_retencion_ganancia), _
+            CDbl(v_imp_retenciones_anteriores), CDbl(v_imp_a_retener), CLng(v_nro_retencion_ganancia), _
+            CLng(v_fk_id_proveedor))
 
         conPostgreSQL.closeConection()
         Return resultado
@@ -118,9 +142,11 @@ Public Class clsRetencion_Ganancia
         conPostgreSQL.openConection("")
 
         strFecha = Format(CDate(strFecha), "yyyy-MM-dd HH:mm:ss")
+        query = "UPDATE Retenciones_Ganancias SET imp_presente_pago = @p0, imp_retencion = @p1, "
+        query = query & "nro_retencion_ganancia = @p2, fec_retencion_ganancia = @p3 WHERE id_retencion_ganancia = @p4"
 
         Dim resultado As Boolean
-        resultado = conPostgreSQL.actualizacion(query)
+        resultado = conPostgreSQL.actualizacion(query, impPago, impRetencion, Numero, CDate(strFecha), idRG)
 
         conPostgreSQL.closeConection()
         Return resultado

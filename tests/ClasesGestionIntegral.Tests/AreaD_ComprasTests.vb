@@ -589,4 +589,39 @@ Public Class AreaD_ComprasTests
         Assert.Equal("78", habilitadas.Rows(0).Item("Código"))
     End Sub
 
+    <Fact>
+    Public Sub RetencionGananciaSinPagoYActualizada()
+        Dim rg As New clsRetencion_Ganancia
+        rg.nuevoRetencionGanancia()
+        rg.setfec_retencion_ganancia("2024-06-10")
+        rg.setimp_retencion("12.5")
+        rg.setimp_presente_pago("1000")
+        rg.setimp_neto_presente_pago("826.45")
+        rg.setimp_pagos_anteriores("0")
+        rg.setimp_minimo_imponible("224000")
+        rg.setimp_base_calculo("0")
+        rg.setporc_retencion_ganancia("2")
+        rg.setimp_retenciones_anteriores("0")
+        rg.setimp_a_retener("12.5")
+        rg.setnro_retencion_ganancia("800")
+        rg.setfk_id_proveedor("4001")
+        Assert.True(rg.guardarRetencion_Ganancia_SinPago())
+
+        Dim idRG = CLng(New clsRetenciones_Ganancias().MaximoValor())
+        rg.getRetencion_Ganancia(idRG)
+        Assert.Equal(800L, rg.getnro_retencion_ganancia())
+        Assert.Equal(12.5, CDbl(rg.getimp_retencion()), 6)
+        Assert.Equal(826.45, CDbl(rg.getimp_neto_presente_pago()), 6)
+        Assert.Equal("PROVEEDOR UNO", rg.getraz_soc_proveedor())
+        Assert.Equal("", rg.getnro_pago())
+        Assert.Equal("1", Valor("SELECT COUNT(*) AS valor FROM retenciones_ganancias WHERE id_retencion_ganancia = @p0 AND fk_id_pago IS NULL AND fec_retencion_ganancia = '2024-06-10'", idRG))
+
+        Assert.True(rg.actualizarRetencion_Ganancia(idRG, 2000, 40.25, 801, "2024-07-15"))
+        rg.getRetencion_Ganancia(idRG)
+        Assert.Equal(801L, rg.getnro_retencion_ganancia())
+        Assert.Equal(40.25, CDbl(rg.getimp_retencion()), 6)
+        Assert.Equal(2000.0, CDbl(rg.getimp_presente_pago()), 6)
+        Assert.Equal("2024-07-15", Valor("SELECT to_char(fec_retencion_ganancia, 'YYYY-MM-DD') AS valor FROM retenciones_ganancias WHERE id_retencion_ganancia = @p0", idRG))
+    End Sub
+
 End Class
