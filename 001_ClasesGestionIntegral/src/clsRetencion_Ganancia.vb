@@ -3,9 +3,8 @@ Imports ClasesConexionGestionIntegral
 ''' <summary>
 ''' Holds one income-tax withholding as text fields. The setters fill the fields and
 ''' guardarRetencionGanancia inserts them, guardarRetencion_Ganancia_SinPago without the payment.
-''' getRetencion_Ganancia loads the fields plus the supplier
-''' name, address and formatted payment number. Every database method opens its own connection and
-''' closes it before returning.
+''' getRetencion_Ganancia loads the fields plus the supplier name, address and formatted payment
+''' number. Every database method opens its own connection and closes it before returning.
 ''' </summary>
 Public Class clsRetencion_Ganancia
     Private util As New clsUtilidades
