@@ -11,10 +11,6 @@ CREATE TABLE otro_medio_de_pago (
     imp_otro_medio_de_pago NUMERIC
 );
 
-CREATE TABLE tarjeta_credito_propia (
-    id_tarjeta_credito_propia BIGSERIAL PRIMARY KEY
-);
-
 CREATE TABLE tarjetas_credito (
     id_tarjeta_credito BIGSERIAL PRIMARY KEY,
     des_tarjeta_credito TEXT

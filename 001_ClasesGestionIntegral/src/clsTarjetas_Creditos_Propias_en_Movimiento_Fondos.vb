@@ -44,7 +44,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Movimiento_Fondos
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
         query = "SELECT SUM(tcpmf.imp_tarjeta_credito_propia_en_movimiento_fondo) AS ""Importe"" "
-        ' The inner join to Tarjeta_Credito_Propia leaves out payments whose card id has no
+        ' The inner join to Tarjetas_Creditos_Propias leaves out payments whose card id has no
         ' matching card.
         query &= "FROM Tarjetas_Creditos_Propias_en_Movimientos_Fondos AS tcpmf, "
         query &= "Tarjetas_Creditos_Propias AS tcp, "

@@ -48,7 +48,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Pagos
     End Function
 
     ''' <summary>
-    ''' The inner join with Tarjeta_Credito_Propia counts only lines whose card row exists. Empty
+    ''' The inner join with Tarjetas_Creditos_Propias counts only lines whose card row exists. Empty
     ''' esCtaCte means both account types; zero caja and empty dates mean no filter, and dates apply
     ''' only when both are given.
     ''' </summary>
@@ -61,7 +61,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Pagos
         conPostgreSQL.openConection("")
         query = "SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) AS ""Importe"" " & _
                 "FROM Tarjetas_Creditos_Propias_en_Pagos AS tcpp, " & _
-                "Tarjeta_Credito_Propia AS tcp, " & _
+                "Tarjetas_Creditos_Propias AS tcp, " & _
                 "Tipos_Pagos AS tp, " & _
                 "Pagos AS p " & _
                 "WHERE tcpp.fk_id_pago = p.id_pago " & _
@@ -98,7 +98,7 @@ Public Class clsTarjetas_Creditos_Propias_en_Pagos
         conPostgreSQL.openConection("")
         query = "SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) AS ""Importe"" " & _
                 "FROM Tarjetas_Creditos_Propias_en_Pagos AS tcpp, " & _
-                "Tarjeta_Credito_Propia AS tcp, " & _
+                "Tarjetas_Creditos_Propias AS tcp, " & _
                 "Pagos AS p " & _
                 "WHERE tcpp.fk_id_pago = p.id_pago " & _
                 "AND tcpp.fk_id_tarjeta_credito_propia = tcp.id_tarjeta_credito_propia " & _
@@ -122,8 +122,30 @@ Public Class clsTarjetas_Creditos_Propias_en_Pagos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-
-        getTarjetas_Creditos_Propias_en_Pagos_Dataset = conPostgreSQL.consultas_DataSet(query)
+        ' The payments made with own cards, with the same filters as the card payments in fund
+        ' movements: the cash box when not 0, and the whole days from fechaDesde to fechaHasta when
+        ' both are given.
+        Dim valores As New List(Of Object)
+        query = "SELECT tcpp.id_tarjeta_credito_propia_en_pago AS ""ID"", " & _
+                "p.fec_pago AS ""Fecha"", " & _
+                "tcp.des_tarjeta_credito_propia || ' ' || tcpp.cbte_tarjeta_credito_propia_en_pago AS ""Detalle"", " & _
+                "tcpp.imp_tarjeta_credito_propia_en_pago AS ""Importe"" " & _
+                "FROM Tarjetas_Creditos_Propias_en_Pagos AS tcpp, " & _
+                "Tarjetas_Creditos_Propias AS tcp, " & _
+                "Pagos AS p " & _
+                "WHERE tcpp.fk_id_pago = p.id_pago " & _
+                "AND tcpp.fk_id_tarjeta_credito_propia = tcp.id_tarjeta_credito_propia "
+        If FiltroIDCaja <> 0 Then
+            query &= "AND tcpp.fk_id_caja = @p" & valores.Count & " "
+            valores.Add(FiltroIDCaja)
+        End If
+        If fechaDesde <> "" And fechaHasta <> "" Then
+            query &= "AND (p.fec_pago BETWEEN @p" & valores.Count & " AND @p" & (valores.Count + 1) & ") "
+            valores.Add(CDate(fechaDesde).Date)
+            valores.Add(CDate(fechaHasta).Date.AddDays(1).AddSeconds(-1))
+        End If
+        query &= "ORDER BY p.fec_pago "
+        getTarjetas_Creditos_Propias_en_Pagos_Dataset = conPostgreSQL.consultas_DataSet(query, valores.ToArray())
         conPostgreSQL.closeConection()
 
     End Function

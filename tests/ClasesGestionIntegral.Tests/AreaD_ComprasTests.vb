@@ -25,7 +25,7 @@ Public Class AreaD_ComprasTests
         "productos|id_producto", "transportes|id_transporte", "cajas|id_caja", "efectivo_medio_de_pago|id_efectivo_medio_de_pago",
         "cheques|id_cheque", "cheques_propios|id_cheque_propio", "movimientos_cuentas_bancarias|id_movimiento_cuenta_bancaria",
         "cuentas_bancarias|id_cuenta_bancaria", "bancos|id_banco", "otro_medio_de_pago|id_otro_medio_de_pago",
-        "efectivo_deposito_bancario|id_efectivo_deposito_bancario", "tarjeta_credito_propia|id_tarjeta_credito_propia"}
+        "efectivo_deposito_bancario|id_efectivo_deposito_bancario"}
 
     Public Sub New()
         Limpiar()
@@ -53,6 +53,8 @@ Public Class AreaD_ComprasTests
             Dim p = r.Split("|"c)
             Ejecutar("DELETE FROM " & p(0) & " WHERE " & p(1) & " >= 4001")
         Next
+        ' The own card gets a serial id, so it goes by its description.
+        Ejecutar("DELETE FROM tarjetas_creditos_propias WHERE des_tarjeta_credito_propia = 'CORPORATIVA D'")
     End Sub
 
     Private Shared Function Num(ByVal sql As String) As Double
@@ -400,6 +402,23 @@ Public Class AreaD_ComprasTests
         Return CLng(New clsPagos().MaximoValor())
     End Function
 
+    ''' <summary>Saves the own credit card "CORPORATIVA D", which Limpiar removes, and returns its id.</summary>
+    Private Function GuardarTarjetaPropia() As Long
+        With New clsTarjeta_Credito_Propia
+            .setdes_tarjeta_credito_propia("CORPORATIVA D") : .setfk_id_plan_de_cuenta("4001") : .setes_activa("True")
+            .setobs_tarjeta_credito_propia("") : .setfec_venc_tarjeta_credito_propia("2028-12-31")
+            Assert.True(.guardarTarjeta_Credito_Propia())
+        End With
+        Return CLng(Valor("SELECT MAX(id_tarjeta_credito_propia) AS valor FROM tarjetas_creditos_propias"))
+    End Function
+
+    Private Sub GuardarPagoConTarjetaPropia(ByVal idPago As Long, ByVal idTarjeta As Long, ByVal importe As String, ByVal cbte As String)
+        Dim tc As New clsTarjeta_Credito_Propia_en_Pago
+        tc.nuevotarjeta_credito_propia_en_pago() : tc.setfk_id_pago(CStr(idPago)) : tc.setfk_id_caja("4001") : tc.setfk_id_tarjeta_credito_propia(CStr(idTarjeta))
+        tc.setimp_tarjeta_credito_propia_en_pago(importe) : tc.setcbte_tarjeta_credito_propia_en_pago(cbte) : tc.setobs_tarjeta_credito_propia_en_pago("")
+        Assert.True(tc.guardarTarjeta_Credito_Propia_en_Pago())
+    End Sub
+
     Private Function GuardarRetencion(ByVal idPago As Long, ByVal nro As String, ByVal importe As String) As Boolean
         Dim rg As New clsRetencion_Ganancia
         rg.nuevoRetencionGanancia()
@@ -428,7 +447,7 @@ Public Class AreaD_ComprasTests
         Ejecutar("INSERT INTO movimientos_cuentas_bancarias (id_movimiento_cuenta_bancaria, imp_movimiento_cuenta_bancaria) VALUES (4001, 400)")
         Ejecutar("INSERT INTO otro_medio_de_pago (id_otro_medio_de_pago, imp_otro_medio_de_pago, des_otro_medio_de_pago) VALUES (4001, 50, 'COMPENSACION')")
         Ejecutar("INSERT INTO efectivo_deposito_bancario (id_efectivo_deposito_bancario, imp_efectivo_deposito_bancario, imp_equivalente_peso) VALUES (4001, 60, 1)")
-        Ejecutar("INSERT INTO tarjeta_credito_propia (id_tarjeta_credito_propia) VALUES (4001)")
+        Dim idTarjeta = GuardarTarjetaPropia()
         Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
         Dim idCC = GuardarComprobante(4001, 90, "0")
         GuardarItem(idCC, "1", "1000", "21", "0", "0", idCuenta, "")
@@ -454,10 +473,7 @@ Public Class AreaD_ComprasTests
         Dim edb As New clsEfectivo_Deposito_Bancario_en_Pagos
         edb.nuevoEfectivo_Deposito_Bancario_en_Pago() : edb.setfk_id_pago(CStr(idPago)) : edb.setfk_id_caja("4001") : edb.setfk_id_efectivo_deposito_bancario("4001")
         Assert.True(edb.guardarEfectivo_Deposito_Bancario_en_Pago())
-        Dim tc As New clsTarjeta_Credito_Propia_en_Pago
-        tc.nuevotarjeta_credito_propia_en_pago() : tc.setfk_id_pago(CStr(idPago)) : tc.setfk_id_caja("4001") : tc.setfk_id_tarjeta_credito_propia("4001")
-        tc.setimp_tarjeta_credito_propia_en_pago("70") : tc.setcbte_tarjeta_credito_propia_en_pago("C-1") : tc.setobs_tarjeta_credito_propia_en_pago("")
-        Assert.True(tc.guardarTarjeta_Credito_Propia_en_Pago())
+        GuardarPagoConTarjetaPropia(idPago, idTarjeta, "70", "C-1")
         Dim ncp As New clsNota_Credito_Compra_en_Pago
         ncp.nuevoNotaCreditoCompra_en_Pago() : ncp.setfk_id_pago(CStr(idPago)) : ncp.setfk_id_caja("4001") : ncp.setfk_id_comprobante_compra(CStr(idNC))
         Assert.True(ncp.guardarNotaCreditoCompra_en_Pago())
@@ -552,6 +568,30 @@ Public Class AreaD_ComprasTests
         pago.setfec_pago("2024-06-11")
         Assert.True(pago.actualizarPago(idNuevo))
         Assert.True(pago.existePago("1", "17", 4001))
+    End Sub
+
+    <Fact>
+    Public Sub TarjetaPropiaEnPagosTotalesYListado()
+        Ejecutar("INSERT INTO cajas (id_caja, des_caja) VALUES (4001, 'CAJA')")
+        Dim idTarjeta = GuardarTarjetaPropia()
+        ' An order of payment on 2024-06-10 with 70 on the card, a cash payment on 2024-06-20 with 30.
+        GuardarPagoConTarjetaPropia(GuardarPago("30"), idTarjeta, "70", "C-1")
+        Dim idContado = GuardarPago("31")
+        Dim pago As New clsPago
+        pago.getPago(idContado)
+        pago.setfec_pago("2024-06-20") : pago.setfk_id_tipo_pago("4002")
+        Assert.True(pago.actualizarPago(idContado))
+        GuardarPagoConTarjetaPropia(idContado, idTarjeta, "30", "C-2")
+
+        Dim tarjetas As New clsTarjetas_Creditos_Propias_en_Pagos
+        Assert.Equal(70.0, tarjetas.traerImporte_Tarjetas_Creditos_Propias_en_Pagos("True", "", "", 4001), 6)
+        Assert.Equal(100.0, tarjetas.traerImporte_Tarjetas_Creditos_Propias_en_Pagos("", "2024-06-01", "2024-06-20"), 6)
+        ' Up to the start of the day given.
+        Assert.Equal(70.0, tarjetas.traerImporte_Tarjetas_Creditos_Propias_en_Pagos_FechaHasta("2024-06-20", 4001), 6)
+        Dim listado = tarjetas.getTarjetas_Creditos_Propias_en_Pagos_Dataset("2024-06-11", "2024-06-20", 4001).Tables(0)
+        Assert.Equal(1, listado.Rows.Count)
+        Assert.Equal(30.0, CDbl(listado.Rows(0).Item("Importe")), 6)
+        Assert.Equal("CORPORATIVA D C-2", listado.Rows(0).Item("Detalle"))
     End Sub
 
     <Fact>
