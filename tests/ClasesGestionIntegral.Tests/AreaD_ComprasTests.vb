@@ -420,6 +420,13 @@ Public Class AreaD_ComprasTests
     End Sub
 
     Private Function GuardarRetencion(ByVal idPago As Long, ByVal nro As String, ByVal importe As String) As Boolean
+        Dim rg = NuevaRetencion(nro, importe)
+        rg.setfk_id_pago(CStr(idPago))
+        Return rg.guardarRetencionGanancia()
+    End Function
+
+    ''' <summary>A withholding of supplier 4001 on 2024-06-10, every field but the payment set.</summary>
+    Private Function NuevaRetencion(ByVal nro As String, ByVal importe As String) As clsRetencion_Ganancia
         Dim rg As New clsRetencion_Ganancia
         rg.nuevoRetencionGanancia()
         rg.setfec_retencion_ganancia("2024-06-10")
@@ -433,9 +440,8 @@ Public Class AreaD_ComprasTests
         rg.setimp_retenciones_anteriores("0")
         rg.setimp_a_retener(importe)
         rg.setnro_retencion_ganancia(nro)
-        rg.setfk_id_pago(CStr(idPago))
         rg.setfk_id_proveedor("4001")
-        Return rg.guardarRetencionGanancia()
+        Return rg
     End Function
 
     <Fact>
@@ -631,20 +637,7 @@ Public Class AreaD_ComprasTests
 
     <Fact>
     Public Sub RetencionGananciaSinPagoYActualizada()
-        Dim rg As New clsRetencion_Ganancia
-        rg.nuevoRetencionGanancia()
-        rg.setfec_retencion_ganancia("2024-06-10")
-        rg.setimp_retencion("12.5")
-        rg.setimp_presente_pago("1000")
-        rg.setimp_neto_presente_pago("826.45")
-        rg.setimp_pagos_anteriores("0")
-        rg.setimp_minimo_imponible("224000")
-        rg.setimp_base_calculo("0")
-        rg.setporc_retencion_ganancia("2")
-        rg.setimp_retenciones_anteriores("0")
-        rg.setimp_a_retener("12.5")
-        rg.setnro_retencion_ganancia("800")
-        rg.setfk_id_proveedor("4001")
+        Dim rg = NuevaRetencion("800", "12.5")
         Assert.True(rg.guardarRetencion_Ganancia_SinPago())
 
         Dim idRG = CLng(New clsRetenciones_Ganancias().MaximoValor())
