@@ -177,7 +177,7 @@ Public Class clsPercepcion_x_Comprobante_Venta
         Return v_fk_id_comprobante_venta
 
     End Function
-    Function getimp_base_imponible() As Long
+    Function getimp_base_imponible() As String
 
         Return v_imp_base_imponible
 

@@ -100,7 +100,7 @@ Public Class AreaC_VentasTests
         p.nuevoPercepcion_x_Comprobante_Venta()
         p.setfk_id_comprobante_venta(CStr(idCV))
         p.setfk_id_percepcion("9001")
-        p.setimp_base_imponible("1000")
+        p.setimp_base_imponible("1234.56")
         p.setporc_alicuota("3")
         p.setimp_percepcion(importe)
         p.setanio_aplicacion("2024")
@@ -143,6 +143,9 @@ Public Class AreaC_VentasTests
         Assert.Equal(45.36, items.getImporteTotaLIVA(idCV), 6)
         Assert.Equal(296.36, items.getImporteTotalComprobante(idCV), 6)
         Assert.Equal(30.0, New clsPercepciones_x_Comprobantes_Ventas().traerImporteTotalPercepciones(idCV), 6)
+        Dim per As New clsPercepcion_x_Comprobante_Venta
+        per.getPercepcion_x_Comprobante_Venta(CLng(New clsPercepciones_x_Comprobantes_Ventas().getPercepciones_x_Comprobantes_Ventas_DataSet(idCV).Tables(0).Rows(0).Item("ID")))
+        Assert.Equal(1234.56, CDbl(per.getimp_base_imponible()), 6)
         Dim lista As DataTable = New clsComprobantes_Ventas().getComprobantes_Ventas_DataSet("True", FiltroNroComprobanteVenta:="101").Tables(0)
         Assert.Equal(1, lista.Rows.Count)
         Assert.Equal("Factura Z 0009-00000101", lista.Rows(0).Item("Comprobante"))
