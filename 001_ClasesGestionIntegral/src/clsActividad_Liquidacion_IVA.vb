@@ -53,6 +53,7 @@ Public Class clsActividad_Liquidacion_IVA
 
         conPostgreSQL.openConection("")
 
+        Try
         query = "INSERT INTO actividades_liquidacion_iva "
 
         query = query + "(des_actividad_liquidacion_iva, "
@@ -71,8 +72,10 @@ Public Class clsActividad_Liquidacion_IVA
 
         conPostgreSQL.insercion(query)
 
+        Finally
         'Desconecto la base
         conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
@@ -114,6 +117,7 @@ Public Class clsActividad_Liquidacion_IVA
         conPostgreSQL = New clsConectarPostgreSQL
 
         conPostgreSQL.openConection("")
+        Try
         query = "UPDATE actividades_liquidacion_iva  "
         query = query + "SET des_actividad_liquidacion_iva = '" + textoSQL(v_des_actividad_liquidacion_iva) + "', "
         query = query + "cod_actividad_liquidacion_iva = '" + textoSQL(v_cod_actividad_liquidacion_iva) + "', "
@@ -123,8 +127,10 @@ Public Class clsActividad_Liquidacion_IVA
         query = query + "WHERE (id_actividad_liquidacion_iva = " + CStr(idALI) + ")"
         conPostgreSQL.actualizacion(query)
 
+        Finally
         'Desconecto la base
         conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
