@@ -34,7 +34,6 @@ Public Class clsAjuste_Cuenta_Corriente_Cliente_en_Recibo
     Public Function guardarAjusteCuentaCorrienteClientes_en_Recibo() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO ajustes_cuenta_corriente_clientes_en_recibos "
         query = query + "(fk_id_recibo, "
         query = query + "fk_id_caja, "
@@ -47,6 +46,7 @@ Public Class clsAjuste_Cuenta_Corriente_Cliente_en_Recibo
 
         ' The result of insercion is returned as is. The new row's id is not read back into
         ' this object.
+        conPostgreSQL.openConection("")
         guardarAjusteCuentaCorrienteClientes_en_Recibo = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
