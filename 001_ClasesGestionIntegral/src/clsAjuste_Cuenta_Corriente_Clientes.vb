@@ -41,8 +41,6 @@ Public Class clsAjuste_Cuenta_Corriente_Clientes
     Public Function guardarAjuste_Cuenta_Corriente_Cliente() As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Ajustes_Cuenta_Corriente_Clientes "
         query &= "(des_ajuste_cuenta_corriente_cliente, "
         query &= "fec_ajuste_cuenta_corriente_cliente, "
@@ -55,8 +53,9 @@ Public Class clsAjuste_Cuenta_Corriente_Clientes
         query &= "'" & v_fec_ajuste_cuenta_corriente_cliente & "', "
         query &= CLng(v_fk_id_cliente) & ", "
         query &= CBool(v_es_ctacte) & ", "
-        query &= CDbl(v_imp_ajuste_cuenta_corriente_cliente) & ") "
+        query &= CDbl(v_imp_ajuste_cuenta_corriente_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
+        conPostgreSQL.openConection("")
         guardarAjuste_Cuenta_Corriente_Cliente = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -69,15 +68,14 @@ Public Class clsAjuste_Cuenta_Corriente_Clientes
     Public Function actualizarAjuste_Cuenta_Corriente_Cliente(ByVal idAjuste As Long) As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE Ajustes_Cuenta_Corriente_Clientes "
         query &= "SET des_ajuste_cuenta_corriente_cliente = '" & Replace(v_des_ajuste_cuenta_corriente_cliente, "'", "''") & "', "
         query &= "fec_ajuste_cuenta_corriente_cliente = '" & v_fec_ajuste_cuenta_corriente_cliente & "', "
         query &= "es_ctacte = " & CBool(v_es_ctacte) & ", "
-        query &= "imp_ajuste_cuenta_corriente_cliente = " & CDbl(v_imp_ajuste_cuenta_corriente_cliente) & " "
+        query &= "imp_ajuste_cuenta_corriente_cliente = " & CDbl(v_imp_ajuste_cuenta_corriente_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query &= "WHERE (id_ajuste_cuenta_corriente_cliente = " & idAjuste & ")"
 
+        conPostgreSQL.openConection("")
         actualizarAjuste_Cuenta_Corriente_Cliente = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
