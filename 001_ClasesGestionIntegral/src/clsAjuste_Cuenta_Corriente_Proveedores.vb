@@ -37,6 +37,7 @@ Public Class clsAjuste_Cuenta_Corriente_Proveedores
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        Try
         query = "INSERT INTO Ajustes_Cuenta_Corriente_Proveedores "
         query = query & "(des_ajuste_cuenta_corriente_proveedor, "
         query = query & "fec_ajuste_cuenta_corriente_proveedor, "
@@ -55,10 +56,12 @@ Public Class clsAjuste_Cuenta_Corriente_Proveedores
         ' A Boolean concatenates as True or False, which PostgreSQL reads as boolean keywords in
         ' any letter case.
         query = query & CBool(v_es_ctacte) & ", "
-        query = query & CDbl(v_imp_ajuste_cuenta_corriente_proveedor) & ") "
+        query = query & CDbl(v_imp_ajuste_cuenta_corriente_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
         guardarAjuste_Cuenta_Corriente_Proveedor = conPostgreSQL.insercion(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -69,16 +72,19 @@ Public Class clsAjuste_Cuenta_Corriente_Proveedores
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        Try
         query = "UPDATE Ajustes_Cuenta_Corriente_Proveedores "
         query = query & "SET des_ajuste_cuenta_corriente_proveedor = '" & Replace(v_des_ajuste_cuenta_corriente_proveedor, "'", "''") & "', "
         query = query & "fec_ajuste_cuenta_corriente_proveedor = '" & v_fec_ajuste_cuenta_corriente_proveedor & "', "
         query = query & "es_ctacte = " & CBool(v_es_ctacte) & ", "
-        query = query & "imp_ajuste_cuenta_corriente_proveedor = " & CDbl(v_imp_ajuste_cuenta_corriente_proveedor) & " "
+        query = query & "imp_ajuste_cuenta_corriente_proveedor = " & CDbl(v_imp_ajuste_cuenta_corriente_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query = query & "WHERE (id_ajuste_cuenta_corriente_proveedor = " & idAjuste & ")"
 
         actualizarAjuste_Cuenta_Corriente_Proveedor = conPostgreSQL.actualizacion(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getMensajedeError() As String
