@@ -257,7 +257,7 @@ Public Class clsAjustes_Cuenta_Corriente_Proveedores
         query &= "WHERE paccp.fk_id_ajuste_cuenta_corriente_proveedor = accp.id_ajuste_cuenta_corriente_proveedor)"
         query &= ",0) "
         query &= ") "
-        query &= " > " & Global_dblRedondeo & ")  "
+        query &= " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")  "
 
         query &= "ORDER BY accp.fec_ajuste_cuenta_corriente_proveedor "
 
