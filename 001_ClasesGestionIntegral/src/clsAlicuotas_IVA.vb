@@ -101,7 +101,7 @@ Public Class clsAlicuota_IVA
         query = query & "ai.cod_alicuota_iva, "
         query = query & "ai.imp_alicuota_iva "
         query = query & "FROM Alicuotas_IVA AS ai "
-        query = query & "WHERE ai.imp_alicuota_iva = " & dblImporte & " "
+        query = query & "WHERE ai.imp_alicuota_iva = " & dblImporte.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio Then
