@@ -70,10 +70,10 @@ Public Class clsAsiento_Contable_Movimiento
         query = query & "fk_id_asiento_contable, "
         query = query & "fk_id_plan_de_cuenta) "
 
-        ' Format uses the current culture, so this SQL number literal is only valid when that
-        ' culture's decimal separator is a period. Amounts set through setimp already carry at
+        ' The amount is written with the invariant culture, so this SQL number literal always
+        ' uses a period as decimal separator. Amounts set through setimp already carry at
         ' most two decimals, so three places add no rounding.
-        query = query & "VALUES (" & Format(CDbl(v_imp_asiento_contable_movimiento), "0.000") & ", "
+        query = query & "VALUES (" & CDbl(v_imp_asiento_contable_movimiento).ToString("0.000", System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Single quotes are doubled so the text stays one SQL string literal. For example, O'NEIL
         ' is written as 'O''NEIL'.
         query = query & "'" & v_obs_asiento_contable_movimiento.ToUpper.Replace("'", "''") & "', "
@@ -105,7 +105,7 @@ Public Class clsAsiento_Contable_Movimiento
         query = query & "es_debe = " & CBool(v_es_debe) & ", "
         query = query & "es_haber = " & CBool(v_es_haber) & ", "
         query = query & "fk_id_plan_de_cuenta = " & CLng(v_fk_id_plan_de_cuenta) & ", "
-        query = query & "imp_asiento_contable_movimiento = " & Format(CDbl(v_imp_asiento_contable_movimiento), "0.00") & ", "
+        query = query & "imp_asiento_contable_movimiento = " & CDbl(v_imp_asiento_contable_movimiento).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "obs_asiento_contable_movimiento = '" & v_obs_asiento_contable_movimiento.ToUpper.Replace("'", "''") & "' "
         ' idMov is a Long, so it goes into the SQL text as plain digits.
         query = query & "WHERE (id_asiento_contable_movimiento = " & idMov & ")"
