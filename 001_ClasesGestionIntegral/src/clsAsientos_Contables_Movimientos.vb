@@ -33,6 +33,7 @@ Public Class clsAsientos_Contables_Movimientos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT ac.id_asiento_contable AS ""ID"", "
         query &= "ac.fec_asiento_contable AS ""Fecha"", "
         query &= "pc.cod_plan_de_cuenta AS ""Código"", "
@@ -96,7 +97,9 @@ Public Class clsAsientos_Contables_Movimientos
         query &= "ac.id_asiento_contable,"
         query &= "acm.id_asiento_contable_movimiento "
         getAsientosContablesMovimientos_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -192,6 +195,7 @@ Public Class clsAsientos_Contables_Movimientos
                                                                            Optional ByVal idPlanDeCuenta As Long = 0) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT ac.id_asiento_contable AS ""ID"", "
         query &= "ac.fec_asiento_contable AS ""Fecha"", "
         query &= "ac.des_asiento_contable AS ""Detalle"", "
@@ -222,7 +226,9 @@ Public Class clsAsientos_Contables_Movimientos
         query &= "ac.fec_asiento_contable, "
         query &= "acm.id_asiento_contable_movimiento "
         getAsientosContablesMovimientos_x_PlanDeCuenta_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
