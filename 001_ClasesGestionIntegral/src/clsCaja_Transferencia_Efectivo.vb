@@ -52,13 +52,10 @@ Public Class clsCaja_Transferencia_Efectivo
 
     ''' <summary>
     ''' Precondition: amount, equivalent, operator, boxes, currency and es_ctacte all hold
-    ''' convertible text. The conversions run after the connection is opened but before any SQL is
-    ''' sent, so bad input raises instead of inserting.
+    ''' convertible text. The conversions run before the connection is opened, so bad input raises
+    ''' instead of inserting.
     ''' </summary>
     Public Function guardarCajaTransferenciaEfectivo() As Boolean
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO cajas_transferencias_efectivo "
 
         query &= "(fec_caja_transferencia_efectivo, "
@@ -76,7 +73,7 @@ Public Class clsCaja_Transferencia_Efectivo
         ' The date goes in quoted as-is. It is already in yyyy-MM-dd HH:mm:ss form, because its
         ' setter is the only writer besides nuevo and the load.
         query &= "VALUES ('" & Me.v_fec_caja_transferencia_efectivo & "', "
-        query &= CDbl(Me.v_imp_caja_transferencia_efectivo) & ", "
+        query &= CDbl(Me.v_imp_caja_transferencia_efectivo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Doubling single quotes keeps the literal closed. For example, ab'c is sent as ab''c.
         query &= "'" & Replace(Me.v_obs_caja_transferencia_efectivo, "'", "''") & "', "
 
@@ -90,9 +87,11 @@ Public Class clsCaja_Transferencia_Efectivo
         query &= CLng(Me.v_fk_id_caja_destino) & ", "
         query &= CLng(Me.v_fk_id_caja_origen) & ", "
 
-        query &= CDbl(Me.v_imp_equivalente_peso) & ", "
+        query &= CDbl(Me.v_imp_equivalente_peso).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(Me.v_fk_id_moneda) & ") "
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim ok As Boolean = conPostgreSQL.insercion(Me.query)
         conPostgreSQL.closeConection()
         Return ok
@@ -103,13 +102,10 @@ Public Class clsCaja_Transferencia_Efectivo
     ''' setters called. The row is chosen by the parameter, not by the loaded id.
     ''' </summary>
     Public Function actualizarCajaTransferenciaEfectivo(ByVal idcaja_transferencia_efectivo As Long) As Boolean
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE cajas_transferencias_efectivo "
 
         query &= "SET fec_caja_transferencia_efectivo = '" & Me.v_fec_caja_transferencia_efectivo & "', "
-        query &= "imp_caja_transferencia_efectivo = " & CDbl(Me.v_imp_caja_transferencia_efectivo) & ", "
+        query &= "imp_caja_transferencia_efectivo = " & CDbl(Me.v_imp_caja_transferencia_efectivo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "obs_caja_transferencia_efectivo = '" & Replace(Me.v_obs_caja_transferencia_efectivo, "'", "''") & "', "
 
         query &= "es_ctacte = " & CBool(Me.v_es_ctacte) & ", "
@@ -117,11 +113,13 @@ Public Class clsCaja_Transferencia_Efectivo
         query &= "fk_id_caja_destino = " & CLng(Me.v_fk_id_caja_destino) & ", "
         query &= "fk_id_caja_origen = " & CLng(Me.v_fk_id_caja_origen) & ", "
 
-        query &= "imp_equivalente_peso = " & CDbl(Me.v_imp_equivalente_peso) & ", "
+        query &= "imp_equivalente_peso = " & CDbl(Me.v_imp_equivalente_peso).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_moneda = " & CLng(Me.v_fk_id_moneda) & " "
 
         query &= "WHERE (id_caja_transferencia_efectivo = " & idcaja_transferencia_efectivo & ")"
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim ok As Boolean = conPostgreSQL.actualizacion(Me.query)
         conPostgreSQL.closeConection()
         Return ok
