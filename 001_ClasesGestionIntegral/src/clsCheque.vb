@@ -53,6 +53,8 @@ Public Class clsCheque
     End Sub
     '------------------------- METODOS AFILIADOS A LA TABLA Cheques ----------------------
     Public Function guardarCheque() As Boolean
+        Dim idBanco As Long = CLng(v_fk_id_banco)
+        Dim importe As Double = CDbl(v_imp_cheque)
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         query = "INSERT INTO Cheques "
@@ -71,14 +73,15 @@ Public Class clsCheque
         ' setter must be called before saving.
         query = query & "'" & v_fec_ven_cheque & "', "
         ' CLng and CDbl parse with the current culture and throw on an empty or non-numeric bank
-        ' id or amount, so a cheque left blank by nuevoCheque fails here before any SQL runs.
-        query = query & CLng(v_fk_id_banco) & ", "
+        ' id or amount, so a cheque left blank by nuevoCheque fails at the start of this method,
+        ' before the connection is opened.
+        query = query & idBanco & ", "
         query = query & "'" & Replace(v_tipo_cheque, "'", "''") & "', "
         query = query & "'" & Replace(v_loc_cheque, "'", "''") & "', "
         ' A new cheque always starts as 'Activo'. v_estado_cheque and the delivery, deposit,
         ' rejection and endorsement dates are not written here.
         query = query & "'Activo', "
-        query = query & CDbl(v_imp_cheque) & ") "
+        query = query & importe.ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
         Dim resultadoInsercion As Boolean
         resultadoInsercion = conPostgreSQL.insercion(query)
@@ -86,9 +89,6 @@ Public Class clsCheque
         Return resultadoInsercion
     End Function
     Public Function actualizarCheque(ByVal idCheque As Long) As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE Cheques "
         ' Only the number, due date, type, location and bank change here. Amount, status and the
         ' status dates are kept.
@@ -98,6 +98,8 @@ Public Class clsCheque
         query = query & "loc_cheque = '" & Replace(v_loc_cheque, "'", "''") & "', "
         query = query & "fk_id_banco = " & CLng(v_fk_id_banco) & " "
         query = query & "WHERE (id_cheque = " & idCheque & ")"
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim resultadoActualizacion As Boolean
         resultadoActualizacion = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
