@@ -41,6 +41,7 @@ Public Class clsCheque_De_Tercero
     Public Function guardarCheque_De_Tercero() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "INSERT INTO Cheques_De_Terceros "
         query = query & "(des_cheque_de_tercero, "
         query = query & "dir_cheque_de_tercero, "
@@ -55,7 +56,9 @@ Public Class clsCheque_De_Tercero
         query = query & "'" & Replace(v_cuit_cheque_de_tercero, "'", "''") & "', "
         query = query & CLng(v_fk_id_cheque) & ") "
         guardarCheque_De_Tercero = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getMensajedeError() As String
