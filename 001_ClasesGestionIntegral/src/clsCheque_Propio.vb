@@ -40,9 +40,6 @@ Public Class clsCheque_Propio
 
     Public Function guardarCheque_Propio() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Cheques_Propios "
         query = query & "(nro_cheque_propio, "
         query = query & "fec_ven_cheque_propio, "
@@ -65,7 +62,10 @@ Public Class clsCheque_Propio
         query = query & "'" & Replace(v_tipo_cheque_propio, "'", "''") & "', "
         ' CDbl throws on an empty or non-numeric amount, so setimp_cheque_propio must be given a
         ' number.
-        query = query & CDbl(v_imp_cheque_propio) & ") "
+        query = query & CDbl(v_imp_cheque_propio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         ' The new row's id is not read back. existeCheque_Propio with the same number and account
         ' stores it in v_id_cheque_propio.
