@@ -95,8 +95,9 @@ Public Class clsCheque_en_Movimiento_Caja
             getCheque_en_MovimientoCaja_x_idCheque = False
         Else
             getCheque_en_MovimientoCaja_x_idCheque = True
-            ' The id field is not loaded here, so getid_cheque_en_movimiento_caja still returns
-            ' its previous value.
+            ' The id field is loaded here as well, so getid_cheque_en_movimiento_caja returns
+            ' the id of this link.
+            v_id_cheque_en_movimiento_caja = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("id_cheque_en_movimiento_caja"))
             v_fk_id_cheque = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_cheque"))
             v_fk_id_movimiento_caja = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_movimiento_caja"))
         End If
