@@ -32,9 +32,6 @@ Public Class clsCheque_en_Recibo
     ''' </summary>
     Public Function guardarCheque_en_Recibo() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Cheques_en_Recibos "
         query &= "(fk_id_recibo, "
         query &= "fk_id_caja, "
@@ -44,6 +41,9 @@ Public Class clsCheque_en_Recibo
         query &= "VALUES (" & CLng(v_fk_id_recibo) & ", "
         query &= CLng(v_fk_id_caja) & ", "
         query &= CLng(v_fk_id_cheque) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarCheque_en_Recibo = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
