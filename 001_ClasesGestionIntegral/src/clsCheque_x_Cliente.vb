@@ -28,16 +28,19 @@ Public Class clsCheque_x_Cliente
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        query = "INSERT INTO Cheques_x_Clientes "
-        query = query & "(fk_id_cheque, "
-        query = query & "fk_id_cliente) "
-        ' After nuevoCheque_x_Cliente both ids are empty, and CLng throws unless both setters were
-        ' called.
-        query = query & "VALUES (" & CLng(v_fk_id_cheque) & ", "
-        query = query & CLng(v_fk_id_cliente) & ") "
+        Try
+            query = "INSERT INTO Cheques_x_Clientes "
+            query = query & "(fk_id_cheque, "
+            query = query & "fk_id_cliente) "
+            ' After nuevoCheque_x_Cliente both ids are empty, and CLng throws unless both setters were
+            ' called.
+            query = query & "VALUES (" & CLng(v_fk_id_cheque) & ", "
+            query = query & CLng(v_fk_id_cliente) & ") "
 
-        conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+            conPostgreSQL.insercion(query)
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
