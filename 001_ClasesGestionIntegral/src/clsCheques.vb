@@ -57,6 +57,7 @@ Public Class clsCheques
         ' current-account filter.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -229,7 +230,9 @@ Public Class clsCheques
         query += ") "
         query += "ORDER BY c.fec_ven_cheque "
         getChequesEnCarteraHastaFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -248,6 +251,7 @@ Public Class clsCheques
         ' with no filters it returns every cheque whose fk_id_banco matches a bank.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -473,7 +477,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_ven_cheque "
 
         getCheques_x_Estado_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -555,6 +561,7 @@ Public Class clsCheques
         ' accounts.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(c.imp_cheque) AS Importe "
@@ -613,7 +620,9 @@ Public Class clsCheques
             traerImporteChequesDepositados_x_idCuentaBancaria_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -629,6 +638,7 @@ Public Class clsCheques
         ' account id 0.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -682,7 +692,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_dep_cheque "
 
         getCheques_x_idCuentaBancaria_DesdeFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -731,6 +743,7 @@ Public Class clsCheques
         ' fec_dep_cheque.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -876,7 +889,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_dep_cheque "
 
         getCheques_Depositados_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -896,6 +911,7 @@ Public Class clsCheques
         ' appears twice, told apart by IDCTC. The dates filter the transfer date.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -1033,7 +1049,9 @@ Public Class clsCheques
         query += "ORDER BY ctc.fec_caja_transferencia_cheque "
 
         getCheques_Transferidos_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1051,6 +1069,7 @@ Public Class clsCheques
         ' filters the entry date.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -1200,7 +1219,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_ven_cheque "
 
         getChequesActivosParaTransferenciaDeCaja_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1216,6 +1237,7 @@ Public Class clsCheques
         ' it is 0.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT COUNT(c.id_cheque) AS ""Cantidad"" "
         query += "FROM Cheques AS c, "
@@ -1281,7 +1303,9 @@ Public Class clsCheques
             traerCantidadChequesActivosParaTransferenciaDeCaja = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1295,6 +1319,7 @@ Public Class clsCheques
         ' both dates must be given for the range to apply.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
         query += "FROM Cheques AS c "
@@ -1332,7 +1357,9 @@ Public Class clsCheques
             traerImporte_Cheques_Activos = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1348,6 +1375,7 @@ Public Class clsCheques
         ' Depósito both show fec_dep_cheque.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -1398,7 +1426,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_dep_cheque "
 
         getCheques_x_idCuentaBancaria_EntreFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1413,6 +1443,7 @@ Public Class clsCheques
         ' lists every date.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "c.id_cheque AS ""ID"", "
@@ -1464,7 +1495,9 @@ Public Class clsCheques
         query += "ORDER BY c.fec_dep_cheque "
 
         getCheques_x_idCuentaBancaria_HastaFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '//////////////////////////////////////////////////////////////////////////////////
@@ -1479,6 +1512,7 @@ Public Class clsCheques
         ' filter, and the account filter always applies, so 0 matches only account id 0.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(c.imp_cheque) AS Importe "
@@ -1519,7 +1553,9 @@ Public Class clsCheques
             traerImporteChequesDepositados_x_idCuentaBancaria_ConciliacionBancaria_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
 End Class
