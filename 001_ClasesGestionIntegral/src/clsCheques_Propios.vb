@@ -21,9 +21,11 @@ Public Class clsCheques_Propios
         query = "SELECT MAX(id_cheque_propio) AS idChequePropio "
         query &= "FROM Cheques_Propios"
 
-        conPostgreSQL.consultas(query)
-
-        conPostgreSQL.closeConection()
+        Try
+            conPostgreSQL.consultas(query)
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         ' The value is read after closeConection, so this relies on conPostgreSQL still holding
         ' the fetched row. MAX over an empty table yields NULL, not a number.
@@ -36,6 +38,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -154,7 +157,9 @@ Public Class clsCheques_Propios
 
         getCheques_Propios_Completo_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
     ''' <summary>
@@ -165,6 +170,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -262,7 +268,9 @@ Public Class clsCheques_Propios
 
         getCheques_Propios_x_idCuentaBancaria_DesdeFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -274,6 +282,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         ' An aggregate without GROUP BY always returns exactly one row. When no cheque matches,
@@ -310,7 +319,9 @@ Public Class clsCheques_Propios
             traerImporteChequesPropios_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -347,6 +358,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -402,13 +414,15 @@ Public Class clsCheques_Propios
 
         query &= "ORDER BY "
         ' The sort key is the year digits followed by the padded week text, and it is compared as
-        ' text. Row order within one week is not fixed. Early January days that ISO places in week
-        ' 52 or 53 get the new year with that week and sort after the rest of that calendar year.
-        query &= "date_part('year'::text, cp.fec_ven_cheque_propio) || to_char(date_part('WEEK'::text, cp.fec_ven_cheque_propio),'00') "
+        ' text. Row order within one week is not fixed. The year is the ISO year of that week, so
+        ' days at the turn of the year sort together with the rest of their week.
+        query &= "date_part('isoyear'::text, cp.fec_ven_cheque_propio) || to_char(date_part('WEEK'::text, cp.fec_ven_cheque_propio),'00') "
 
         getCheques_Propios_EntreFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -420,6 +434,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -481,7 +496,9 @@ Public Class clsCheques_Propios
 
         getCheques_Propios_x_idCuentaBancaria_EntreFecha_DataSet_OrdenPago = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -493,6 +510,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -574,7 +592,9 @@ Public Class clsCheques_Propios
 
         getCheques_Propios_x_idCuentaBancaria_HastaFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -586,6 +606,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_propio AS ""ID"", "
@@ -666,7 +687,9 @@ Public Class clsCheques_Propios
 
         getCheques_Propios_x_idCuentaBancaria_EntreFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -678,6 +701,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "SUM(cp.imp_cheque_propio) "
@@ -701,7 +725,9 @@ Public Class clsCheques_Propios
             traerImporteChequesPropios_HastaFechaConciliacionBancaria = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
     ''' <summary>
@@ -712,6 +738,7 @@ Public Class clsCheques_Propios
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "SUM(cp.imp_cheque_propio) "
@@ -738,7 +765,9 @@ Public Class clsCheques_Propios
             traerImporteChequesPropios_EntreFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
