@@ -120,7 +120,7 @@ Public Class clsCheques_en_Movimientos_Fondos
     Public Function traerImporte_Cheques_en_Egresados_en_MovimientosFondos_IngresadosPorMF_EntreHasta(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal IDCaja As Long = 0, Optional ByVal strIngresoEgreso As String = "") As Double
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT cmf.id_cheque_en_movimiento_fondo, c.imp_cheque "
         query += "FROM Cheques_en_movimientos_fondos AS cmf, "
         query += "Cheques_en_Movimientos_Fondos AS cmfr, "
         query += "Movimientos_Fondos AS mfr, "
@@ -149,6 +149,7 @@ Public Class clsCheques_en_Movimientos_Fondos
             ' movements strictly before the start day count.
             query += "AND (mfr.fec_movimiento_fondo < '" & fechaDesde & "') "
         End If
+        query += ") AS t "
 
         conPostgreSQL.consultas(query)
         If Not conPostgreSQL.estaVacio Then
