@@ -16,11 +16,14 @@ Public Class clsCheques_en_Pagos
     Public Function MaximoValor() As String
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT MAX(id_cheque_en_pago) AS idCheque_en_Pago FROM Cheques_en_Pagos"
 
         conPostgreSQL.consultas(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         Return conPostgreSQL.getCampo("idCheque_en_Pago")
     End Function
@@ -28,6 +31,7 @@ Public Class clsCheques_en_Pagos
     Public Function getCheques_en_Pagos_idPago_Dataset(ByVal idPago As Long) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT cp.id_cheque_en_pago, "
         query &= "cp.fk_id_pago, "
@@ -37,9 +41,11 @@ Public Class clsCheques_en_Pagos
         query &= "WHERE cp.fk_id_pago = " & idPago & " "
 
         Dim Ds As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
 
         Return Ds
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
 
@@ -50,6 +56,7 @@ Public Class clsCheques_en_Pagos
     Public Function existenChequesRechazadosEnPago(ByVal idPago As Long) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cp.id_cheque_en_pago, "
@@ -70,7 +77,9 @@ Public Class clsCheques_en_Pagos
             existenChequesRechazadosEnPago = True
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -81,6 +90,7 @@ Public Class clsCheques_en_Pagos
     Public Function traerImporte_Cheques_en_Pagos(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
         query &= "FROM Cheques_en_Pagos AS cp, "
@@ -116,7 +126,9 @@ Public Class clsCheques_en_Pagos
         Else
             traerImporte_Cheques_en_Pagos = 0
         End If
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -127,6 +139,7 @@ Public Class clsCheques_en_Pagos
     Public Function traerImporte_Cheques_en_Pagos_IngresadosPorRecibos_EntreFecha(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal IDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
         query &= "FROM Cheques_en_Pagos AS cp, "
@@ -163,7 +176,9 @@ Public Class clsCheques_en_Pagos
         Else
             traerImporte_Cheques_en_Pagos_IngresadosPorRecibos_EntreFecha = 0
         End If
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -173,6 +188,7 @@ Public Class clsCheques_en_Pagos
     Public Function traerImporte_Cheques_en_Pagos_IngresadosPorMF_EntreFecha(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal IDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
         query &= "FROM Cheques_en_Pagos AS cp, "
@@ -206,7 +222,9 @@ Public Class clsCheques_en_Pagos
         Else
             traerImporte_Cheques_en_Pagos_IngresadosPorMF_EntreFecha = 0
         End If
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
