@@ -44,6 +44,9 @@ Public Class clsCheques_en_Recibos
     ''' still 'Activo' are summed.
     ''' </summary>
     Public Function traerImporte_Cheques_en_Recibos_HastaFecha(ByVal esCtaCte As String, Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
+        ' Midnight at the start of fechaHasta with a strict <, so receipts dated on fechaHasta
+        ' itself are excluded.
+        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -62,9 +65,6 @@ Public Class clsCheques_en_Recibos
         If FiltroIDCaja <> 0 Then
             query &= "AND cr.fk_id_caja = " & FiltroIDCaja & " "
         End If
-        ' Midnight at the start of fechaHasta with a strict <, so receipts dated on fechaHasta
-        ' itself are excluded.
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
 
         conPostgreSQL.consultas(query)
@@ -82,6 +82,7 @@ Public Class clsCheques_en_Recibos
     ''' Tipos_Recibos is not joined. fechaHasta has the same parse requirement.
     ''' </summary>
     Public Function traerImporte_Cheques_en_Recibos_Activos_HastaFecha(Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
+        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -95,7 +96,6 @@ Public Class clsCheques_en_Recibos
         If FiltroIDCaja <> 0 Then
             query &= "AND cr.fk_id_caja = " & FiltroIDCaja & " "
         End If
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
 
         conPostgreSQL.consultas(query)
@@ -114,8 +114,6 @@ Public Class clsCheques_en_Recibos
     ''' </summary>
     Public Function traerImporte_Cheques_en_Recibos(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
         query &= "FROM Cheques_en_Recibos AS cr, "
         query &= "Cheques AS c, "
@@ -139,6 +137,7 @@ Public Class clsCheques_en_Recibos
             query &= "AND (r.fec_recibo BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio Then
