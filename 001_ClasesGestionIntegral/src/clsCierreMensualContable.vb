@@ -37,9 +37,6 @@ Public Class clsCierreMensualContable
     ''' </summary>
     Public Function guardarCierreMensualContable() As Boolean
 
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO cierres_mensuales_contables "
         query &= "(fk_id_operario, "
         query &= "mes_cierre_mensual_contable, "
@@ -51,6 +48,9 @@ Public Class clsCierreMensualContable
         ' The date goes in as a quoted text literal, already normalised by
         ' setfec_cierre_mensual_contable.
         query &= "'" & v_fec_cierre_mensual_contable & "') "
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         Dim aux As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
