@@ -248,12 +248,12 @@ Public Class clsCliente
         End If
         Me.query += "'" & sqlTexto(Me.v_pais_cliente) & "', "
         Me.query += "'" & sqlTexto(Me.v_orden_cliente) & "', "
-        Me.query += "" & CDbl(Me.v_porcentaje_descuento) & ", "
-        Me.query += "" & CDbl(Me.v_porc_ganancia_cliente) & ", "
+        Me.query += "" & CDbl(Me.v_porcentaje_descuento).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "" & CDbl(Me.v_porc_ganancia_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "" & CLng(Me.v_fk_id_operario) & ", "
-        Me.query += "" & CDbl(Me.v_porcentaje_comision_recibos) & ", "
-        Me.query += "" & CDbl(Me.v_porcentaje_comision_ventas) & ", "
-        Me.query += "" & CDbl(Me.v_porcentaje_descuento_valor_declarado_rv) & ", "
+        Me.query += "" & CDbl(Me.v_porcentaje_comision_recibos).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "" & CDbl(Me.v_porcentaje_comision_ventas).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "" & CDbl(Me.v_porcentaje_descuento_valor_declarado_rv).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "" & CInt(Me.v_primer_control_dias_credito) & ", "
         Me.query += "" & CInt(Me.v_segundo_control_dias_credito) & ", "
         Me.query += "'" & sqlTexto(Me.v_horario_cliente) & "', "
@@ -263,14 +263,14 @@ Public Class clsCliente
         Else
             Me.query += "'" & sqlTexto(Me.v_fec_caducidad_desc_gral) & "', "
         End If
-        Me.query += "" & CDbl(Me.v_limite_credito) & ", "
+        Me.query += "" & CDbl(Me.v_limite_credito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "'" & sqlTexto(Me.v_codigo_verificador_cliente) & "', "
         If Me.v_fec_vencimiento = "" Then
             Me.query += "NULL, "
         Else
             Me.query += "'" & sqlTexto(Me.v_fec_vencimiento) & "', "
         End If
-        Me.query += "" & CDbl(Me.v_porcentaje_descuento_items) & ", "
+        Me.query += "" & CDbl(Me.v_porcentaje_descuento_items).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "" & CInt(Me.v_fk_id_tipo_comprobante_venta) & ", "
         Me.query += "" & CLng(Me.v_fk_id_tipo_iva) & ") "
         guardarCliente = mdlClasesSistema.conPostgreSQL.insercion(Me.query)
@@ -290,6 +290,10 @@ Public Class clsCliente
     '#######################################################
 
     Public Sub setfec_caducidad_desc_gral(ByVal fec_caducidad_desc_gral As String)
+        If Trim(fec_caducidad_desc_gral) = "" Then
+            Me.v_fec_caducidad_desc_gral = ""
+            Exit Sub
+        End If
         Me.v_fec_caducidad_desc_gral = Format(CDate(fec_caducidad_desc_gral), "yyyy-MM-dd")
     End Sub
 
@@ -592,8 +596,8 @@ Public Class clsCliente
         Me.query = "UPDATE clientes "
         Me.query += "SET "
         Me.query += "fk_id_operario = " & CLng(Me.v_fk_id_operario) & ", "
-        Me.query += "porcentaje_comision_recibos = " & CDbl(Me.v_porcentaje_comision_recibos) & ", "
-        Me.query += "porcentaje_comision_ventas = " & CDbl(Me.v_porcentaje_comision_ventas) & " "
+        Me.query += "porcentaje_comision_recibos = " & CDbl(Me.v_porcentaje_comision_recibos).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_comision_ventas = " & CDbl(Me.v_porcentaje_comision_ventas).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         Me.query += "WHERE (id_cliente = " & idCliente & ")"
         actualizarComisionesVendedor = mdlClasesSistema.conPostgreSQL.actualizacion(Me.query)
         mdlClasesSistema.conPostgreSQL.closeConection()
@@ -711,13 +715,13 @@ Public Class clsCliente
         Me.query += "web_cliente = '" & sqlTexto(Me.v_web_cliente) & "', "
         Me.query += "obs_cliente = '" & sqlTexto(Me.v_obs_cliente) & "', "
         Me.query += "pais_cliente = '" & sqlTexto(Me.v_pais_cliente) & "', "
-        Me.query += "limite_credito = " & CDbl(Me.v_limite_credito) & ", "
-        Me.query += "porcentaje_descuento = " & CDbl(Me.v_porcentaje_descuento) & ", "
-        Me.query += "porcentaje_descuento_items = " & CDbl(Me.v_porcentaje_descuento_items) & ", "
-        Me.query += "porcentaje_comision_recibos = " & CDbl(Me.v_porcentaje_comision_recibos) & ", "
-        Me.query += "porcentaje_comision_ventas = " & CDbl(Me.v_porcentaje_comision_ventas) & ", "
-        Me.query += "porcentaje_descuento_valor_declarado_rv = " & CDbl(Me.v_porcentaje_descuento_valor_declarado_rv) & ", "
-        Me.query += "porc_ganancia_cliente = " & CDbl(Me.v_porc_ganancia_cliente) & ", "
+        Me.query += "limite_credito = " & CDbl(Me.v_limite_credito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_descuento = " & CDbl(Me.v_porcentaje_descuento).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_descuento_items = " & CDbl(Me.v_porcentaje_descuento_items).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_comision_recibos = " & CDbl(Me.v_porcentaje_comision_recibos).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_comision_ventas = " & CDbl(Me.v_porcentaje_comision_ventas).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porcentaje_descuento_valor_declarado_rv = " & CDbl(Me.v_porcentaje_descuento_valor_declarado_rv).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "porc_ganancia_cliente = " & CDbl(Me.v_porc_ganancia_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "primer_control_dias_credito = " & CInt(Me.v_primer_control_dias_credito) & ", "
         Me.query += "segundo_control_dias_credito = " & CInt(Me.v_segundo_control_dias_credito) & ", "
         Me.query += "fk_id_tipo_comprobante_venta = " & CInt(Me.v_fk_id_tipo_comprobante_venta) & ", "
@@ -774,7 +778,7 @@ Public Class clsCliente
         mdlClasesSistema.conPostgreSQL.openConection("")
 
         Me.query = "UPDATE clientes "
-        Me.query += "SET porc_ganancia_cliente = '" & dblPorc & "' "
+        Me.query += "SET porc_ganancia_cliente = '" & dblPorc.ToString(System.Globalization.CultureInfo.InvariantCulture) & "' "
         Me.query += "WHERE (id_cliente = " & idCliente & ")"
         mdlClasesSistema.conPostgreSQL.actualizacion(Me.query)
         mdlClasesSistema.conPostgreSQL.closeConection()
@@ -1581,7 +1585,9 @@ Public Class clsCliente
         Me.query += "WHERE fk_id_cliente = " & idCliente & " "
         Me.query += "AND predeterminado = True "
 
-        actualizarMail1 = mdlClasesSistema.conPostgreSQL.actualizacion(Me.query)
+        If actualizarMail1 Then
+            mdlClasesSistema.conPostgreSQL.actualizacion(Me.query)
+        End If
 
         mdlClasesSistema.conPostgreSQL.closeConection()
     End Function
