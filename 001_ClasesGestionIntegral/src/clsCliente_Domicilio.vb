@@ -68,7 +68,6 @@ Public Class clsCliente_Domicilio
     ''' </summary>
     Public Function guardarClienteDomicilio() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO clientes_domicilios "
         query &= "(fk_id_cliente, "
@@ -108,6 +107,7 @@ Public Class clsCliente_Domicilio
         query &= CBool(v_predeterminado_remitos) & ", "
         query &= "'" & escaparTexto(v_tel_cliente) & "') "
 
+        conPostgreSQL.openConection("")
         guardarClienteDomicilio = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -190,7 +190,6 @@ Public Class clsCliente_Domicilio
     ''' </summary>
     Public Function actualizarClienteDomicilio(idClienteDomicilio As Long, boolActualizarDetalle As Boolean) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE clientes_domicilios "
         ' calle_cliente is always the first SET column, so every optional clause after it can end
@@ -224,6 +223,7 @@ Public Class clsCliente_Domicilio
         query &= "tel_cliente = '" & escaparTexto(v_tel_cliente) & "' "
         query &= "WHERE (id_cliente_domicilio = " & idClienteDomicilio & ")"
 
+        conPostgreSQL.openConection("")
         actualizarClienteDomicilio = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Function
