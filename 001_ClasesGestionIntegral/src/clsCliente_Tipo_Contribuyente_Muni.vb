@@ -31,7 +31,6 @@ Public Class clsCliente_Tipo_Contribuyente_Muni
     Sub guardarCliente_Tipo_Contribuyente_Muni()
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         ' The id column is omitted and comes from the table's default.
         query = "INSERT INTO clientes_tipos_contribuyentes_muni "
@@ -48,9 +47,10 @@ Public Class clsCliente_Tipo_Contribuyente_Muni
         query = query & "VALUES (" & _
                 CStr(CBool(v_predeterminado)) & ", " & _
                 "'" & Replace(v_des_cliente_tipo_contribuyente_muni, "'", "''") & "', " & _
-                CDbl(v_porc_alicuota_retencion) & ", " & _
-                CDbl(v_porc_alicuota_percepcion) & ") "
+                CDbl(v_porc_alicuota_retencion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & _
+                CDbl(v_porc_alicuota_percepcion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -61,17 +61,17 @@ Public Class clsCliente_Tipo_Contribuyente_Muni
     Sub actualizarCliente_Tipo_Contribuyente_Muni(ByVal idCliente_Tipo_Contribuyente_Muni As Long)
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE clientes_tipos_contribuyentes_muni "
         ' All four columns are overwritten. Setting predeterminado to True here leaves the
         ' predeterminado value of other rows as it is.
         query = query & "SET predeterminado = " & CStr(CBool(v_predeterminado)) & ", " & _
             "des_cliente_tipo_contribuyente_muni = '" & Replace(v_des_cliente_tipo_contribuyente_muni, "'", "''") & "', " & _
-            "porc_alicuota_percepcion = " & CDbl(v_porc_alicuota_percepcion) & ", " & _
-            "porc_alicuota_retencion = " & CDbl(v_porc_alicuota_retencion) & " " & _
+            "porc_alicuota_percepcion = " & CDbl(v_porc_alicuota_percepcion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & _
+            "porc_alicuota_retencion = " & CDbl(v_porc_alicuota_retencion).ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & _
             "WHERE (id_cliente_tipo_contribuyente_muni = " & idCliente_Tipo_Contribuyente_Muni & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
