@@ -30,6 +30,7 @@ Public Class clsCliente_Visita : Inherits Object
     Public Function guardarClienteVisita() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO Clientes_Visitas "
         query &= "(fk_id_cliente, "
@@ -41,7 +42,9 @@ Public Class clsCliente_Visita : Inherits Object
         query &= "'" & Replace(v_obs_cliente_visita, "'", "''") & "') "
 
         guardarClienteVisita = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -76,6 +79,7 @@ Public Class clsCliente_Visita : Inherits Object
     Public Function actualizarClienteVisita(idClienteVisita As Long) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "UPDATE Clientes_Visitas "
         query &= "SET fec_cliente_visita = '" & v_fec_cliente_visita & "', "
@@ -84,7 +88,9 @@ Public Class clsCliente_Visita : Inherits Object
         query &= "WHERE (id_cliente_visita = " & idClienteVisita & ")"
 
         actualizarClienteVisita = conPostgreSQL.actualizacion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_cliente_visita() As String
