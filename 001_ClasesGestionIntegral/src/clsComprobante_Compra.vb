@@ -82,9 +82,6 @@ Public Class clsComprobante_Compra
     ''' </summary>
     Function guardarComprobante_Compra() As Boolean
 
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Comprobantes_Compras "
         query &= "(fec_comprobante_compra, "
         query &= "fec_contab_comprobante_compra, "
@@ -117,19 +114,21 @@ Public Class clsComprobante_Compra
         query &= "'" & Replace(Me.v_estado_comprobante_compra, "'", "''") & "', "
         query &= "'" & Replace(Me.v_nro_remito_comprobante_compra, "'", "''") & "', "
         query &= "'" & Replace(Me.v_obs_comprobante_compra, "'", "''") & "', "
-        query &= "" & CDbl(Me.v_porc_desc_comprobante_compra) & ", "
-        query &= "" & CDbl(Me.v_porcentaje_descuento_pago_termino) & ", "
+        query &= "" & CDbl(Me.v_porc_desc_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(Me.v_porcentaje_descuento_pago_termino).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' CBool renders as True or False, which PostgreSQL accepts as boolean literals.
         query &= "" & CBool(Me.v_stock) & ", "
         query &= "" & CBool(Me.v_genera_cta_cte) & ", "
         query &= "" & CLng(Me.v_fk_id_moneda) & ", "
-        query &= "" & CDbl(Me.v_imp_moneda) & ", "
+        query &= "" & CDbl(Me.v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "" & CLng(Me.v_fk_id_operario) & ", "
         query &= "" & CLng(Me.v_fk_id_producto_deposito) & ", "
         query &= "" & CLng(Me.v_fk_id_tipo_comprobante_compra) & ", "
         query &= "" & CLng(Me.v_fk_id_proveedor) & ", "
         query &= "" & CLng(Me.v_fk_id_condicion_compra) & ") "
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim inserciono As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return inserciono
@@ -146,8 +145,6 @@ Public Class clsComprobante_Compra
     ''' anularComprobante_Compra to change the state.
     ''' </summary>
     Function actualizarComprobante_Compra(idCC As Long) As Boolean
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "UPDATE Comprobantes_Compras "
         query &= "SET nro_comprobante_compra = " & CLng(Me.v_nro_comprobante_compra) & ", "
         query &= "nro_suc_comprobante_compra = " & CLng(Me.v_nro_suc_comprobante_compra) & ", "
@@ -155,10 +152,10 @@ Public Class clsComprobante_Compra
         query &= "fec_contab_comprobante_compra = '" & Me.v_fec_contab_comprobante_compra & "', "
         query &= "fec_venc_comprobante_compra = '" & Me.v_fec_venc_comprobante_compra & "', "
         query &= "nro_remito_comprobante_compra = '" & Replace(Me.v_nro_remito_comprobante_compra, "'", "''") & "', "
-        query &= "porcentaje_descuento_pago_termino = " & CDbl(Me.v_porcentaje_descuento_pago_termino) & ", "
-        query &= "imp_moneda = " & CDbl(Me.v_imp_moneda) & ", "
+        query &= "porcentaje_descuento_pago_termino = " & CDbl(Me.v_porcentaje_descuento_pago_termino).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "imp_moneda = " & CDbl(Me.v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "obs_comprobante_compra = '" & Replace(Me.v_obs_comprobante_compra, "'", "''") & "', "
-        query &= "porc_desc_comprobante_compra = " & CDbl(Me.v_porc_desc_comprobante_compra) & ", "
+        query &= "porc_desc_comprobante_compra = " & CDbl(Me.v_porc_desc_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "stock = " & CBool(Me.v_stock) & ", "
         query &= "genera_cta_cte = " & CBool(Me.v_genera_cta_cte) & ", "
         query &= "fk_id_tipo_comprobante_compra = " & CLng(Me.v_fk_id_tipo_comprobante_compra) & ", "
@@ -168,6 +165,8 @@ Public Class clsComprobante_Compra
         query &= "fk_id_condicion_compra  = " & CLng(Me.v_fk_id_condicion_compra) & " "
         query &= "WHERE (id_comprobante_compra = " & idCC & ")"
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim actualizo As Boolean = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
         Return actualizo
