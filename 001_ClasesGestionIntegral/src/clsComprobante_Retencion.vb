@@ -56,7 +56,7 @@ Public Class clsComprobante_Retencion
         ' Quotes are doubled so the number stays one SQL string literal, e.g. A'1 is sent as
         ' 'A''1'.
         query = query & "'" & Replace(v_nro_comprobante_retencion, "'", "''") & "', "
-        query = query & CDbl(v_imp_comprobante_retencion) & ", "
+        query = query & CDbl(v_imp_comprobante_retencion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_tipo_comprobante_retencion) & ", "
         query = query & CLng(v_fk_id_cliente) & ") "
         Res = conPostgreSQL.insercion(query)
@@ -75,7 +75,7 @@ Public Class clsComprobante_Retencion
         query = query & "SET fec_comprobante_retencion = '" & v_fec_comprobante_retencion & "', "
         query = query & "fec_contab_comprobante_retencion = '" & v_fec_contab_comprobante_retencion & "', "
         query = query & "nro_comprobante_retencion = '" & Replace(v_nro_comprobante_retencion, "'", "''") & "', "
-        query = query & "imp_comprobante_retencion = " & CDbl(v_imp_comprobante_retencion) & ", "
+        query = query & "imp_comprobante_retencion = " & CDbl(v_imp_comprobante_retencion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fk_id_cliente = " & CLng(v_fk_id_cliente) & ", "
         query = query & "fk_id_tipo_comprobante_retencion = " & CLng(v_fk_id_tipo_comprobante_retencion) & " "
         query = query & "WHERE (id_comprobante_retencion = " & CStr(idComprobante_Retencion) & ")"
