@@ -58,7 +58,6 @@ Public Class clsComprobante_Venta_Vencido
         ' through CLng, so all five must hold numeric text; empty or non-numeric text raises
         ' InvalidCastException before the insert is sent.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Comprobantes_Ventas_Vencidos "
         query &= "(fec_comprobante_venta, "
         query &= "fec_contab_comprobante_venta, "
@@ -77,6 +76,7 @@ Public Class clsComprobante_Venta_Vencido
         query &= CLng(v_fk_id_operario) & ", "
         query &= CLng(v_fk_id_tipo_comprobante_venta) & ") "
         ' The result of this function is whatever insercion returns for the insert.
+        conPostgreSQL.openConection("")
         guardarComprobante_Venta_Vencido = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
