@@ -1227,9 +1227,9 @@ Public Class clsComprobantes_Compras
     conPostgreSQL.openConection("")
     ' armo la consulta
     query = "SELECT "
-    ' FiltroAgrupadoPor must be LOCALIDAD, CODIGO POSTAL, PROVINCIA or BARRIO. With any other
-    ' value no grouping column is selected or grouped. The GROUP BY clause is then left empty and
-    ' the statement does not parse.
+    ' FiltroAgrupadoPor is LOCALIDAD, CODIGO POSTAL, PROVINCIA or BARRIO. With any other
+    ' value no grouping column is selected or grouped, so the totals come in a single row, or one
+    ' row per IVA situation when that is shown.
     Select Case FiltroAgrupadoPor
       Case "LOCALIDAD"
         query += "p.loc_proveedor AS ""Localidad"", "
@@ -1260,11 +1260,11 @@ Public Class clsComprobantes_Compras
     query += "/ 100) ) "
     query += "/ 100)  as ""I.V.A."", "
     query += "(SUM(icc.can_item_comprobante_compra * icc.imp_int_item_comprobante_compra)) as ""No Gravado"", "
-    query += "SUM( "
+    query += "( "
     query += "Coalesce( "
     query += "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
     query += "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-    query += "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra) "
+    query += "WHERE recc.fk_id_comprobante_compra = ANY (array_agg(DISTINCT cc.id_comprobante_compra))) "
     query += ", 0 ) "
     query += " ) "
     query += "AS ""Reg. Esp."", "
@@ -1284,11 +1284,11 @@ Public Class clsComprobantes_Compras
     query += "+ "
     query += "(SUM(icc.can_item_comprobante_compra * icc.imp_int_item_comprobante_compra)) "
     query += "+ "
-    query += "SUM( "
+    query += "( "
     query += "Coalesce( "
     query += "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
     query += "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-    query += "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra) "
+    query += "WHERE recc.fk_id_comprobante_compra = ANY (array_agg(DISTINCT cc.id_comprobante_compra))) "
     query += ", 0 ) "
     query += ") "
     query += " AS ""Total"" "
@@ -1331,24 +1331,29 @@ Public Class clsComprobantes_Compras
           query += "AND (p.barrio_proveedor ILIKE '" & FiltroTexto & "') "
       End Select
     End If
-    query += "GROUP BY "
+    Dim strGroupBy As String = ""
     Select Case FiltroAgrupadoPor
       Case "LOCALIDAD"
-        query += "p.loc_proveedor "
+        strGroupBy += "p.loc_proveedor "
       Case "CODIGO POSTAL"
-        query += "p.cp_proveedor "
+        strGroupBy += "p.cp_proveedor "
       Case "PROVINCIA"
-        query += "p.prov_proveedor "
+        strGroupBy += "p.prov_proveedor "
       Case "BARRIO"
-        query += "p.barrio_proveedor "
+        strGroupBy += "p.barrio_proveedor "
     End Select
     If discriminarSitIVA = True Then
-      query += ", ti.des_tipo_iva  "
+      If strGroupBy <> "" Then strGroupBy += ", "
+      strGroupBy += "ti.des_tipo_iva  "
+    End If
+    If strGroupBy <> "" Then
+      query += "GROUP BY " & strGroupBy
     End If
     query += "ORDER BY "
-    ' With IVA situation shown, rows are ordered by the grouping field. Without it they are
-    ' ordered by Total, largest first, repeating the Total expression because ORDER BY cannot
-    ' refer to a quoted output alias inside an expression.
+    ' With IVA situation shown, rows are ordered by the grouping field, or by the IVA situation
+    ' when there is no grouping field. Without it they are ordered by Total, largest first,
+    ' repeating the Total expression because ORDER BY cannot refer to a quoted output alias
+    ' inside an expression.
     If discriminarSitIVA = True Then
       Select Case FiltroAgrupadoPor
         Case "LOCALIDAD"
@@ -1359,6 +1364,8 @@ Public Class clsComprobantes_Compras
           query += "p.prov_proveedor "
         Case "BARRIO"
           query += "p.barrio_proveedor "
+        Case Else
+          query += "ti.des_tipo_iva "
       End Select
     Else
       query += "SUM(((icc.can_item_comprobante_compra * icc.imp_neto_item_comprobante_compra) + ((icc.porc_desc_item_comprobante_compra * (icc.can_item_comprobante_compra * icc.imp_neto_item_comprobante_compra)) / 100)) "
@@ -1377,11 +1384,11 @@ Public Class clsComprobantes_Compras
       query += "+ "
       query += "(SUM(icc.can_item_comprobante_compra * icc.imp_int_item_comprobante_compra)) "
       query += "+ "
-      query += "SUM( "
+      query += "( "
       query += "Coalesce( "
       query += "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
       query += "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-      query += "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra) "
+      query += "WHERE recc.fk_id_comprobante_compra = ANY (array_agg(DISTINCT cc.id_comprobante_compra))) "
       query += ", 0 ) "
       query += ") "
       query += "DESC "
@@ -1631,9 +1638,8 @@ Public Class clsComprobantes_Compras
     query += "cc.nro_remito_comprobante_compra, "
     query += "cc.obs_comprobante_compra "
     query += "ORDER BY "
-    ' Ordering uses the dd/MM/yyyy text, so rows sort by day of month first, then month, then
-    ' year.
-    query += "to_char(cc.fec_comprobante_compra, 'dd/MM/yyyy'), "
+    ' Rows are ordered by voucher date, then by the formatted voucher number.
+    query += "cc.fec_comprobante_compra, "
     query += "tcc.des_tipo_comprobante_compra "
     query += "|| ' ' || "
     query += "(((repeat('0', 4 - length(text(cc.nro_suc_comprobante_compra))) || cc.nro_suc_comprobante_compra) "
@@ -1721,7 +1727,7 @@ Public Class clsComprobantes_Compras
     query += "cc.nro_remito_comprobante_compra, "
     query += "cc.obs_comprobante_compra "
     query += "ORDER BY "
-    query += "to_char(cc.fec_comprobante_compra, 'dd/MM/yyyy'), "
+    query += "cc.fec_comprobante_compra, "
     query += "tcc.des_tipo_comprobante_compra "
     query += "|| ' ' || "
     query += "(((repeat('0', 4 - length(text(cc.nro_suc_comprobante_compra))) || cc.nro_suc_comprobante_compra) "
@@ -1793,7 +1799,7 @@ Public Class clsComprobantes_Compras
     query += ",'JUNE','JUNIO')"
     query += ",'JULY','JULIO')"
     query += ",'AUGUST','AGOSTO')"
-    query += ",'SEPTEMBER','SPTIEMBRE')"
+    query += ",'SEPTEMBER','SEPTIEMBRE')"
     query += ",'OCTOBER','OCTUBRE')"
     query += ",'NOVEMBER','NOVIEMBRE')"
     query += ",'DECEMBER','DICIEMBRE')"
@@ -2087,7 +2093,7 @@ Public Class clsComprobantes_Compras
     query += ",'JUNE','JUNIO')"
     query += ",'JULY','JULIO')"
     query += ",'AUGUST','AGOSTO')"
-    query += ",'SEPTEMBER','SPTIEMBRE')"
+    query += ",'SEPTEMBER','SEPTIEMBRE')"
     query += ",'OCTOBER','OCTUBRE')"
     query += ",'NOVEMBER','NOVIEMBRE')"
     query += ",'DECEMBER','DICIEMBRE')"
@@ -2134,7 +2140,7 @@ Public Class clsComprobantes_Compras
     query += ",'JUNE','JUNIO')"
     query += ",'JULY','JULIO')"
     query += ",'AUGUST','AGOSTO')"
-    query += ",'SEPTEMBER','SPTIEMBRE')"
+    query += ",'SEPTEMBER','SEPTIEMBRE')"
     query += ",'OCTOBER','OCTUBRE')"
     query += ",'NOVEMBER','NOVIEMBRE')"
     query += ",'DECEMBER','DICIEMBRE'), "
