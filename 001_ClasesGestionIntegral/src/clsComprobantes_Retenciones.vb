@@ -39,6 +39,7 @@ Public Class clsComprobantes_Retenciones
         ' Both ends are widened to whole days so BETWEEN takes in the full last day: From becomes
         ' 'yyyy-MM-dd 00:00:00' and To becomes 'yyyy-MM-dd 23:59:59'. CDate parses with the
         ' current culture and throws on text that is not a date.
+        Try
         fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
         query &= "AND (cr.fec_contab_comprobante_retencion BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
@@ -46,9 +47,10 @@ Public Class clsComprobantes_Retenciones
         query &= "tcr.des_tipo_comprobante_retencion "
 
         Dim retornaDataSet As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
-
         Return retornaDataSet
+        Finally
+        conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -98,6 +100,7 @@ Public Class clsComprobantes_Retenciones
             query &= "AND (cr.nro_comprobante_retencion ILIKE '" & FiltroNro & "') "
         End If
 
+        Try
         ' A date filter needs both dates; if only one is given, neither is applied.
         If fechaDesde <> "" And fechaHasta <> "" Then
             fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
@@ -115,9 +118,10 @@ Public Class clsComprobantes_Retenciones
         End If
 
         Dim retornaDataSet As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
-
         Return retornaDataSet
+        Finally
+        conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
