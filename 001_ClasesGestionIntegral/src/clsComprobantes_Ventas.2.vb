@@ -30,6 +30,7 @@ Partial Public Class clsComprobantes_Ventas
         ' DataSet keeps the rows after the close.
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         'armo la consulta
         query = "SELECT "
@@ -240,8 +241,10 @@ Partial Public Class clsComprobantes_Ventas
         ' The DataSet holds one row per voucher, ordered by voucher date.
         Dim dSet As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function 'getComprobantes_Ventas_Comisiones_DataSet
 
     ''' <summary>
@@ -267,6 +270,7 @@ Partial Public Class clsComprobantes_Ventas
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         'armo la consulta
         query = "SELECT "
@@ -389,8 +393,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dSet As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function 'getComprobantes_Ventas_Por_Vendedor_DataSet
 
 #End Region
