@@ -25,6 +25,7 @@ Partial Public Class clsComprobantes_Ventas
         '
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection()
+        Try
         '
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
@@ -173,7 +174,9 @@ Partial Public Class clsComprobantes_Ventas
         '
         DataSet = conPostgreSQL.consultas_DataSet(query)
         '
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         '
         Return DataSet
     End Function
@@ -187,6 +190,7 @@ Partial Public Class clsComprobantes_Ventas
         '
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection()
+        Try
         '
         query = "SELECT "
         Select Case True
@@ -226,6 +230,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= "SUM((SELECT (pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query &= "), 0 ) "
         query &= "AS ""Percepciones"", "
         ' Total is Neto + I.V.A. + Imp. Int. + Percepciones. Each part is repeated in full because
@@ -250,6 +255,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= "SUM((SELECT (pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query &= "), 0 ) "
         query &= " AS ""Total"" "
         query &= "FROM Comprobantes_Ventas AS cv, "
@@ -370,7 +376,9 @@ Partial Public Class clsComprobantes_Ventas
         '
         DataSet = conPostgreSQL.consultas_DataSet(query)
         '
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         '
         Return DataSet
     End Function
