@@ -8,6 +8,7 @@ Partial Public Class clsComprobantes_Ventas
         ' holds its rows without a connection.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "p.des_provincia AS ""Provincia"", "
@@ -40,14 +41,13 @@ Partial Public Class clsComprobantes_Ventas
         ' Internal taxes are quantity times a per-unit amount and take neither percentage, so a
         ' line of 2 x 3.50 adds 7.00.
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) as ""Imp. Int."", "
-        ' This scalar subquery expects at most one perception row per document; PostgreSQL raises
-        ' an error if there are more. With no rows it yields NULL, which SUM skips, and Coalesce
-        ' turns an all-NULL group into 0.
+        ' This scalar subquery adds the perceptions of each distinct document in the group once.
+        ' With no rows it yields NULL, and Coalesce turns that into 0.
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= "), 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= "AS ""Percepciones"", "
         ' Total repeats the other four expressions because a SELECT list cannot refer to its own
         ' aliases.
@@ -68,10 +68,10 @@ Partial Public Class clsComprobantes_Ventas
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query &= "+ "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= "), 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= " AS ""Total"" "
         ' The comma list with WHERE equalities acts as inner joins. A document with no items, or
         ' with no matching customer, province or sale condition, drops out of the totals.
@@ -145,9 +145,11 @@ Partial Public Class clsComprobantes_Ventas
         End If
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
-        Call conPostgreSQL.closeConection()
 
         Return ds
+        Finally
+            Call conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -155,6 +157,7 @@ Partial Public Class clsComprobantes_Ventas
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cz.des_cliente_zona AS ""Zona"", "
@@ -173,10 +176,10 @@ Partial Public Class clsComprobantes_Ventas
         query &= "/ 100)  as ""I.V.A."", "
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) as ""Imp. Int."", "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= "AS ""Percepciones"", "
         query &= "SUM(((icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100)) "
         query &= "+ "
@@ -195,10 +198,10 @@ Partial Public Class clsComprobantes_Ventas
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query &= "+ "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= " AS ""Total"" "
         query &= "FROM Comprobantes_Ventas AS cv, "
         query &= "Tipos_Comprobantes_Ventas AS tcv, "
@@ -247,9 +250,11 @@ Partial Public Class clsComprobantes_Ventas
         query &= "DESC "
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
-        Call conPostgreSQL.closeConection()
 
         Return ds
+        Finally
+            Call conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -257,6 +262,7 @@ Partial Public Class clsComprobantes_Ventas
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "tcv.des_tipo_comprobante_venta AS ""Tipo Comprobante"", "
@@ -275,10 +281,10 @@ Partial Public Class clsComprobantes_Ventas
         query &= "/ 100)  as ""I.V.A."", "
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) as ""Imp. Int."", "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= "AS ""Percepciones"", "
         query &= "SUM(((icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100)) "
         query &= "+ "
@@ -297,10 +303,10 @@ Partial Public Class clsComprobantes_Ventas
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query &= "+ "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= "WHERE pcv.fk_id_comprobante_venta = ANY(array_agg(DISTINCT cv.id_comprobante_venta))) "
+        query &= ", 0 ) "
         query &= " AS ""Total"" "
         query &= "FROM Comprobantes_Ventas AS cv, "
         query &= "Tipos_Comprobantes_Ventas AS tcv, "
@@ -329,9 +335,11 @@ Partial Public Class clsComprobantes_Ventas
         query &= "tcv.des_tipo_comprobante_venta "
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
-        Call conPostgreSQL.closeConection()
 
         Return ds
+        Finally
+            Call conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
