@@ -434,14 +434,13 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "SUM(ABS(icv.can_item_comprobante_venta) * icv.imp_int_item_comprobante_venta) AS ""TotalNoGravado"", "
 
         query = query & "SUM(Coalesce( "
-        ' This subquery has no SUM, so an invoice with more than one row in
-        ' percepciones_x_comprobantes_ventas makes PostgreSQL stop the whole query with a "more
-        ' than one row returned by a subquery" error. The subquery sits inside the outer SUM, so
-        ' an invoice's perception is added once for every item row of that invoice that falls in
-        ' the group.
-        query = query & "(SELECT pcv.imp_percepcion "
+        ' This subquery sums every row of the invoice in percepciones_x_comprobantes_ventas and
+        ' counts it only on the invoice's first item row. The subquery sits inside the outer SUM, so
+        ' across all item rows of the invoice its perception is added once in total.
+        query = query & "(SELECT SUM(pcv.imp_percepcion) "
         query = query & "FROM percepciones_x_comprobantes_ventas AS pcv "
         query = query & "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query = query & "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icvc.id_item_comprobante_venta) FROM items_comprobantes_ventas AS icvc WHERE icvc.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query = query & ", 0 )) "
         query = query & "AS ""Percepciones"", "
 
@@ -451,9 +450,10 @@ Partial Public Class clsComprobantes_Ventas
 
         query = query & "+ "
         query = query & "SUM(Coalesce( "
-        query = query & "(SELECT pcv.imp_percepcion "
+        query = query & "(SELECT SUM(pcv.imp_percepcion) "
         query = query & "FROM percepciones_x_comprobantes_ventas AS pcv "
         query = query & "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query = query & "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icvc.id_item_comprobante_venta) FROM items_comprobantes_ventas AS icvc WHERE icvc.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query = query & ", 0 )) "
         query = query & "AS ""Total"" "
 
