@@ -8,6 +8,7 @@ Partial Public Class clsComprobantes_Ventas
                                                                           ByVal esCtaCte As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
@@ -140,8 +141,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dtsComprobantes_Ventas As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dtsComprobantes_Ventas
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -153,6 +156,7 @@ Partial Public Class clsComprobantes_Ventas
                                                                      ByVal esCtaCte As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
@@ -249,8 +253,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dtsNotas_Creditos As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dtsNotas_Creditos
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -263,6 +269,7 @@ Partial Public Class clsComprobantes_Ventas
                                                                Optional ByVal incluyeIVA As Boolean = False) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "date_part('month', cv.fec_comprobante_venta) as numeromes, "
@@ -290,7 +297,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= ",'JUNE','JUNIO')"
         query &= ",'JULY','JULIO')"
         query &= ",'AUGUST','AGOSTO')"
-        query &= ",'SEPTEMBER','SPTIEMBRE')"
+        query &= ",'SEPTEMBER','SEPTIEMBRE')"
         query &= ",'OCTOBER','OCTUBRE')"
         query &= ",'NOVEMBER','NOVIEMBRE')"
         query &= ",'DECEMBER','DICIEMBRE')"
@@ -365,7 +372,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= ",'JUNE','JUNIO')"
         query &= ",'JULY','JULIO')"
         query &= ",'AUGUST','AGOSTO')"
-        query &= ",'SEPTEMBER','SPTIEMBRE')"
+        query &= ",'SEPTEMBER','SEPTIEMBRE')"
         query &= ",'OCTOBER','OCTUBRE')"
         query &= ",'NOVEMBER','NOVIEMBRE')"
         query &= ",'DECEMBER','DICIEMBRE'), "
@@ -377,8 +384,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dtsComprobantes_Ventas As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dtsComprobantes_Ventas
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -392,6 +401,7 @@ Partial Public Class clsComprobantes_Ventas
                                                   Optional ByVal incluyeIVA As Boolean = False) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         ' This column has no alias, so PostgreSQL names it date_part. The next one turns the year
@@ -453,8 +463,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dtsComprobantes_Ventas As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dtsComprobantes_Ventas
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -466,6 +478,7 @@ Partial Public Class clsComprobantes_Ventas
                                                         ByVal hastaFecha As Date) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "cz.id_cliente_zona AS ""ID"", "
@@ -527,8 +540,10 @@ Partial Public Class clsComprobantes_Ventas
 
         Dim dtsComprobantes_Ventas As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
         Return dtsComprobantes_Ventas
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
 #End Region
