@@ -5,6 +5,7 @@ Partial Public Class clsComprobantes_Ventas
         ' before closeConection runs.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
         query &= "cv.fec_comprobante_venta AS ""Fecha"", "
@@ -102,12 +103,15 @@ Partial Public Class clsComprobantes_Ventas
         query &= "cv.nro_comprobante_venta "
         query &= "ORDER BY cv.fec_comprobante_venta "
         getComprobantes_Ventas_Impagos_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
     
     Public Function getComprobantes_Ventas_Impagos_Vencidos_DataSet(ByVal idCliente As Long, ByVal fechaVenc As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
         query &= "cv.fec_comprobante_venta AS ""Fecha"", "
@@ -182,12 +186,15 @@ Partial Public Class clsComprobantes_Ventas
         query &= "repeat('0', 8 - length(text(cv.nro_comprobante_venta)))) || cv.nro_comprobante_venta "
         query &= "ORDER BY cv.fec_comprobante_venta"
         getComprobantes_Ventas_Impagos_Vencidos_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getComprobantes_Ventas_Impagos_Vencidos_por_Cliente_DataSet(ByVal esCtaCte As String, ByVal idCliente As Long, ByVal fechaVenc As String, ByVal strTipoFecha As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query &= "cv.id_comprobante_venta AS ""ID"", "
         query &= "cv.fec_comprobante_venta AS ""Fecha"", "
@@ -267,14 +274,17 @@ Partial Public Class clsComprobantes_Ventas
         query &= "repeat('0', 8 - length(text(cv.nro_comprobante_venta)))) || cv.nro_comprobante_venta "
         query &= "ORDER BY cv.fec_comprobante_venta"
         getComprobantes_Ventas_Impagos_Vencidos_por_Cliente_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function traerImporteVencidoComprobantes_Ventas_x_Cliente_HastaFecha(ByVal idCliente As Long, ByVal fecha As String) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
         ' Returns one total across all of the client's matching invoices, not one per invoice.
-        query = "SELECT "
+        query = "SELECT SUM(saldos.""Total"") AS ""Total"" FROM (SELECT "
         query &= "Coalesce( "
             query &= "SUM(((icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100)) "
             query &= "+ "
@@ -294,12 +304,12 @@ Partial Public Class clsComprobantes_Ventas
         query &= ",0) "
         query &= "+ "
         query &= "Coalesce( "
-            query &= "SUM((SELECT SUM(pcv.imp_percepcion) "
+            query &= "(SELECT SUM(pcv.imp_percepcion) "
             query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-            query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta)) "
+            query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
         query &= ", 0 ) "
         query &= " - "
-        query &= "SUM( "
+        query &= "( "
         query &= "Coalesce( "
         query &= "(SELECT SUM(rcv.imp_recibo_en_comprobante_venta) "
         query &= "FROM Recibos_en_Comprobantes_Ventas AS rcv "
@@ -324,6 +334,7 @@ Partial Public Class clsComprobantes_Ventas
         ' condition.
         fecha = Format(CDate(fecha), "yyyy-MM-dd") & " 23:59:59"
         query &= "AND (cv.fec_venc_comprobante_venta < '" & fecha & "' ) "
+        query &= "GROUP BY cv.id_comprobante_venta) AS saldos "
         conPostgreSQL.consultas(query)
         ' With no GROUP BY, the aggregate gives one row even when nothing matches, and Total is
         ' then NULL. The Else branch returns 0 only when estaVacio reports no rows.
@@ -332,7 +343,9 @@ Partial Public Class clsComprobantes_Ventas
         Else
             traerImporteVencidoComprobantes_Ventas_x_Cliente_HastaFecha = 0
         End If
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getAlicuotasIVA_x_ComprobanteVenta_DataSet(ByVal idCV As Long) As DataSet
