@@ -62,9 +62,9 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "Coalesce( "
         ' When no perception row exists, SUM gives null. Coalesce turns that null into 0 so
         ' Importe does not become null.
-        query = query & "SUM((SELECT (pcv.imp_percepcion) "
+        query = query & "(SELECT SUM(pcv.imp_percepcion) "
         query = query & "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query = query & "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta)) "
+        query = query & "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
         query = query & ", 0 ) "
         query = query & ") "
         query = query & " AS ""Importe"", "
