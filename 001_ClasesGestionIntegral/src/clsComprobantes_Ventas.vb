@@ -74,6 +74,7 @@ Partial Public Class clsComprobantes_Ventas
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        Try
         query = "SELECT "
         ' Constant False column that gives every row an unset selection value.
         query += "False AS ""Selec."", "
@@ -250,7 +251,7 @@ Partial Public Class clsComprobantes_Ventas
 
         ' -1 is the "no filter" marker, because 0 is a valid discount percentage to filter on.
         If dblPorcDescuentoCliente <> -1 Then
-            query += "AND c.porcentaje_descuento_items = " & dblPorcDescuentoCliente & " "
+            query += "AND c.porcentaje_descuento_items = " & dblPorcDescuentoCliente.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
 
         If FiltroProducto <> "" Then
@@ -481,7 +482,9 @@ Partial Public Class clsComprobantes_Ventas
 
         getComprobantes_Ventas_DataSet = conPostgreSQL.consultas_DataSet(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
