@@ -16,10 +16,25 @@ Partial Public Class clsComprobantes_Ventas
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 23:59:59"
         End If
 
+        ' Perceptions are summed once per invoice, over the same invoices the outer query keeps,
+        ' so the item rows of the outer join do not repeat them.
+        Dim subPercepciones As String = "(SELECT SUM(pcv.imp_percepcion) "
+        subPercepciones &= "FROM percepciones_x_comprobantes_ventas AS pcv, Comprobantes_Ventas AS cvp, Tipos_Comprobantes_Ventas AS tcvp, Clientes AS cp, Condiciones_Venta AS covp "
+        subPercepciones &= "WHERE pcv.fk_id_comprobante_venta = cvp.id_comprobante_venta "
+        subPercepciones &= "AND cvp.fk_id_tipo_comprobante_venta = tcvp.id_tipo_comprobante_venta "
+        subPercepciones &= "AND cvp.fk_id_cliente = cp.id_cliente "
+        subPercepciones &= "AND cp.fk_id_tipo_iva = ti.id_tipo_iva "
+        subPercepciones &= "AND cvp.fk_id_condicion_venta = covp.id_condicion_venta "
+        subPercepciones &= "AND cvp.estado_comprobante_venta = 'activo' "
+        subPercepciones &= "AND EXISTS (SELECT 1 FROM Items_Comprobantes_Ventas AS icvp WHERE icvp.fk_id_comprobante_venta = cvp.id_comprobante_venta) "
+        If esCtaCte <> "" Then subPercepciones &= "AND tcvp.es_ctacte = " & CBool(esCtaCte) & " "
+        If fechaDesde <> "" And fechaHasta <> "" Then subPercepciones &= "AND cvp.fec_contab_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "' "
+        subPercepciones &= ") "
+
         query = "SELECT "
         query &= "ti.des_tipo_iva AS ""Situación IVA"", "
-        ' This count filters on fec_comprobante_venta while the outer totals filter on
-        ' fec_contab_comprobante_venta, so the count and the amounts can cover different invoices.
+        ' This count filters on fec_contab_comprobante_venta, the same date the outer totals
+        ' filter on, so the count and the amounts cover the same period.
         ' It is a correlated subquery on its own tables, so it counts invoices, not the item rows
         ' of the outer join.
         query &= "(SELECT COUNT(cvv.id_comprobante_venta) "
@@ -38,7 +53,7 @@ Partial Public Class clsComprobantes_Ventas
         End If
 
         If fechaDesde <> "" And fechaHasta <> "" Then
-            query &= "AND cvv.fec_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "' "
+            query &= "AND cvv.fec_contab_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "' "
         End If
         query &= ") AS ""Cantidad"", "
         ' Net per item is quantity times unit net, plus the item discount percentage of that, plus
@@ -64,10 +79,8 @@ Partial Public Class clsComprobantes_Ventas
         ' Internal taxes are quantity times the per-unit amount, with no discount applied.
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) as ""Imp. Int."", "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
-        query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= subPercepciones
+        query &= ", 0 ) "
         query &= "AS ""Percepciones"", "
         ' Total repeats the Neto, I.V.A., Imp. Int. and Percepciones expressions rather than
         ' referencing the aliases, because PostgreSQL cannot reuse output aliases in the same
@@ -89,10 +102,8 @@ Partial Public Class clsComprobantes_Ventas
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query &= "+ "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
-        query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-        query &= ") , 0 ) "
+        query &= subPercepciones
+        query &= ", 0 ) "
         query &= " AS ""Total"" "
         ' These are inner joins, so invoices with no items, or whose condition, customer or tax
         ' status has no row, do not appear in any group.
