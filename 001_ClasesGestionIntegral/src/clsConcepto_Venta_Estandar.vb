@@ -25,9 +25,6 @@ Public Class clsConcepto_Venta_Estandar
 
     Public Sub guardarConceptoVentaEstandar()
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO conceptos_ventas_estandares "
         query &= "(des_concepto_venta_estandar, "
         query &= "iva_inluido)"
@@ -38,6 +35,9 @@ Public Class clsConcepto_Venta_Estandar
         ' Concatenated, the result becomes True or False, which PostgreSQL reads as boolean
         ' literals.
         query &= CBool(v_iva_inluido) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
@@ -73,13 +73,13 @@ Public Class clsConcepto_Venta_Estandar
     ''' </summary>
     Public Sub actualizarConceptoVentaEstandar(idConceptoVentaEstandar As Long)
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE conceptos_ventas_estandares "
         query &= "SET des_concepto_venta_estandar = '" & Replace(v_des_concepto_venta_estandar, "'", "''") & "', "
         query &= "iva_inluido = " & CBool(v_iva_inluido) & " "
         query &= "WHERE (id_concepto_venta_estandar = " & idConceptoVentaEstandar & ")"
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
