@@ -27,6 +27,7 @@ Public Class clsConcepto_Venta_Variable
     Public Sub guardarConceptoVentaVariable()
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO conceptos_ventas_variables "
         query = query & "(des_concepto_venta_variable, "
@@ -37,13 +38,15 @@ Public Class clsConcepto_Venta_Variable
         query = query & "VALUES ('" & Replace(v_des_concepto_venta_variable, "'", "''") & "', "
         ' CDbl throws InvalidCastException on the empty string nuevoConceptoVentaVariable leaves,
         ' so the importe must be set before saving.
-        query = query & CDbl(v_imp_neto_concepto_venta_variable) & ", "
+        query = query & CDbl(v_imp_neto_concepto_venta_variable).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Concatenating a Boolean writes True or False, which PostgreSQL accepts as boolean
         ' literals. CBool("") throws, so es_activo must be set too.
         query = query & CBool(v_es_activo) & ") "
 
         conPostgreSQL.insercion(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Sub
 
     Public Function getMensajedeError() As String
@@ -69,17 +72,20 @@ Public Class clsConcepto_Venta_Variable
     Public Function actualizarConceptoVentaVariable(ByVal idConceptoVentaVariable As Int64) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "UPDATE conceptos_ventas_variables "
         query = query & "SET des_concepto_venta_variable = '" & Replace(v_des_concepto_venta_variable, "'", "''") & "', "
-        query = query & "imp_neto_concepto_venta_variable = " & CDbl(v_imp_neto_concepto_venta_variable) & ", "
+        query = query & "imp_neto_concepto_venta_variable = " & CDbl(v_imp_neto_concepto_venta_variable).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "es_activo = " & CBool(v_es_activo) & " "
         query = query & "WHERE (id_concepto_venta_variable = " & idConceptoVentaVariable & ")"
 
         ' Passes back whatever actualizacion reports for the update.
         actualizarConceptoVentaVariable = conPostgreSQL.actualizacion(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_concepto_venta_variable() As String
