@@ -30,7 +30,6 @@ Public Class clsCondicion_Compra
 
     Public Function guardarCondicionCompra() As Boolean
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        mdlClasesSistema.conPostgreSQL.openConection("")
         ' id_condicion_compra is left out, so the table supplies its value.
         query = "INSERT INTO Condiciones_Compra "
         query &= "(des_condicion_compra, "
@@ -54,6 +53,7 @@ Public Class clsCondicion_Compra
         Dim inserto As Boolean
         ' Returns whatever insercion reports, and the connection is closed afterwards whether
         ' it is true or false.
+        mdlClasesSistema.conPostgreSQL.openConection("")
         inserto = mdlClasesSistema.conPostgreSQL.insercion(query)
         mdlClasesSistema.conPostgreSQL.closeConection()
         Return inserto
@@ -91,7 +91,6 @@ Public Class clsCondicion_Compra
     Public Function actualizarCondicionCompra(ByVal idCV As Long) As Boolean
         'Actualizar los datos de la condición de compra seleccionada
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        mdlClasesSistema.conPostgreSQL.openConection("")
         query = "UPDATE Condiciones_Compra "
         query &= "SET des_condicion_compra = '" & Replace(v_des_condicion_compra, "'", "''") & "', "
         query &= "ctacte = " & CBool(v_ctacte) & ", "
@@ -101,6 +100,7 @@ Public Class clsCondicion_Compra
         query &= "WHERE (id_condicion_compra = " & idCV & ")"
         Dim actualizoCondicionDeCompra As Boolean
 
+        mdlClasesSistema.conPostgreSQL.openConection("")
         actualizoCondicionDeCompra = mdlClasesSistema.conPostgreSQL.actualizacion(query)
         mdlClasesSistema.conPostgreSQL.closeConection()
 
