@@ -207,7 +207,7 @@ Public Class clsCondicion_Venta
         conPostgreSQL.openConection("")
         query = "SELECT * "
         query = query & "FROM condiciones_venta "
-        query = query & "WHERE id_condicion_venta <> " & idCV & " "
+        query = query & "WHERE id_condicion_venta = " & idCV & " "
         conPostgreSQL.consultas(query)
         If conPostgreSQL.estaVacio = True Then
             existeCondicionVenta = False
