@@ -114,6 +114,7 @@ Public Class clsConfiguracionInformes
     Public Sub actualizarConfiguracionInformes()
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "UPDATE configuracion_informes "
         ' Text values have each single quote doubled so they stay inside the SQL literal. For
         ' example, O'Neil is sent as 'O''Neil'.
@@ -139,7 +140,9 @@ Public Class clsConfiguracionInformes
         ' nothing and no setting is stored.
         query += "WHERE id_configuracion_informes = 1 "
         conPostgreSQL.actualizacion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Sub
     ''' <summary>
     ''' Like every getter below, this opens its own connection and closes it again. The SELECT has
