@@ -13,6 +13,7 @@ Partial Public Class clsConfiguracionSistema
         ' any earlier one held there.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' Plain assignment rather than appending, so any text left in the query field from an
         ' earlier use is discarded. Each fragment ends with ", " or a space so the next column
@@ -72,7 +73,7 @@ Partial Public Class clsConfiguracionSistema
         query = query & "cbu_fce = '" & Replace(v_cbu_fce, "'", "''") & "', "
         ' CDbl writes the amount unquoted as a number. A value that cannot convert to Double
         ' throws, and no update is sent.
-        query = query & "importe_minimo_fce = " & CDbl(v_importe_minimo_fce) & ", "
+        query = query & "importe_minimo_fce = " & CDbl(v_importe_minimo_fce).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "aplicar_pagos_a_comprobantes = '" & Replace(v_aplicar_pagos_a_comprobantes, "'", "''") & "', "
         query = query & "tipo_redondeo = '" & Replace(v_tipo_redondeo, "'", "''") & "', "
         query = query & "mostrar_selector_actividades_facturador = " & CBool(v_mostrar_selector_actividades_facturador) & ", "
@@ -167,9 +168,9 @@ Partial Public Class clsConfiguracionSistema
         query = query & "nro_suc_pago = " & CInt(v_nro_suc_pago) & ", "
         query = query & "nro_suc_recibo = " & CInt(v_nro_suc_recibo) & ", "
         ' Unquoted Double, like importe_minimo_fce above.
-        query = query & "diferencia_valida = " & CDbl(v_diferencia_valida) & ", "
-        query = query & "importe_maximo_sin_doc = " & CDbl(v_importe_maximo_sin_doc) & ", "
-        query = query & "porcentaje_descuento_clientes_pago_termino = " & CDbl(v_porcentaje_descuento_clientes_pago_termino) & ", "
+        query = query & "diferencia_valida = " & CDbl(v_diferencia_valida).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & "importe_maximo_sin_doc = " & CDbl(v_importe_maximo_sin_doc).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & "porcentaje_descuento_clientes_pago_termino = " & CDbl(v_porcentaje_descuento_clientes_pago_termino).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "permitir_agregar_comprobantes_no_validados = " & CBool(v_permitir_agregar_comprobantes_no_validados) & ", "
         query = query & "cerrar_ventana_imprimir_factura = " & CBool(v_cerrar_ventana_imprimir_factura) & ", "
         query = query & "alta_cv_llevar_foco_al_producto = " & CBool(v_alta_cv_llevar_foco_al_producto) & ", "
@@ -256,8 +257,10 @@ Partial Public Class clsConfiguracionSistema
         ' exception leaves the stored settings untouched. Because all columns change in one
         ' UPDATE, PostgreSQL applies them together or not at all.
         conPostgreSQL.actualizacion(query)
+        Finally
         ' Closed right after the update; the connection is not kept open between calls.
         conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
