@@ -645,7 +645,7 @@ Partial Public Class clsConfiguracionSistema
 
         conPostgreSQL.consultas(query)
         If conPostgreSQL.estaVacio Then
-            getimporte_minimo_fce = "False"
+            getimporte_minimo_fce = "0"
         Else
             getimporte_minimo_fce = util.obtenerValorNoNulo(conPostgreSQL.getCampo("importe_minimo_fce"))
         End If
