@@ -40,6 +40,7 @@ Public Class clsCta_Cte_Cliente_Temp
     Public Function guardarCtaCteCliente() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO ctas_ctes_clientes_temp "
         query &= "(fecha_comp, "
@@ -61,15 +62,17 @@ Public Class clsCta_Cte_Cliente_Temp
         ' literal.
         query &= "'" & Replace(v_letra, "'", "''") & "', "
         query &= "'" & Replace(v_tipo, "'", "''") & "', "
-        query &= CDbl(v_importe) & ", "
-        query &= CDbl(v_saldo) & ", "
+        query &= CDbl(v_importe).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_saldo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_id_tipo) & ", "
         query &= CLng(v_nro_comprobante) & ", "
         query &= CLng(v_nro_suc_comprobante) & ", "
         query &= CLng(v_fk_id_cliente) & ") "
 
         guardarCtaCteCliente = conPostgreSQL.insercion(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
     Public Function getMensajedeError() As String
         Return MensajedeError
