@@ -61,6 +61,7 @@ Public Class clsCuenta_Bancaria
 
         conPostgreSQL.openConection("")
 
+        Try
         ' Armado del query de ingreso
         query = "INSERT INTO Cuentas_Bancarias "
         query &= "(nro_cuenta_bancaria, "
@@ -87,7 +88,9 @@ Public Class clsCuenta_Bancaria
         '  Ejecucion del query de ingreso
         conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
@@ -101,6 +104,7 @@ Public Class clsCuenta_Bancaria
 
         conPostgreSQL.openConection("")
 
+        Try
         ' Armado del query de actualizacion
         query = "UPDATE Cuentas_Bancarias "
         query &= "SET nro_cuenta_bancaria = '" & Replace(v_nro_cuenta_bancaria, "'", "''") & "', "
@@ -116,7 +120,9 @@ Public Class clsCuenta_Bancaria
         '  Ejecucion del query de actualizacion
         conPostgreSQL.actualizacion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
