@@ -50,6 +50,7 @@ Public Class clsCuenta_Imputacion_Items_Compras
 
        ' Aca la conexion
         conPostgreSQL.openConection("")
+        Try
 
         ' Armado del query de ingreso
         query = "INSERT INTO Cuentas_Imputacion_Items_Compras "
@@ -66,7 +67,9 @@ Public Class clsCuenta_Imputacion_Items_Compras
         ' Ejecucion del query de ingreso
         conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
@@ -126,6 +129,7 @@ Public Class clsCuenta_Imputacion_Items_Compras
 
         ' aca la conexion
         conPostgreSQL.openConection("")
+        Try
 
         ' Armado del query de actualizacion
         query = "UPDATE Cuentas_Imputacion_Items_Compras "
@@ -137,7 +141,9 @@ Public Class clsCuenta_Imputacion_Items_Compras
         ' Ejecucion del query de actualizacion
         conPostgreSQL.actualizacion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
