@@ -19,7 +19,6 @@ Public Class clsCuenta_Imputacion_Pago_x_Pago
 
     Public Function guardarCuentaImputacionPago_x_Pago() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO cuentas_imputacion_pagos_x_pagos "
         ' The id column is left out, so the database assigns it.
@@ -28,10 +27,11 @@ Public Class clsCuenta_Imputacion_Pago_x_Pago
         query = query & "fk_id_pago) "
         ' CDbl and CLng throw on an empty or non-numeric string. After
         ' nuevaCuentaImputacionPago_x_Pago, all three setters must be called before saving.
-        query = query & "VALUES (" & CDbl(v_imp_cuenta_imputacion_pago_x_pago) & ", "
+        query = query & "VALUES (" & CDbl(v_imp_cuenta_imputacion_pago_x_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_cuenta_imputacion_item_compra) & ", "
         query = query & CLng(v_fk_id_pago) & ") "
 
+        conPostgreSQL.openConection("")
         guardarCuentaImputacionPago_x_Pago = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
