@@ -36,18 +36,18 @@ Public Class clsCuenta_Imputacion_Recibo_x_Recibo
     ''' value throws before the insert runs, so set all three values or load a row first.
     ''' </summary>
     Public Function guardarCuentaImputacionRecibo_x_Recibo() As Boolean
-        'Establece la conexión con la base
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         'Consulta de inserción a la base
         query = "INSERT INTO cuentas_imputacion_recibos_x_recibos "
         query &= "(imp_cuenta_imputacion_recibo_x_recibo, "
         query &= "fk_id_cuenta_imputacion_item_venta, "
         query &= "fk_id_recibo) "
-        query &= "VALUES (" & CStr(CDbl(v_imp_cuenta_imputacion_recibo_x_recibo)) & ", "
+        query &= "VALUES (" & CDbl(v_imp_cuenta_imputacion_recibo_x_recibo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CStr(CLng(v_fk_id_cuenta_imputacion_item_venta)) & ", "
         query &= CStr(CLng(v_fk_id_recibo)) & ") "
+
+        'Establece la conexión con la base
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         Dim resultado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
