@@ -122,6 +122,10 @@ Public Class clsCuentas_Imputacion_Items_Compras
         query &= "AND icc.fk_id_cuenta_imputacion_item_compra = ciic.id_cuenta_imputacion_item_compra "
         query &= "AND cc.estado_comprobante_compra = 'activo' "
 
+        If Not boolIncluirCtaCte Then
+            query &= "AND tcc.es_ctacte = true "
+        End If
+
         ' Setting strIgualA keeps only that group. It also drops empty group names, and NULL ones,
         ' since NULL fails the comparison. Single quotes are doubled so the literal stays closed.
         If strIgualA <> "" Then
