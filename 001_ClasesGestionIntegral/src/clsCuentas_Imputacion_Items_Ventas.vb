@@ -44,6 +44,7 @@ Public Class clsCuentas_Imputacion_Items_Ventas
     Public Function getImputacionesContablesVentas_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "ciiv.id_cuenta_imputacion_item_venta AS ""ID"", "
@@ -81,9 +82,11 @@ Public Class clsCuentas_Imputacion_Items_Ventas
         query &= "ciiv.des_cuenta_imputacion_item_venta "
 
         Dim data As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
 
         Return data
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -95,6 +98,7 @@ Public Class clsCuentas_Imputacion_Items_Ventas
     Public Function getImputacionesContablesVentasDetallado_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, ByVal idCuenta As Long, ByVal boolIncluirCtaCte As Boolean) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "ciiv.id_cuenta_imputacion_item_venta AS ""ID"", "
@@ -201,9 +205,11 @@ Public Class clsCuentas_Imputacion_Items_Ventas
 
 
         Dim data As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
 
         Return data
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
