@@ -40,6 +40,7 @@ Public Class clsCuentas_Imputacion_Pagos_x_Pagos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "p.id_pago AS ""ID"", "
@@ -168,11 +169,11 @@ Public Class clsCuentas_Imputacion_Pagos_x_Pagos
             query &= "(SUM(icc.can_item_comprobante_compra * icc.imp_int_item_comprobante_compra)) "
             query &= "+ "
             query &= "Coalesce( "
-            ' Special-regime amounts are summed per voucher. Coalesce turns a voucher with none
-            ' into 0, so it still counts.
-            query &= "SUM( (SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
-            query &= "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-            query &= "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra)) "
+            ' Special-regime amounts are summed once per linked voucher. Coalesce turns a payment
+            ' with none into 0, so it still counts.
+            query &= "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
+            query &= "FROM regimenes_especiales_x_comprobantes_compras AS recc, Notas_Creditos_Compras_en_Pagos AS nccpre "
+            query &= "WHERE recc.fk_id_comprobante_compra = nccpre.fk_id_comprobante_compra AND nccpre.fk_id_pago = p.id_pago) "
             query &= ", 0 ) "
             query &= "FROM Comprobantes_Compras AS cc, "
             query &= "Items_Comprobantes_Compras AS icc, "
@@ -202,9 +203,10 @@ Public Class clsCuentas_Imputacion_Pagos_x_Pagos
         Dim dts As Object
         dts = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return dts
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
