@@ -41,6 +41,7 @@ Public Class clsCuentas_Imputacion_Recibos_x_Recibos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "r.id_recibo AS ""ID"", "
@@ -197,10 +198,13 @@ Public Class clsCuentas_Imputacion_Recibos_x_Recibos
             query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
             query &= "+ "
             query &= "Coalesce( "
-            query &= "SUM((SELECT (pcv.imp_percepcion) "
-            query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
-            query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
-            query &= "), 0 ) "
+            query &= "(SELECT SUM(pcv.imp_percepcion) "
+            query &= "FROM percepciones_x_comprobantes_ventas AS pcv, "
+            query &= "Notas_Creditos_Ventas_en_Recibos AS ncvp "
+            query &= "WHERE pcv.fk_id_comprobante_venta = ncvp.fk_id_comprobante_venta "
+            query &= "AND ncvp.fk_id_caja = " & CStr(idCaja) & " "
+            query &= "AND ncvp.fk_id_recibo = r.id_recibo) "
+            query &= ", 0 ) "
             query &= "FROM "
             query &= "Comprobantes_ventas AS cv, "
             query &= "Items_Comprobantes_ventas AS icv, "
@@ -234,9 +238,10 @@ Public Class clsCuentas_Imputacion_Recibos_x_Recibos
         Dim dts As Object
         dts = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return dts
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
