@@ -55,9 +55,6 @@ Public Class clsDeposito_Efectivo_a_Cuenta_Bancaria
     ''' </summary>
     Public Function guardarDeposito_Efectivo_a_Cuenta_Bancaria() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO depositos_efectivo_a_cuentas_bancarias "
 
         query = query & "(nro_deposito_efectivo_a_cuenta_bancaria, "
@@ -81,9 +78,11 @@ Public Class clsDeposito_Efectivo_a_Cuenta_Bancaria
 
         query = query & CType(v_fk_id_caja, Long) & ", "
         query = query & CType(v_fk_id_operario, Long) & ", "
-        query = query & CType(v_imp_deposito_efectivo_a_cuenta_bancaria, Double) & ") "
+        query = query & CType(v_imp_deposito_efectivo_a_cuenta_bancaria, Double).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
 
+        conPostgreSQL = New clsConectarPostgreSQL()
+        conPostgreSQL.openConection("")
         Dim resInsercion As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return resInsercion
