@@ -173,6 +173,8 @@ Public Class clsDepositos_Efectivo_a_Cuentas_Bancarias
 
         If idCuentaBancaria <> 0 Then query += "AND decb.fk_id_cuenta_bancaria = " & idCuentaBancaria & " "
 
+        If IDCaja <> 0 Then query += "AND decb.fk_id_caja = " & IDCaja & " "
+
         If FiltroNro <> "" Then
 
             FiltroNro = "%" & Replace(FiltroNro, "'", "''") & "%"
