@@ -29,6 +29,7 @@ Public Class clsEfectivo_Deposito_Bancario
     Function guardarEfectivo_Deposito_Bancario() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         'armo la sentencia sql si no hay errores
         query = "INSERT INTO Efectivo_Deposito_Bancario "
         query = query & "(imp_efectivo_deposito_bancario, "
@@ -39,7 +40,7 @@ Public Class clsEfectivo_Deposito_Bancario
         query = query & "fk_id_moneda) "
         ' The amounts go through CType to Double and the currency id through CType to Long, so an
         ' empty or non-numeric value throws InvalidCastException before anything is sent.
-        query = query & "VALUES (" & CType(v_imp_efectivo_deposito_bancario, Double) & ", "
+        query = query & "VALUES (" & CType(v_imp_efectivo_deposito_bancario, Double).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' The date is quoted without escaping because the setter has already reduced it to the
         ' digits, dashes, colons and space of yyyy-MM-dd HH:mm:ss.
         query = query & "'" & v_fec_efectivo_deposito_bancario & "', "
@@ -47,11 +48,13 @@ Public Class clsEfectivo_Deposito_Bancario
         ' becomes it''s.
         query = query & "'" & Replace(v_nro_efectivo_deposito_bancario, "'", "''") & "', "
         query = query & "'" & Replace(v_obs_efectivo_deposito_bancario, "'", "''") & "', "
-        query = query & CType(v_imp_equivalente_peso, Double) & ", "
+        query = query & CType(v_imp_equivalente_peso, Double).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CType(v_fk_id_moneda, Long) & ") "
         Dim estado As Boolean = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
         Return estado
+        Finally
+        conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Sub limpiarMensajedeError()
