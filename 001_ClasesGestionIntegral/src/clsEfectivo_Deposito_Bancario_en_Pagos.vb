@@ -23,7 +23,6 @@ Public Class clsEfectivo_Deposito_Bancario_en_Pagos
 
     Function guardarEfectivo_Deposito_Bancario_en_Pago() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         'armo la sentencia sql si no hay errores
         query = "INSERT INTO Efectivo_Deposito_Bancario_en_Pagos "
         query = query & "(fk_id_pago, "
@@ -33,6 +32,7 @@ Public Class clsEfectivo_Deposito_Bancario_en_Pagos
         query = query & "VALUES (" & CType(v_fk_id_pago, Long) & ", "
         query = query & CType(v_fk_id_caja, Long) & ", "
         query = query & CType(v_fk_id_efectivo_deposito_bancario, Long) & ") "
+        conPostgreSQL.openConection("")
         Dim estado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return estado
