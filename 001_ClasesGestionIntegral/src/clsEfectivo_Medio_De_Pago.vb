@@ -36,7 +36,6 @@ Public Class clsEfectivo_Medio_De_Pago
     ''' </summary>
     Public Function guardarEfectivo_Medio_de_Pago() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Efectivo_Medio_de_Pago "
         query = query + "(imp_efectivo_medio_de_pago, "
         query = query + "imp_equivalente_peso, "
@@ -44,13 +43,14 @@ Public Class clsEfectivo_Medio_De_Pago
         query = query + "es_ctacte, "
         query = query + "fk_id_caja, "
         query = query + "fk_id_moneda) "
-        query = query & "VALUES (" & CDbl(v_imp_efectivo_medio_de_pago) & ", "
-        query = query & CDbl(v_imp_equivalente_peso) & ", "
+        query = query & "VALUES (" & CDbl(v_imp_efectivo_medio_de_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_equivalente_peso).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query + "'" + v_fecha + "', "
         query = query & CBool(v_es_ctacte) & ", "
         query = query & CLng(v_fk_id_caja) & ", "
         query = query & CLng(v_fk_id_moneda) & ") "
 
+        conPostgreSQL.openConection("")
         guardarEfectivo_Medio_de_Pago = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return guardarEfectivo_Medio_de_Pago
