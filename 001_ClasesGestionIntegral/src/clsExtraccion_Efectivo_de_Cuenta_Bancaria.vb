@@ -52,7 +52,6 @@ Public Class clsExtraccion_Efectivo_de_Cuenta_Bancaria
 
     Public Function guardarExtraccion_Efectivo_de_Cuenta_Bancaria() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO extracciones_efectivo_de_cuentas_bancarias "
         query += "(nro_extraccion_efectivo_de_cuenta_bancaria, "
@@ -73,7 +72,8 @@ Public Class clsExtraccion_Efectivo_de_Cuenta_Bancaria
         query += CLng(Me.v_fk_id_cuenta_bancaria) & ", "
         query += CLng(Me.v_fk_id_caja) & ", "
         query += CLng(Me.v_fk_id_operario) & ", "
-        query += CDbl(Me.v_imp_extraccion_efectivo_de_cuenta_bancaria) & ") "
+        query += CDbl(Me.v_imp_extraccion_efectivo_de_cuenta_bancaria).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+        conPostgreSQL.openConection("")
         Dim res As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
