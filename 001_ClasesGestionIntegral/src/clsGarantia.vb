@@ -59,7 +59,6 @@ Public Class clsGarantia
     ''' </summary>
     Public Function guardarGarantia() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Garantias "
         query = query & "(fec_vta_garantia, "
@@ -84,6 +83,7 @@ Public Class clsGarantia
         query = query & CLng(Me.v_nro_suc_comprobante) & ", "
         query = query & CLng(Me.v_fk_id_operario) & ", "
         query = query & CLng(Me.v_fk_id_cliente) & ") "
+        conPostgreSQL.openConection("")
         guardarGarantia = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -94,7 +94,6 @@ Public Class clsGarantia
     ''' </summary>
     Public Sub actualizarGarantia(ByVal idGarantia As Long)
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
         query = "UPDATE Garantias "
         query = query & "SET fec_vta_garantia = '" & Me.v_fec_vta_garantia & "', "
         query = query & "fec_vto_garantia = '" & Me.v_fec_vto_garantia & "', "
@@ -107,6 +106,7 @@ Public Class clsGarantia
         query = query & "fk_id_cliente = " & CLng(Me.v_fk_id_cliente) & ", "
         query = query & "fk_id_operario = " & CLng(Me.v_fk_id_operario) & " "
         query = query & "WHERE (id_garantia = " & idGarantia & ")"
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Sub
