@@ -46,7 +46,6 @@ Public Class clsGarantia_Item
     ''' </summary>
     Public Function guardarGarantiaItem() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Garantias_Items "
         query = query & "(fec_garantia_item, "
@@ -59,6 +58,7 @@ Public Class clsGarantia_Item
         query = query & "'" & Replace(Me.v_obs_garantia, "'", "''") & "', "
         query = query & CLng(Me.v_fk_id_operario) & ", "
         query = query & CLng(Me.v_fk_id_garantia) & ") "
+        conPostgreSQL.openConection("")
         guardarGarantiaItem = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -69,13 +69,13 @@ Public Class clsGarantia_Item
     ''' </summary>
     Public Sub actualizarGarantia(ByVal idGarantia As Long)
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
         query = "UPDATE Garantias_Items "
         query = query & "SET fec_garantia_item = '" & Me.v_fec_garantia_item & "', "
         query = query & "generador_garantia = '" & Replace(Me.v_generador_garantia, "'", "''") & "', "
         query = query & "obs_garantia = '" & Replace(Me.v_obs_garantia, "'", "''") & "', "
         query = query & "fk_id_operario = " & CLng(Me.v_fk_id_operario) & " "
         query = query & "WHERE (id_garantia_item = " & idGarantia & ")"
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Sub
