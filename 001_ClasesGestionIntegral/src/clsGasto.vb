@@ -46,9 +46,6 @@ Public Class clsGasto
 
     Public Function guardarGasto() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Gastos "
         query += "(fec_gasto, "
         query += "des_gasto, "
@@ -65,13 +62,16 @@ Public Class clsGasto
         query += "'" & Replace(v_des_gasto, "'", "''") & "', "
         ' CDbl and CLng run while the statement is built. An empty or non-numeric field raises
         ' InvalidCastException before anything is sent.
-        query += CDbl(v_imp_gasto) & ", "
+        query += CDbl(v_imp_gasto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "'" & Replace(v_obs_gasto, "'", "''") & "', "
         query += CLng(v_fk_id_caja) & ", "
         query += CLng(v_fk_id_operario) & ", "
         query += CLng(v_fk_id_gasto_rubro) & ", "
-        query += CDbl(v_imp_equivalente_peso) & ", "
+        query += CDbl(v_imp_equivalente_peso).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += CLng(v_fk_id_moneda) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL()
+        conPostgreSQL.openConection("")
 
         guardarGasto = conPostgreSQL.insercion(query)
 
@@ -86,20 +86,20 @@ Public Class clsGasto
     Public Function actualizarGasto(idGasto As Long) As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Gastos "
         query += "SET fec_gasto = '" & v_fec_gasto & "', "
         query += "des_gasto = '" & Replace(v_des_gasto, "'", "''") & "', "
-        query += "imp_gasto = " & CDbl(v_imp_gasto) & ", "
+        query += "imp_gasto = " & CDbl(v_imp_gasto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "obs_gasto = '" & Replace(v_obs_gasto, "'", "''") & "', "
         query += "fk_id_operario = " & CLng(v_fk_id_operario) & ", "
         query += "fk_id_caja = " & CLng(v_fk_id_caja) & ", "
         query += "fk_id_gasto_rubro = " & CLng(v_fk_id_gasto_rubro) & ", "
-        query += "imp_equivalente_peso = " & CDbl(v_imp_equivalente_peso) & ", "
+        query += "imp_equivalente_peso = " & CDbl(v_imp_equivalente_peso).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "fk_id_moneda = " & CLng(v_fk_id_moneda) & " "
         query += "WHERE (id_gasto = " & idGasto & ")"
 
+        conPostgreSQL.openConection("")
         actualizarGasto = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
