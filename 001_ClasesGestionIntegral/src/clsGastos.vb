@@ -15,6 +15,7 @@ Public Class clsGastos
         '-- Conectar a la base y obtener la ultima ID --
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         ' MAX gives NULL when gastos is empty. It covers rows inserted by any session up to
         ' the moment of the query.
@@ -22,7 +23,9 @@ Public Class clsGastos
 
         conPostgreSQL.consultas(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         ' The field is read after closeConection, so the row fetched by consultas must stay
         ' available once the connection is closed.
@@ -34,6 +37,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         '-- Consulto todos los Gastos
         query = "SELECT DISTINCT g.des_gasto AS ""Detalle"" "
@@ -44,7 +48,9 @@ Public Class clsGastos
 
         getDetalles_de_Gastos_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -58,6 +64,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "g.id_gasto AS ""ID"", "
@@ -123,7 +130,9 @@ Public Class clsGastos
 
         getGastos_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -135,6 +144,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT m.id_moneda AS ""ID"", "
         query += "m.des_moneda AS ""Moneda"", "
@@ -164,7 +174,9 @@ Public Class clsGastos
 
         getGastos_x_Moneda_Dataset = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -172,6 +184,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT m.id_moneda AS ""ID"", "
         query += "m.des_moneda AS ""Moneda"", "
@@ -199,7 +212,9 @@ Public Class clsGastos
 
         getGastos_HastaFecha_Dataset = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -255,6 +270,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT COUNT(g.id_gasto) AS ""Cantidad"" "
         query += "FROM gastos g "
@@ -270,7 +286,9 @@ Public Class clsGastos
 
         conPostgreSQL.consultas(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         ' Read after closeConection, as in MaximoValor.
         getCantidadGastosPorPeriodo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Cantidad"))
@@ -285,6 +303,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(g.imp_gasto * g.imp_equivalente_peso) AS ""Importe"" "
@@ -299,7 +318,9 @@ Public Class clsGastos
 
         conPostgreSQL.consultas(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         getImporteGastosPorPeriodo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe"))
 
@@ -314,6 +335,7 @@ Public Class clsGastos
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "gr.id_gasto_rubro AS ""ID"", "
@@ -338,7 +360,9 @@ Public Class clsGastos
 
         getTopGastosPorRubro_Dataset = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
