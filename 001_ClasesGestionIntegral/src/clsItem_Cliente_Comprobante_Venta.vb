@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 ''' <summary>
 ''' Holds one billing item of a client. Every value is kept as text and only turned into a number by
 ''' CDbl or CLng when the SQL is built or a getter is called.
@@ -44,9 +45,9 @@ Public Class clsItem_Cliente_Comprobante_Venta
         query &= "imp_neto_item_cliente_comprobante_venta, "
         query &= "fec_caducidad_item_cliente_comprobante_venta, "
         query &= "fk_id_cliente) "
-        query &= "VALUES (" & CDbl(v_can_item_cliente_comprobante_venta) & ", "
-        query &= "" & CDbl(v_porc_iva_item_cliente_comprobante_venta) & ", "
-        query &= "" & CDbl(v_imp_neto_item_cliente_comprobante_venta) & ", "
+        query &= "VALUES (" & CDbl(v_can_item_cliente_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_iva_item_cliente_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_imp_neto_item_cliente_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
 
         ' An unset expiry date is stored as SQL NULL rather than as an empty literal.
         If v_fec_caducidad_item_cliente_comprobante_venta = "" Then
@@ -73,7 +74,7 @@ Public Class clsItem_Cliente_Comprobante_Venta
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         query = "UPDATE items_clientes_comprobantes_ventas "
-        query &= "SET imp_neto_item_cliente_comprobante_venta = " & dblImporte & " "
+        query &= "SET imp_neto_item_cliente_comprobante_venta = " & dblImporte.ToString(CultureInfo.InvariantCulture) & " "
         query &= "WHERE (id_item_cliente_comprobante_venta = " & IDItemClienteCV & ")"
 
         Dim blnResultado As Boolean = conPostgreSQL.actualizacion(query)
