@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 ''' <summary>
 ''' Line item of a sales invoice. Values are kept as strings and converted only when inserting or
 ''' when read through the typed getters. The two description fields are filled only by
@@ -74,7 +75,6 @@ Public Class clsItem_Comprobante_Venta
         ' Each method assigns a new clsConectarPostgreSQL to conPostgreSQL and closes it at the
         ' end, so no query state from an earlier call is reused.
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         ' The column list and the VALUES list must stay in the same order, 15 entries each. Adding
         ' a column means adding its value at the same position. id_item_comprobante_venta is not
@@ -97,13 +97,13 @@ Public Class clsItem_Comprobante_Venta
         query = query & "fk_id_plan_de_cuenta) "
         ' The conversions run while the text is being built. A field that is empty or not numeric
         ' throws here, and no statement is sent.
-        query = query & "VALUES (" & CDbl(v_can_item_comprobante_venta) & ", "
-        query = query & CDbl(v_porc_iva_item_comprobante_venta) & ", "
-        query = query & CDbl(v_imp_neto_item_comprobante_venta) & ", "
-        query = query & CDbl(v_imp_int_item_comprobante_venta) & ", "
-        query = query & CDbl(v_costo_item_comprobante_venta) & ", "
-        query = query & CDbl(v_imp_moneda_costo_item_comprobante_venta) & ", "
-        query = query & CDbl(v_porc_desc_item_comprobante_venta) & ", "
+        query = query & "VALUES (" & CDbl(v_can_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_porc_iva_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_neto_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_int_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_costo_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_moneda_costo_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_porc_desc_item_comprobante_venta).ToString(CultureInfo.InvariantCulture) & ", "
         ' CBool accepts "True" and "False". The resulting Boolean concatenates as True or False,
         ' which PostgreSQL reads as a boolean literal.
         query = query & CBool(v_resaltar_item) & ", "
@@ -115,6 +115,7 @@ Public Class clsItem_Comprobante_Venta
         query = query & CLng(v_fk_id_cuenta_imputacion_item_venta) & ", "
         query = query & CLng(v_fk_id_plan_de_cuenta) & ") "
 
+        conPostgreSQL.openConection("")
         guardarItem_Comprobante_Venta = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
