@@ -41,7 +41,6 @@ Public Class clsItem_Orden_de_Compra_Proveedor
     ''' </summary>
     Function guardarItem_Orden_de_Compra_Proveedor() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Items_Ordenes_de_Compras_Proveedores "
         query = query & "(can_item_orden_de_compra_proveedor, "
@@ -50,15 +49,16 @@ Public Class clsItem_Orden_de_Compra_Proveedor
         query = query & "imp_neto_item_orden_de_compra_proveedor, "
         query = query & "estado_item_orden_de_compra_proveedor, "
         query = query & "fk_id_orden_de_compra_proveedor) "
-        query = query & "VALUES (" & CDbl(v_can_item_orden_de_compra_proveedor) & ", "
-        query = query & CDbl(v_porc_iva_item_orden_de_compra_proveedor) & ", "
-        query = query & CDbl(v_porc_desc_item_orden_de_compra_proveedor) & ", "
-        query = query & CDbl(v_imp_neto_item_orden_de_compra_proveedor) & ", "
+        query = query & "VALUES (" & CDbl(v_can_item_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_porc_iva_item_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_porc_desc_item_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_neto_item_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Quotes are doubled so the state text cannot close the SQL literal early.
         query = query & "'" & Replace(v_estado_item_orden_de_compra_proveedor, "'", "''") & "', "
         ' CLng throws if the order id was never set or is not numeric, before any SQL is sent.
         query = query & CLng(v_fk_id_orden_de_compra_proveedor) & ") "
 
+        conPostgreSQL.openConection("")
         guardarItem_Orden_de_Compra_Proveedor = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
