@@ -36,9 +36,6 @@ Public Class clsItem_Pedido
     Public Function guardarItem_Pedido() As Boolean
         Dim boolRetorno As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Items_Pedidos "
         query &= "(can_item_pedido, "
         query &= "porc_iva_item_pedido, "
@@ -46,12 +43,15 @@ Public Class clsItem_Pedido
         query &= "imp_int_item_pedido, "
         query &= "porc_desc_item_pedido, "
         query &= "fk_id_pedido) "
-        query &= "VALUES (" & CDbl(v_can_item_pedido) & ", "
-        query &= CDbl(v_porc_iva_item_pedido) & ", "
-        query &= CDbl(v_imp_neto_item_pedido) & ", "
-        query &= CDbl(v_imp_int_item_pedido) & ", "
-        query &= CDbl(v_porc_desc_item_pedido) & ", "
+        query &= "VALUES (" & CDbl(v_can_item_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_porc_iva_item_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_neto_item_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_int_item_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_porc_desc_item_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_pedido) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         boolRetorno = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
