@@ -44,6 +44,7 @@ Public Class clsItem_Presupuesto
     Public Function guardarItem_Presupuesto() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' No id column is inserted, so the table must supply id_item_presupuesto.
         query = "INSERT INTO Items_Presupuesto "
@@ -53,15 +54,17 @@ Public Class clsItem_Presupuesto
         query += "imp_int_item_presupuesto, "
         query += "porc_desc_item_presupuesto, "
         query += "fk_id_presupuesto) "
-        query += "VALUES (" & CDbl(v_can_item_presupuesto) & ", "
-        query += CDbl(v_porc_iva_item_presupuesto) & ", "
-        query += CDbl(v_imp_neto_item_presupuesto) & ", "
-        query += CDbl(v_imp_int_item_presupuesto) & ", "
-        query += CDbl(v_porc_desc_item_presupuesto) & ", "
+        query += "VALUES (" & CDbl(v_can_item_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += CDbl(v_porc_iva_item_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += CDbl(v_imp_neto_item_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += CDbl(v_imp_int_item_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += CDbl(v_porc_desc_item_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += CLng(v_fk_id_presupuesto) & ") "
 
         guardarItem_Presupuesto = conPostgreSQL.insercion(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getMensajedeError() As String
