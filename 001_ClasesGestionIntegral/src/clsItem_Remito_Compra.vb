@@ -36,6 +36,7 @@ Public Class clsItem_Remito_Compra
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' id_item_remito_compra is left out, so the table supplies it. The two columns and the two
         ' values must stay in the same order.
@@ -47,7 +48,9 @@ Public Class clsItem_Remito_Compra
 
         guardarItem_Remito_Compra = conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     'Funciones para setear errores 
