@@ -30,6 +30,7 @@ Public Class clsItem_Remito_Transito
         Dim flag As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "INSERT INTO Items_Remitos_Transito "
         query &= "(can_item_remito_transito, "
         query &= "bul_item_remito_transito, "
@@ -37,12 +38,14 @@ Public Class clsItem_Remito_Transito
         query &= "fk_id_remito_transito) "
         ' Each value must convert with CDbl or CLng. The id column is left out of the list, so it
         ' takes the table's default.
-        query &= "VALUES (" & CDbl(v_can_item_remito_transito) & ", "
-        query &= CDbl(v_bul_item_remito_transito) & ", "
-        query &= CDbl(v_imp_item_remito_transito) & ", "
-        query &= CLng(v_fk_id_remito_transito) & ") "
+        query &= "VALUES (" & CDbl(v_can_item_remito_transito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_bul_item_remito_transito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_item_remito_transito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CLng(v_fk_id_remito_transito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
         flag = conPostgreSQL.insercion(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
         Return flag
     End Function
 
