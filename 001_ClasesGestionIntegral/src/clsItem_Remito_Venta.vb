@@ -38,9 +38,6 @@ Public Class clsItem_Remito_Venta
     'Funcion para almacenar en la base de datos las variables de la clase   
     Public Function guardarItem_Remito_Venta() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         ' The column order (can, bul, imp, fk) differs from the order the fields are declared in.
         ' Keep each VALUES entry at the position of its column.
         query = "INSERT INTO Items_Remitos_Ventas "
@@ -48,10 +45,13 @@ Public Class clsItem_Remito_Venta
         query = query & "bul_item_remito_venta, "
         query = query & "imp_item_remito_venta, "
         query = query & "fk_id_remito_venta) "
-        query = query & "VALUES (" & CDbl(v_can_item_remito_venta) & ", "
-        query = query & CDbl(v_bul_item_remito_venta) & ", "
-        query = query & CDbl(v_imp_item_remito_venta) & ", "
+        query = query & "VALUES (" & CDbl(v_can_item_remito_venta).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_bul_item_remito_venta).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_item_remito_venta).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_remito_venta) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarItem_Remito_Venta = conPostgreSQL.insercion(query)
 
