@@ -695,13 +695,11 @@ Public Class clsItems_Comprobantes_Compras
         query = query & "((icc.can_item_comprobante_compra * icc.imp_neto_item_comprobante_compra) + ((icc.porc_desc_item_comprobante_compra * (icc.can_item_comprobante_compra * icc.imp_neto_item_comprobante_compra)) / 100)) "
         query = query & "/ 100) )) "
         query = query & "+ "
-        query = query & "SUM( "
         query = query & "Coalesce( "
         query = query & "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
         query = query & "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-        query = query & "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra) "
+        query = query & "WHERE recc.fk_id_comprobante_compra = ANY (array_agg(cc.id_comprobante_compra))) "
         query = query & ", 0 ) "
-        query = query & ") "
         query = query & " DESC "
         query = query & "LIMIT " & limite & " "
         getTopComprasProveedores_Dataset = conPostgreSQL.consultas_DataSet(query)
@@ -951,10 +949,10 @@ Public Class clsItems_Comprobantes_Compras
         query = query & "AND cc.fk_id_condicion_compra = coc.id_condicion_compra "
         query = query & "AND cxicc.fk_id_item_comprobante_compra = icc.id_item_comprobante_compra "
         query = query & "AND cxicc.fk_id_concepto_compra = con.id_concepto_compra "
-        ' -1 means any IVA rate. The Double is turned into text with the current culture, so a
-        ' rate like 10.5 needs a culture that writes "." as decimal separator.
+        ' -1 means any IVA rate. The Double is turned into text with the invariant culture, so a
+        ' rate like 10.5 is written with "." as decimal separator.
         If dblAlicuotaIVA <> -1 Then
-            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA & " "
+            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
         If idSitIVA <> 0 Then
             query = query & "AND ti.id_tipo_iva = " & idSitIVA & " "
@@ -1097,7 +1095,7 @@ Public Class clsItems_Comprobantes_Compras
             query = query & "AND ti.id_tipo_iva = " & idSitIVA & " "
         End If
         If dblAlicuotaIVA <> -1 Then
-            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA & " "
+            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
         If nroSuc <> 0 Then
             query = query & "AND cc.nro_suc_comprobante_compra = " & nroSuc & " "
@@ -1245,7 +1243,7 @@ Public Class clsItems_Comprobantes_Compras
             query = query & "AND ciic.id_cuenta_imputacion_item_compra = " & idCuenta & " "
         End If
         If dblAlicuotaIVA <> -1 Then
-            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA & " "
+            query = query & "AND icc.porc_iva_item_comprobante_compra = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
         If nroSuc <> 0 Then
             query = query & "AND cc.nro_suc_comprobante_compra = " & nroSuc & " "
