@@ -2409,11 +2409,13 @@ Public Class clsItems_Comprobantes_Ventas
         query += " ABS( "
         query += "Coalesce( "
         ' This scalar subquery runs once per item row and must return at most one percepción row
-        ' per invoice; PostgreSQL raises an error if it finds more. Coalesce turns an invoice with
+        ' per invoice; PostgreSQL raises an error if it finds more. It yields the percepción only on
+        ' the invoice's lowest item id, so each invoice adds it once. Coalesce turns an invoice with
         ' no percepción into 0.
-        query += "SUM((SELECT (pcv.imp_percepcion) "
+        query += "SUM((SELECT SUM(pcv.imp_percepcion) "
         query += "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta)) "
+        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta "
+        query += "AND icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta))) "
         query += ", 0 ) "
         query += ") "
 
@@ -2523,9 +2525,10 @@ Public Class clsItems_Comprobantes_Ventas
         'Ticket 1417: se pasa a contemplar percepciones cargadas en el comprobante.
         query += " ABS( "
         query += "Coalesce( "
-        query += "SUM((SELECT (pcv.imp_percepcion) "
+        query += "SUM((SELECT SUM(pcv.imp_percepcion) "
         query += "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta)) "
+        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta "
+        query += "AND icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta))) "
         query += ", 0 ) "
         query += ") "
 
@@ -2754,9 +2757,9 @@ Public Class clsItems_Comprobantes_Ventas
         '//1) Cargo el SELECT:
         query = "SELECT "
 
-        ' porImporte is text here, and it is compared with True to choose between amount and
-        ' quantity.
-        If porImporte = True Then
+        ' porImporte is text here; an empty value selects quantity, otherwise it is converted to
+        ' Boolean to choose between amount and quantity.
+        If porImporte <> "" AndAlso CBool(porImporte) = True Then
 
             query += "SUM( "
             query += "(icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) "
@@ -2963,9 +2966,10 @@ Public Class clsItems_Comprobantes_Ventas
         'Ticket 1417: se pasa a contemplar percepciones cargadas en el comprobante.
         query += " ABS( "
         query += "Coalesce( "
-        query += "SUM((SELECT (pcv.imp_percepcion) "
+        query += "SUM((SELECT SUM(pcv.imp_percepcion) "
         query += "FROM percepciones_x_comprobantes_ventas AS pcv "
-        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta)) "
+        query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta "
+        query += "AND icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta))) "
         query += ", 0 ) "
         query += ") "
 
