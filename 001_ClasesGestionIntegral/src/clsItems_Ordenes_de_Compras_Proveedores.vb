@@ -210,7 +210,7 @@ Public Class clsItems_Ordenes_de_Compras_Proveedores
 		conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 		conPostgreSQL.openConection("")
 
-
+		Try
 		query = "SELECT "
 
 		query = query & "p.id_proveedor AS ""IDProveedor"", "
@@ -372,9 +372,10 @@ Public Class clsItems_Ordenes_de_Compras_Proveedores
 
 		Dim DS As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-		conPostgreSQL.closeConection()
-
 		Return DS
+		Finally
+		conPostgreSQL.closeConection()
+		End Try
 	End Function
 
 	''' <summary>
