@@ -51,7 +51,7 @@ Public Class clsItems_Presupuestos
         ' Uses the same per-line formula as clsItem_Presupuesto.getSumaItems, summed in one
         ' expression: net with discount or surcharge, plus VAT on that, plus quantity times
         ' internal tax. A change to the formula must go to both.
-        query = "SELECT SUM( "
+        query = "SELECT COALESCE(SUM( "
         query += "(ip.can_item_presupuesto * ip.imp_neto_item_presupuesto) "
         query += "+ "
         query += "((ip.porc_desc_item_presupuesto * (ip.can_item_presupuesto * ip.imp_neto_item_presupuesto)) / 100) "
@@ -59,17 +59,19 @@ Public Class clsItems_Presupuestos
         query += "((ip.porc_iva_item_presupuesto * ((ip.can_item_presupuesto * ip.imp_neto_item_presupuesto)+((ip.porc_desc_item_presupuesto * (ip.can_item_presupuesto * ip.imp_neto_item_presupuesto)) / 100))) / 100) "
         query += "+ "
         query += "(ip.can_item_presupuesto * ip.imp_int_item_presupuesto) "
-        query += ") AS ""Importe"" "
+        query += "), 0) AS ""Importe"" "
         query += "FROM Items_Presupuesto AS ip, "
         query += "Presupuestos AS p "
         query += "WHERE ip.fk_id_presupuesto = p.id_presupuesto "
         query += "AND ip.fk_id_presupuesto = " & idPresupuesto & " "
 
-        conPostgreSQL.consultas(query)
+        Try
+            conPostgreSQL.consultas(query)
 
-        getImporteTotalPresupuesto = conPostgreSQL.getCampo("Importe")
-
-        conPostgreSQL.closeConection()
+            getImporteTotalPresupuesto = conPostgreSQL.getCampo("Importe")
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
