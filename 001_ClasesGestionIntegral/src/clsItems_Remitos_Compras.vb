@@ -237,11 +237,11 @@ Public Class clsItems_Remitos_Compras
             query = query & "OR (pro.nom_fan_proveedor ILIKE '" & FiltroProveedor & "')) "
         End If
 
-        ' This compares against the branch number nro_suc_remito_compra, not the note number. Text
+        ' This compares against the note number nro_remito_compra, not the branch number. Text
         ' that util.esNumero rejects is ignored without error.
         If (FiltroNroRemitoVenta <> "") Then
             If (util.esNumero(FiltroNroRemitoVenta)) Then
-                query = query & "AND (rc.nro_suc_remito_compra = " & FiltroNroRemitoVenta & ") "
+                query = query & "AND (rc.nro_remito_compra = " & FiltroNroRemitoVenta & ") "
             End If
         End If
 
