@@ -185,7 +185,7 @@ Public Class clsItems_Remitos_Transito
         End If
         If FiltroNroRemitoTransito <> "" Then
             If util.esNumero(FiltroNroRemitoTransito) Then
-                query &= "AND (rt.nro_suc_remito_transito = " & FiltroNroRemitoTransito & ") "
+                query &= "AND (rt.nro_remito_transito = " & FiltroNroRemitoTransito & ") "
             End If
         End If
         ' Both ends are required; one end alone is ignored. The end becomes 23:59:59 so the last
