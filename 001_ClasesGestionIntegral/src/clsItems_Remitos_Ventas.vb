@@ -238,11 +238,11 @@ Public Class clsItems_Remitos_Ventas
             query = query & "OR (c.nom_fan_cliente ILIKE '" & FiltroCliente & "')) "
         End If
 
-        ' Matches the branch number nro_suc_remito_venta only. Non-numeric input is silently
+        ' Matches the note number nro_remito_venta only. Non-numeric input is silently
         ' dropped.
         If (FiltroNroRemitoVenta <> "") Then
             If (util.esNumero(FiltroNroRemitoVenta)) Then
-                query = query & "AND (rc.nro_suc_remito_venta = " & FiltroNroRemitoVenta & ") "
+                query = query & "AND (rc.nro_remito_venta = " & FiltroNroRemitoVenta & ") "
             End If
         End If
 
