@@ -34,7 +34,6 @@ Public Class clsLibroIVAVenta
     ''' </summary>
     Public Sub guardarLibroIVAVenta()
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Libros_IVA_Venta "
         query &= "(fec_libro_iva_venta, "
@@ -51,6 +50,7 @@ Public Class clsLibroIVAVenta
         query &= CInt(v_ano_libro_iva_venta) & ", "
         query &= CInt(v_cant_hojas_libro_iva_venta) & ") "
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Sub
@@ -81,7 +81,6 @@ Public Class clsLibroIVAVenta
     End Sub
     Public Sub actualizarLibroIVAVenta(ByVal id_libro_iva_venta As Long)
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Libros_IVA_Venta "
         query &= "SET fec_libro_iva_venta = '" & v_fec_libro_iva_venta & "', "
@@ -91,6 +90,7 @@ Public Class clsLibroIVAVenta
         query &= "cant_hojas_libro_iva_venta = " & CStr(CInt(v_cant_hojas_libro_iva_venta)) & " "
         query &= "WHERE (id_libro_iva_venta = " & CStr(id_libro_iva_venta) & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Sub
