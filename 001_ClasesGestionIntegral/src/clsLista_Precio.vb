@@ -46,7 +46,7 @@ Public Class clsLista_Precio
         ' Doubling single quotes keeps a name that contains an apostrophe inside the SQL string
         ' literal.
         query += "VALUES ('" & Replace(v_des_lista_precio, "'", "''") & "', "
-        query += CDbl(v_porc_lista_precio) & ", "
+        query += CDbl(v_porc_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' A Boolean concatenated into the string becomes True or False, which PostgreSQL accepts
         ' as boolean literals.
         query += CBool(v_utiliza_porc_producto) & ", "
@@ -116,7 +116,7 @@ Public Class clsLista_Precio
         query += "utiliza_porc_producto = " & CBool(v_utiliza_porc_producto) & ", "
         query += "utiliza_importes_manuales = " & CBool(v_utiliza_importes_manuales) & ", "
         query += "utiliza_porc_iva = " & CBool(v_utiliza_porc_iva) & ", "
-        query += "porc_lista_precio = " & CDbl(v_porc_lista_precio) & " "
+        query += "porc_lista_precio = " & CDbl(v_porc_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query += "WHERE (id_lista_precio = " & idListaPrecio & ")"
 
         conPostgreSQL.actualizacion(query)
@@ -525,7 +525,7 @@ Public Class clsLista_Precio
 
         If boolUtilizaImporteManual = True Then
             If boolUtilizaPorcentajeProducto = True Then
-                query += "(p.porc_iva_producto * "
+                query += "(0 * "
                 query += "Coalesce( "
                 query += "(SELECT plp.imp_producto_en_lista_precio FROM productos_en_listas_precios AS plp "
                 query += "WHERE plp.fk_id_producto = p.id_producto "
