@@ -43,8 +43,8 @@ Public Class clsMoneda
         ' "O'Neil" is sent as 'O''Neil'.
         query = query & "VALUES ('" & Replace(v_des_moneda, "'", "''") & "', "
         ' The amounts are written without quotes, as numbers.
-        query = query & CDbl(v_imp_moneda) & ", "
-        query = query & CDbl(v_imp_moneda_precio) & ", "
+        query = query & CDbl(v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_moneda_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "'" & Replace(v_es_predeterminada, "'", "''") & "') "
 
         guardarMoneda = conPostgreSQL.insercion(query)
@@ -89,8 +89,8 @@ Public Class clsMoneda
         query = "UPDATE monedas  "
         query = query & "SET des_moneda = '" & Replace(v_des_moneda, "'", "''") & "', "
         query = query & "es_predeterminada = '" & Replace(v_es_predeterminada, "'", "''") & "', "
-        query = query & "imp_moneda = " & CDbl(v_imp_moneda) & ", "
-        query = query & "imp_moneda_precio = " & CDbl(v_imp_moneda_precio) & " "
+        query = query & "imp_moneda = " & CDbl(v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & "imp_moneda_precio = " & CDbl(v_imp_moneda_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query = query & "WHERE (id_moneda = " & idMoneda & ")"
 
         actualizarMonedaTipo = conPostgreSQL.actualizacion(query)
