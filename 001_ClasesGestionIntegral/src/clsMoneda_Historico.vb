@@ -39,7 +39,6 @@ Public Class clsMoneda_Historico
 
     Public Function guardarMonedaHistorico() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO monedas_historicos "
         query = query & "(des_moneda, "
@@ -56,12 +55,13 @@ Public Class clsMoneda_Historico
         query = query & "VALUES ('" & Replace(v_des_moneda, "'", "''") & "', "
         query = query & CLng(v_fk_id_moneda) & ", "
         query = query & CLng(v_fk_id_operario) & ", "
-        query = query & CDbl(v_imp_moneda) & ", "
-        query = query & CDbl(v_imp_moneda_precio) & ", "
+        query = query & CDbl(v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_moneda_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "'" & v_fec_moneda_historico & "', "
         query = query & "'" & Replace(v_es_predeterminada, "'", "''") & "') "
 
         Dim rtdo As Boolean
+        conPostgreSQL.openConection("")
         rtdo = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -149,7 +149,6 @@ Public Class clsMoneda_Historico
     ''' </summary>
     Public Function getImporteMonedaHistorico(strDesMonedaHistorico As String, Optional strFechaHasta As String = "") As Double
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT imp_moneda "
         query = query & "FROM monedas_historicos "
@@ -162,6 +161,7 @@ Public Class clsMoneda_Historico
         End If
         query = query & "ORDER BY fec_moneda_historico DESC "
         query = query & "LIMIT 1 "
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         Dim importe As Double
