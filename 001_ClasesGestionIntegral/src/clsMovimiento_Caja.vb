@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 
 ''' <summary>
 ''' Holds one cash-box movement. Every value is kept as text, and the numeric and boolean ones are
@@ -52,7 +53,6 @@ Public Class clsMovimiento_Caja
     Public Function guardarMovimiento_Caja() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Movimientos_Caja "
         query += "(fec_movimiento_caja, "
@@ -69,19 +69,19 @@ Public Class clsMovimiento_Caja
         query += "VALUES ('" & v_fec_movimiento_caja & "', "
         ' Doubling single quotes keeps the text inside its literal, so "it's" is sent as 'it''s'.
         query += "'" & Replace(v_des_movimiento_caja, "'", "''") & "', "
-        ' The Double is turned back into text with the current culture. The statement stays well
-        ' formed only where the decimal separator is a point: 12.5 under a comma culture becomes
-        ' 12,5, which reads as two values.
-        query += CDbl(v_imp_movimiento_caja) & ", "
+        ' The Double is turned back into text with the invariant culture, so the decimal separator
+        ' is always a point whatever the current culture.
+        query += CDbl(v_imp_movimiento_caja).ToString(CultureInfo.InvariantCulture) & ", "
         query += "'" & Replace(v_obs_movimiento_caja, "'", "''") & "', "
         ' CBool accepts "True"/"False" or numeric text, with "0" giving False. Concatenation then
         ' writes True or False, which PostgreSQL reads as a boolean.
         query += CBool(v_es_ctacte) & ", "
         query += CLng(v_fk_id_operario) & ", "
         query += CLng(v_fk_id_caja) & ", "
-        query += CDbl(v_imp_equivalente_peso) & ", "
+        query += CDbl(v_imp_equivalente_peso).ToString(CultureInfo.InvariantCulture) & ", "
         query += CLng(v_fk_id_moneda) & ") "
 
+        conPostgreSQL.openConection("")
         guardarMovimiento_Caja = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -95,23 +95,23 @@ Public Class clsMovimiento_Caja
     Public Function actualizarMovimiento_Caja(idMovimiento_Caja As Long) As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Movimientos_Caja "
         query += "SET fec_movimiento_caja = '" & v_fec_movimiento_caja & "', "
         query += "des_movimiento_caja = '" & Replace(v_des_movimiento_caja, "'", "''") & "', "
-        query += "imp_movimiento_caja = " & CDbl(v_imp_movimiento_caja) & ", "
+        query += "imp_movimiento_caja = " & CDbl(v_imp_movimiento_caja).ToString(CultureInfo.InvariantCulture) & ", "
         query += "obs_movimiento_caja = '" & Replace(v_obs_movimiento_caja, "'", "''") & "', "
         query += "es_ctacte = " & CBool(v_es_ctacte) & ", "
 
         query += "fk_id_operario = " & CLng(v_fk_id_operario) & ", "
-        query += "imp_equivalente_peso = " & CDbl(v_imp_equivalente_peso) & ", "
+        query += "imp_equivalente_peso = " & CDbl(v_imp_equivalente_peso).ToString(CultureInfo.InvariantCulture) & ", "
         query += "fk_id_moneda = " & CLng(v_fk_id_moneda) & ", "
 
         query += "fk_id_caja = " & CLng(v_fk_id_caja) & " "
         ' The row is chosen by the parameter, not by v_id_movimiento_caja.
         query += "WHERE (id_movimiento_caja = " & idMovimiento_Caja & ")"
 
+        conPostgreSQL.openConection("")
         actualizarMovimiento_Caja = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
