@@ -60,6 +60,8 @@ Public Class clsMovimiento_Cuenta_Bancaria
 
         conPostgreSQL.openConection("")
 
+        Try
+
         query = "INSERT INTO Movimientos_Cuentas_Bancarias "
         query &= "(nro_movimiento_cuenta_bancaria, "
         query &= "fk_id_cuenta_bancaria, "
@@ -74,11 +76,13 @@ Public Class clsMovimiento_Cuenta_Bancaria
         query &= "'" & Replace(v_tipo_movimiento_cuenta_bancaria, "'", "''") & "', "
         query &= "'" & Replace(v_obs_movimiento_cuenta_bancaria, "'", "''") & "', "
         query &= "'" & v_fec_movimiento_cuenta_bancaria & "', "
-        query &= CDbl(v_imp_movimiento_cuenta_bancaria) & ") "
+        query &= CDbl(v_imp_movimiento_cuenta_bancaria).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
         resultado = conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         Return resultado
 
@@ -90,18 +94,17 @@ Public Class clsMovimiento_Cuenta_Bancaria
 
         conPostgreSQL = New clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         query = "UPDATE Movimientos_Cuentas_Bancarias "
         query &= "SET nro_movimiento_cuenta_bancaria = '" & Replace(v_nro_movimiento_cuenta_bancaria, "'", "''") & "', "
         query &= "fk_id_plan_de_cuenta = " & CLng(v_fk_id_plan_de_cuenta) & ", "
-        query &= "imp_movimiento_cuenta_bancaria = " & CDbl(v_imp_movimiento_cuenta_bancaria) & ", "
+        query &= "imp_movimiento_cuenta_bancaria = " & CDbl(v_imp_movimiento_cuenta_bancaria).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "tipo_movimiento_cuenta_bancaria = '" & Replace(v_tipo_movimiento_cuenta_bancaria, "'", "''") & "', "
         query &= "obs_movimiento_cuenta_bancaria = '" & Replace(v_obs_movimiento_cuenta_bancaria, "'", "''") & "', "
         query &= "fec_movimiento_cuenta_bancaria = '" & v_fec_movimiento_cuenta_bancaria & "' "
         query &= "WHERE (id_movimiento_cuenta_bancaria = " & idMovimientoCuentaBancaria & ")"
 
 
+        conPostgreSQL.openConection("")
         resultado = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
