@@ -52,11 +52,6 @@ Public Class clsMovimiento_Cuenta_Bancaria_en_Movimiento_Fondo
 
         Dim resultado As Boolean
 
-        ' Conecto con la BD
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
-
         ' arma la sentencia SQL
         query = "INSERT INTO Movimientos_Cuenta_Bancaria_en_movimientos_fondos "
         ' The column order here must match the value order below: fondo, caja, cuenta bancaria.
@@ -71,6 +66,11 @@ Public Class clsMovimiento_Cuenta_Bancaria_en_Movimiento_Fondo
 
         ' The id column is not listed, so the database assigns it.
         ' v_id_movimiento_cuenta_bancaria_en_movimiento_fondo is left unchanged.
+
+        ' Conecto con la BD
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
+
         resultado = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
