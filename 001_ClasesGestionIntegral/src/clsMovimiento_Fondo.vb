@@ -51,6 +51,7 @@ Public Class clsMovimiento_Fondo
     Public Function guardarMovimientoFondo() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         Dim ahora As String
 
@@ -90,7 +91,9 @@ Public Class clsMovimiento_Fondo
 
         guardarMovimientoFondo = conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -100,6 +103,7 @@ Public Class clsMovimiento_Fondo
     Public Function actualizarMovimientoFondo(ByVal idMovimientoFondo As Long) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query  = "UPDATE movimientos_fondos "
         query += "SET fec_movimiento_fondo = '" & v_fec_movimiento_fondo      & "', "
@@ -112,7 +116,9 @@ Public Class clsMovimiento_Fondo
 
         actualizarMovimientoFondo = conPostgreSQL.actualizacion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
