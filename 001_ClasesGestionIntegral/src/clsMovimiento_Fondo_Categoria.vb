@@ -33,7 +33,6 @@ Public Class clsMovimiento_Fondo_Categoria
     Public Function guardarMovimientoFondoCategoria() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO movimientos_fondos_categorias "
         query = query + "(des_movimiento_fondo_categoria, "
         query = query + "des_grupo_estado_resultado, "
@@ -46,6 +45,7 @@ Public Class clsMovimiento_Fondo_Categoria
         ' runs.
         query = query + CStr(CLng(v_orden_grupo_estado_resultado)) + ") "
 
+        conPostgreSQL.openConection("")
         guardarMovimientoFondoCategoria = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -57,7 +57,6 @@ Public Class clsMovimiento_Fondo_Categoria
     Public Function actualizarMovimientoFondoCategoria(ByVal idMovimientoFondoCategoria As Long) As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "UPDATE movimientos_fondos_categorias "
         ' Writes all three columns from the current fields. Load the row with
         ' getMovimientoFondoCategoria or set every field first, otherwise empty values
@@ -67,6 +66,7 @@ Public Class clsMovimiento_Fondo_Categoria
         query = query + "orden_grupo_estado_resultado = " + CStr(CLng(v_orden_grupo_estado_resultado)) + " "
         query = query + "WHERE (id_movimiento_fondo_categoria = " + CStr(idMovimientoFondoCategoria) + ")"
 
+        conPostgreSQL.openConection("")
         actualizarMovimientoFondoCategoria = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
 
