@@ -33,6 +33,7 @@ Public Class clsMovimiento_Fondo_Tipo
     Public Function guardarMovimientoFondoTipo() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         ' Query INSERT INTO
         query = "INSERT INTO movimientos_fondos_tipos "
         query += "(des_movimiento_fondo_tipo, "
@@ -61,7 +62,9 @@ Public Class clsMovimiento_Fondo_Tipo
         query += "'" & Replace(v_es_egreso, "'", "''") & "') "
         ' Returns whatever insercion reports. The connection is closed after the result is taken.
         guardarMovimientoFondoTipo = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' Writes every field of the row given by the argument. The loaded id field is not used, so the
@@ -70,6 +73,7 @@ Public Class clsMovimiento_Fondo_Tipo
     Public Function actualizarMovimientoFondoTipo(ByVal idMovimientoFondoTipo As Long) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         ' Query UPDATE
         query = "UPDATE movimientos_fondos_tipos "
         query += "SET des_movimiento_fondo_tipo = '" & Replace(v_des_movimiento_fondo_tipo, "'", "''") & "', "
@@ -87,7 +91,9 @@ Public Class clsMovimiento_Fondo_Tipo
         query += "es_egreso = '" & Replace(v_es_egreso, "'", "''") & "' "
         query += "WHERE (id_movimiento_fondo_tipo = " & idMovimientoFondoTipo & ")"
         actualizarMovimientoFondoTipo = conPostgreSQL.actualizacion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ' Get y Sets
     Public Function getMensajedeError() As String
