@@ -60,7 +60,7 @@ Public Class clsMovimiento_Tarjeta_Credito
         ' Holds the yyyy-MM-dd HH:mm:ss form produced by setfec_movimiento_tarjeta_credito.
         query &= "'" & v_fec_movimiento_tarjeta_credito & "', "
         query &= "'" & v_estado_movimiento_tarjeta_credito & "', "
-        query &= CDbl(v_imp_movimiento_tarjeta_credito) & ") "
+        query &= CDbl(v_imp_movimiento_tarjeta_credito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
         Dim resultado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
@@ -77,7 +77,7 @@ Public Class clsMovimiento_Tarjeta_Credito
         conPostgreSQL.openConection("")
         query = "UPDATE movimientos_tarjeta_credito "
         query &= "SET nro_movimiento_tarjeta_credito = '" & Replace(v_nro_movimiento_tarjeta_credito, "'", "''") & "', "
-        query &= "imp_movimiento_tarjeta_credito = " & CDbl(v_imp_movimiento_tarjeta_credito) & ", "
+        query &= "imp_movimiento_tarjeta_credito = " & CDbl(v_imp_movimiento_tarjeta_credito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_tarjeta_credito = " & CLng(v_fk_id_tarjeta_credito) & ", "
         query &= "obs_movimiento_tarjeta_credito = '" & Replace(v_obs_movimiento_tarjeta_credito, "'", "''") & "', "
         query &= "fec_movimiento_tarjeta_credito = '" & v_fec_movimiento_tarjeta_credito & "' "
