@@ -655,11 +655,11 @@ Public Class clsMovimientos_Cuentas_Bancarias
         End If
 
         query &= "ORDER BY "
-        ' Sorts by calendar year followed by the week-number text. to_char with '00' reserves a
+        ' Sorts by ISO year followed by the week-number text. to_char with '00' reserves a
         ' sign position, so week 5 becomes ' 05' and the key reads year, space, two digits. The
         ' zero padding keeps week 5 before week 12 in text order. Rows within the same week have
         ' no defined order.
-        query &= "date_part('year'::text, mcb.fec_movimiento_cuenta_bancaria) || to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
+        query &= "date_part('isoyear'::text, mcb.fec_movimiento_cuenta_bancaria) || to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
 
         getMovimientos_Cuentas_Bancarias_EntreFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
