@@ -124,6 +124,7 @@ Public Class clsAsiento_Contable_Movimiento
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT acm.id_asiento_contable_movimiento, "
         query = query & "acm.imp_asiento_contable_movimiento, "
@@ -181,7 +182,9 @@ Public Class clsAsiento_Contable_Movimiento
             existeAsientoContableMovimiento_x_PlanDeCuenta_entreFechas = True
 
         End If
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
