@@ -677,7 +677,7 @@ Partial Public Class clsConfiguracionSistema
     End Function
 
     ''' <summary>
-    ''' This is the only getter whose empty-table default is "0". CDec("0") gives 0, so callers can
+    ''' Like importe_minimo_fce, its empty-table default is "0". CDec("0") gives 0, so callers can
     ''' convert the result without an empty check in that case.
     ''' </summary>
     Public Function getimporte_maximo_sin_doc() As String
