@@ -243,6 +243,8 @@ Public Class AreaA_CatalogoTests
             Assert.False(enLista.existeProducto_en_ListaPrecios(idProducto, 1))
             Assert.Equal(605.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, True), 6)
             Assert.Equal(500.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", False, False, True), 6)
+            ' The net price of a manual amount is the amount, with or without the product's percentage.
+            Assert.Equal(500.0, lista.getPrecioNetoProducto(idLista, idProducto, True, False, "", True), 6)
             Assert.Equal(1, New clsProductos_en_Listas_Precios().getProductosEnListasPrecios_DataSet(idProducto).Tables(0).Rows.Count)
 
             ' The history keeps each manual amount; actualizarImporteProducto changes its amount.
@@ -650,6 +652,9 @@ Public Class AreaA_CatalogoTests
             ' Settings not changed kept their values.
             Assert.True(CBool(leida.getpedidos_remotos()))
             Assert.Equal(1, CInt(leida.getnro_suc_factura()))
+            ' With no settings row the minimum FCE amount is still a number.
+            Ejecutar("DELETE FROM configuracion_sistema")
+            Assert.Equal("0", leida.getimporte_minimo_fce())
         Finally
             Ejecutar("DELETE FROM configuracion_sistema")
             Ejecutar("INSERT INTO configuracion_sistema (id_configuracion_sistema) VALUES (1)")
