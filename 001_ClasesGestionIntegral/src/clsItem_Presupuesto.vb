@@ -155,10 +155,10 @@ Public Class clsItem_Presupuesto
         conPostgreSQL.consultas(query)
         conPostgreSQL.closeConection()
 
-        v_importeNeto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("importeNeto"))
-        v_importeIVA = util.obtenerValorNoNulo(conPostgreSQL.getCampo("importeIVA"))
-        v_importeDescuentoRecargo = util.obtenerValorNoNulo(conPostgreSQL.getCampo("importeDescuentoRecargo"))
-        v_importeImpuestosInternos = util.obtenerValorNoNulo(conPostgreSQL.getCampo("importeImpuestosInternos"))
+        v_importeNeto = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("importeNeto"))
+        v_importeIVA = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("importeIVA"))
+        v_importeDescuentoRecargo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("importeDescuentoRecargo"))
+        v_importeImpuestosInternos = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("importeImpuestosInternos"))
 
         ' importeDescuentoRecargo is left out because importeNeto already contains it, and adding
         ' it would count it twice. This total must match the per-line sum in
