@@ -216,6 +216,10 @@ Public Class AreaB_ClientesTests
         Assert.Equal(0, lista.getClientes_DataSet("O'HARA").Tables(0).Rows.Count)
         Assert.Equal(0, lista.getClientes_DataSet(strEsClienteActivo:="False").Tables(0).Rows.Count)
         Assert.Equal(2L, lista.traerCantidadClientesActivos(9001))
+        ' An empty expiry date clears the general discount's date.
+        cambio.setfec_caducidad_desc_gral("")
+        Assert.True(cambio.actualizarCliente(idCliente))
+        Assert.Equal("", otra.getFechaCaducidadDescuentoGeneral(idCliente))
 
         ' Delete one.
         Assert.True(c.eliminarCliente(idCliente))
@@ -367,6 +371,8 @@ Public Class AreaB_ClientesTests
         Assert.False(cv.esCondicionVentaRepetidoActualizar("CTA CTE 60", idCV))
         cv.getCondicionVenta(idCV)
         Assert.Equal(60.0, CDbl(cv.getdias_condicion_venta()))
+        Assert.True(cv.existeCondicionVenta(idCV))
+        Assert.False(cv.existeCondicionVenta(idCV + 1000))
         Assert.Equal(2, New clsCondiciones_Venta().getCondiciones_Venta_DataSet().Tables(0).Rows.Count)
         Assert.True(cv.eliminarCondicionVenta(idCV))
 
@@ -454,6 +460,11 @@ Public Class AreaB_ClientesTests
               "estado_presupuesto=PENDIENTE;fk_id_moneda=9001;fk_id_operario=9001")
         Assert.True(pre.guardarPresupuesto())
         Dim idPre As Long = CLng(New clsPresupuestos().MaximoValor())
+        ' A quote without lines totals zero.
+        Assert.Equal(0.0, New clsItems_Presupuestos().getImporteTotalPresupuesto(idPre))
+        Dim vacio As New clsItem_Presupuesto
+        vacio.getSumaItems(idPre)
+        Assert.Equal(0.0, vacio.getimporteTotal())
 
         ' A concept, then two items: 2 x 100 with 10% surcharge and 21% VAT (product), 1 x 50 at 10.5% (concept).
         Dim con As New clsConcepto_Presupuesto
@@ -575,6 +586,7 @@ Public Class AreaB_ClientesTests
         Dim lista As DataTable = New clsRemitos_Ventas().getRemitos_Ventas_DataSet(FiltroTexto:="oc-1").Tables(0)
         Assert.Equal(1, lista.Rows.Count)
         Assert.Equal("0003-00000125", lista.Rows(0).Item("Remito"))
+        Assert.Equal(1, itemsRV.getItems_En_Remitos_Ventas_DataSet(FiltroNroRemitoVenta:="125").Tables(0).Rows.Count)
         Assert.Equal(2L, CLng(lista.Rows(0).Item("Items")))
         Assert.Equal("LOCAL MITRE 1 SANTO TOME PROV B", lista.Rows(0).Item("Domicilio"))
         ' Stock counts only the product item of notes not cancelled, and not for a non-account call.
@@ -602,6 +614,7 @@ Public Class AreaB_ClientesTests
         pxrc.nuevoProducto_x_Item_Remito_Compra() : pxrc.setfk_id_producto("9002") : pxrc.setfk_id_item_remito_compra(idIRC)
         Assert.True(pxrc.guardarProducto_x_Item_Remito_Compra())
         Assert.Equal(12.0, New clsItems_Remitos_Compras().traerCantidad_Comprada_HastaFecha("True", 9002, 9001))
+        Assert.Equal(1, New clsItems_Remitos_Compras().getItems_En_Remitos_Compras_DataSet(FiltroNroRemitoVenta:="77").Tables(0).Rows.Count)
         rc.getRemito_Compra(idRC)
         Assert.Equal("PROVEEDOR REMITO", rc.getraz_soc_proveedor())
         Assert.Equal("activo", rc.getestado_remito_compra())
@@ -633,6 +646,10 @@ Public Class AreaB_ClientesTests
         Dim cxrt As New clsConcepto_x_Item_Remito_Transito
         cxrt.nuevoConcepto_x_Item_Remito_Transito() : cxrt.setfk_id_concepto_remito_transito(idCRT) : cxrt.setfk_id_item_remito_transito(idIRT)
         Assert.True(cxrt.guardarConcepto_x_Item_Remito_Transito())
+        Dim pxrt As New clsProducto_x_Item_Remito_Transito
+        pxrt.nuevoProducto_x_Item_Remito_Transito() : pxrt.setfk_id_producto("9001") : pxrt.setfk_id_item_remito_transito(idIRT)
+        Assert.True(pxrt.guardarProducto_x_Item_Remito_Transito())
+        Assert.Equal(1, New clsItems_Remitos_Transito().getItems_En_Remitos_Transito_DataSet(FiltroNroRemitoTransito:="5").Tables(0).Rows.Count)
         rt.getRemito_Transito(idRT)
         Assert.Equal("SUCURSAL NORTE", rt.getdes_destinatario_remito_transito())
         Assert.Equal(1, New clsRemitos_Transito().getRemitos_Transito_DataSet(FiltroDestinatario:="norte").Tables(0).Rows.Count)
