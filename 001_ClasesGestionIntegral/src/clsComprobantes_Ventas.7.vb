@@ -14,7 +14,6 @@ Partial Public Class clsComprobantes_Ventas
     Public Function getEstadisticaVentasAgrupadoPorTipoCliente(ByVal esCtaCte As String, ByVal desdeFecha As Date, ByVal hastaFecha As Date) As DataSet
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "ct.id_cliente_tipo AS ""ID"", "
@@ -79,6 +78,7 @@ Partial Public Class clsComprobantes_Ventas
         query += "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
         query += ") DESC "
 
+        conPostgreSQL.openConection("")
         Dim DS As DataSet = conPostgreSQL.consultas_DataSet(query)
 
         conPostgreSQL.closeConection()
@@ -96,7 +96,6 @@ Partial Public Class clsComprobantes_Ventas
                                                             ByVal idMarca As Long, ByVal idRubro As Long) As DataSet
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "o.id_operario AS ""ID"", "
@@ -169,6 +168,7 @@ Partial Public Class clsComprobantes_Ventas
         query += "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
         query += ") DESC "
 
+        conPostgreSQL.openConection("")
         Dim DS As DataSet = conPostgreSQL.consultas_DataSet(query)
 
         conPostgreSQL.closeConection()
@@ -186,7 +186,6 @@ Partial Public Class clsComprobantes_Ventas
                                                     Optional ByVal idOperario As Long = 0, Optional ByVal incluyeIVA As Boolean = False) As String
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "SUM( "
@@ -237,6 +236,7 @@ Partial Public Class clsComprobantes_Ventas
             query += "AND c.fk_id_operario = " & idOperario & " "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         conPostgreSQL.closeConection()
@@ -255,7 +255,6 @@ Partial Public Class clsComprobantes_Ventas
                                                     Optional ByVal idOperario As Long = 0) As String
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT  "
         query += "Coalesce( "
@@ -301,6 +300,7 @@ Partial Public Class clsComprobantes_Ventas
             query += "AND c.fk_id_operario = " & idOperario & " "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         conPostgreSQL.closeConection()
@@ -320,7 +320,6 @@ Partial Public Class clsComprobantes_Ventas
                                                        Optional ByVal idOperario As Long = 0) As String
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT  "
         query += "Coalesce( "
@@ -353,6 +352,7 @@ Partial Public Class clsComprobantes_Ventas
             query += "AND c.fk_id_operario = " & idOperario & " "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         conPostgreSQL.closeConection()
@@ -370,7 +370,6 @@ Partial Public Class clsComprobantes_Ventas
                                                         Optional ByVal idOperario As Long = 0) As Long
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "COUNT(cv.id_comprobante_venta) AS ""Cantidad"" "
@@ -392,6 +391,7 @@ Partial Public Class clsComprobantes_Ventas
             query += "AND c.fk_id_operario = " & idOperario & " "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         ' The count is read before the connection is closed.
@@ -538,7 +538,6 @@ Partial Public Class clsComprobantes_Ventas
     Public Function getNotas_Creditos_Ventas_x_Cliente_DataSet(ByVal esCtaCte As String, ByVal idCliente As Long) As DataSet
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "cv.id_comprobante_venta AS ""ID"", "
@@ -606,6 +605,7 @@ Partial Public Class clsComprobantes_Ventas
         query += "cv.nro_comprobante_venta "
         query += "ORDER BY cv.fec_comprobante_venta"
 
+        conPostgreSQL.openConection("")
         Dim DS As DataSet = conPostgreSQL.consultas_DataSet(query)
 
         conPostgreSQL.closeConection()
