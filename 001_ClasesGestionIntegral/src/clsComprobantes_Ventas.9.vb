@@ -13,7 +13,6 @@ Partial Public Class clsComprobantes_Ventas
     Function getComprobantes_Ventas_x_idCliente_DesdeFechaPorTipoFecha_DataSet(ByVal idCliente As Long, ByVal esNC As Boolean, ByVal fechaDesde As String, Optional ByVal esCtaCte As String = "", Optional ByVal strFechaTipo As String = "") As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "cv.id_comprobante_venta AS ""ID"", "
@@ -141,6 +140,7 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "ORDER BY cv.fec_venc_comprobante_venta"
 
 
+        conPostgreSQL.openConection("")
         Dim dataSetTemporal As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
         Return dataSetTemporal
@@ -164,7 +164,6 @@ Partial Public Class clsComprobantes_Ventas
                                                   Optional ByVal incluirEnReparto As String = "") As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "c.id_cliente AS ""ID"", "
@@ -279,6 +278,7 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "ORDER BY "
         query = query & "repeat('0', 5 - length(c.orden_cliente)) || c.orden_cliente "
 
+        conPostgreSQL.openConection("")
         Dim dataSetReporte As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
         Return dataSetReporte
@@ -297,7 +297,6 @@ Partial Public Class clsComprobantes_Ventas
                                            Optional ByVal esCtaCte As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "SUM(((icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100)) "
@@ -329,6 +328,7 @@ Partial Public Class clsComprobantes_Ventas
             query = query & "AND tcv.es_ctacte = " & CBool(esCtaCte) & " "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
         Dim totalNetoEnviado As Double
         ' SUM over no matching rows still returns one row holding null. That null is what reaches
@@ -356,7 +356,6 @@ Partial Public Class clsComprobantes_Ventas
                                        Optional ByVal esCtaCte As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "SUM(((icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100)) "
@@ -390,6 +389,7 @@ Partial Public Class clsComprobantes_Ventas
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " " & "23:59:59"
         query = query & "AND (cv.fec_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
         Dim totalNetoEnviado As Double
         If Not conPostgreSQL.estaVacio Then
@@ -415,7 +415,6 @@ Partial Public Class clsComprobantes_Ventas
                                        Optional ByVal esCtaCte As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "SUM(icv.can_item_comprobante_venta * icv.costo_item_comprobante_venta) "
@@ -445,6 +444,7 @@ Partial Public Class clsComprobantes_Ventas
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " " & "23:59:59"
         query = query & "AND (cv.fec_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
         Dim totalCosto As Double
         If Not conPostgreSQL.estaVacio Then
@@ -468,7 +468,6 @@ Partial Public Class clsComprobantes_Ventas
                                        Optional ByVal esCtaCte As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query = query & "SUM(icv.porc_iva_item_comprobante_venta * "
@@ -496,6 +495,7 @@ Partial Public Class clsComprobantes_Ventas
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " " & "23:59:59"
         query = query & "AND (cv.fec_comprobante_venta BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
         Dim totalNetoEnviado As Double
         If Not conPostgreSQL.estaVacio Then
