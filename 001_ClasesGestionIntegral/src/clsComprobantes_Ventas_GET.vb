@@ -7,7 +7,6 @@ Partial Public Class clsComprobantes_Ventas
     Public Function getComprobantes_Ventas_Agrupadas_Por_SituacionIVA_DataSet(ByVal esCtaCte As String, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "") As DataSet
 
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        mdlClasesSistema.conPostgreSQL.openConection("")
 
         ' Both bounds are needed; with only one given, no date filter is applied. The range spans
         ' whole days, from 00:00:00 of the first to 23:59:59 of the last.
@@ -137,6 +136,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= "ti.des_tipo_iva "
         query &= "DESC "
 
+        mdlClasesSistema.conPostgreSQL.openConection("")
         Dim miDataSet As DataSet = mdlClasesSistema.conPostgreSQL.consultas_DataSet(query)
 
         mdlClasesSistema.conPostgreSQL.closeConection()
