@@ -227,7 +227,7 @@ Partial Public Class clsComprobantes_Ventas
         ' Coalesce turns a missing perception into 0, so Total is not null for groups without
         ' perceptions.
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "SUM((SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
         query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
@@ -252,7 +252,7 @@ Partial Public Class clsComprobantes_Ventas
         query &= "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query &= "+ "
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "SUM((SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
         query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
