@@ -641,4 +641,44 @@ Public Class AreaC_VentasTests
         Limpiar() : Quitar()
     End Sub
 
+    <Fact>
+    Public Sub InformesDeVentasSumanLasPercepcionesUnaVezPorComprobante()
+        Base() : Limpiar()
+        ' One invoice of two items of 1 x 100 (net 200, VAT 42) with two perception rows of 4 and 6.
+        Dim idCV As Long = NuevoComprobante("71")
+        NuevoItem(idCV, "1", "100")
+        NuevoItem(idCV, "1", "100")
+        NuevaPercepcion(idCV, "4")
+        NuevaPercepcion(idCV, "6")
+        Dim cvs As New clsComprobantes_Ventas
+        Dim fila As DataRow = cvs.getComprobantes_Ventas_Agrupadas_DataSet("True", "2024-03-01", "2024-03-31", "PROVINCIA").Tables(0).Select("Provincia = 'PROVINCIA C'")(0)
+        Assert.Equal(10.0, CDbl(fila.Item("Percepciones")), 6)
+        Assert.Equal(252.0, CDbl(fila.Item("Total")), 6)
+        fila = cvs.getComprobantes_Ventas_Agrupadas_por_Provincias_DataSet("2024-03-01", "2024-03-31").Tables(0).Select("Provincia = 'PROVINCIA C'")(0)
+        Assert.Equal(10.0, CDbl(fila.Item("Percepciones")), 6)
+        Assert.Equal(252.0, CDbl(fila.Item("Total")), 6)
+        fila = cvs.getTotales_Comprobantes_Ventas_LibroIVA_DataSet(3, 2024, False).Tables(0).Rows(0)
+        Assert.Equal(10.0, CDbl(fila.Item("Percepciones")), 6)
+        Assert.Equal(252.0, CDbl(fila.Item("Total")), 6)
+        fila = cvs.getComprobantes_Ventas_x_idCliente_DesdeFechaPorTipoFecha_DataSet(9001, False, "").Tables(0).Rows(0)
+        Assert.Equal(252.0, CDbl(fila.Item("Importe")), 6)
+        fila = cvs.getComprobantes_Ventas_Agrupadas_Por_SituacionIVA_DataSet("True", "2024-03-01", "2024-03-31").Tables(0).Select("[Situación IVA] = 'RESP. INSCRIPTO C'")(0)
+        Assert.Equal(10.0, CDbl(fila.Item("Percepciones")), 6)
+        Assert.Equal(252.0, CDbl(fila.Item("Total")), 6)
+
+        ' Overdue amount: 252 less a receipt of 50, each counted once for the two item rows.
+        Ejecutar("INSERT INTO recibos_en_comprobantes_ventas (fk_id_comprobante_venta, imp_recibo_en_comprobante_venta) VALUES (@p0, 50)", idCV)
+        Assert.Equal(202.0, cvs.traerImporteVencidoComprobantes_Ventas_x_Cliente_HastaFecha(9001, "2024-05-01"), 6)
+        Ejecutar("DELETE FROM recibos_en_comprobantes_ventas WHERE fk_id_comprobante_venta = @p0", idCV)
+
+        ' An invoice issued in February and booked in March counts in the March group by VAT status.
+        Dim idFeb As Long = NuevoComprobante("72", fecha:="2024-03-05")
+        NuevoItem(idFeb, "1", "100")
+        Ejecutar("UPDATE comprobantes_ventas SET fec_comprobante_venta = '2024-02-25' WHERE id_comprobante_venta = @p0", idFeb)
+        fila = cvs.getComprobantes_Ventas_Agrupadas_Por_SituacionIVA_DataSet("True", "2024-03-01", "2024-03-31").Tables(0).Select("[Situación IVA] = 'RESP. INSCRIPTO C'")(0)
+        Assert.Equal(2L, CLng(fila.Item("Cantidad")))
+        Assert.Equal(300.0, CDbl(fila.Item("Neto")), 6)
+        Limpiar() : Quitar()
+    End Sub
+
 End Class
