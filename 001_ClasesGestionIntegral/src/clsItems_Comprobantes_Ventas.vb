@@ -223,7 +223,7 @@ Public Class clsItems_Comprobantes_Ventas
 
         ' -1 is the "no filter" value, so 0 is a real filter that selects items at 0 percent.
         If Not dblAlicuotaIVA = -1 Then
-            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA & " "
+            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
 
         '//3.1) Filtro CheckBox: esCtaCte
@@ -388,7 +388,7 @@ Public Class clsItems_Comprobantes_Ventas
         query &= "AND p.fk_id_producto_rubro = pr.id_producto_rubro "
 
         If Not dblAlicuotaIVA = -1 Then
-            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA & " "
+            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
 
         '//3.1) Filtro TextBox: Nro. Sucursal
@@ -3269,7 +3269,7 @@ Public Class clsItems_Comprobantes_Ventas
 
         '3.2.1) Filtro checkbox: % Iva
         If Not dblAlicuotaIVA = -1 Then
-            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA & " "
+            query &= "AND icv.porc_iva_item_comprobante_venta = " & dblAlicuotaIVA.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         End If
 
         '//3.1) Filtro TextBox: Nro. Sucursal
