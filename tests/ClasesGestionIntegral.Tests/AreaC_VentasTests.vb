@@ -173,6 +173,23 @@ Public Class AreaC_VentasTests
     End Sub
 
     <Fact>
+    Public Sub SaldoDelClienteCuentaLaPercepcionUnaVezPorComprobante()
+        Base() : Limpiar()
+        ' Two items (2 x 50 and 1 x 100) and perceptions of 20 and 10: 200 + 42 of VAT + 30, and 3 units.
+        Dim idCV As Long = NuevoComprobante("111")
+        NuevoItem(idCV, "2", "50")
+        NuevoItem(idCV, "1", "100")
+        NuevaPercepcion(idCV, "20")
+        NuevaPercepcion(idCV, "10")
+        Dim items As New clsItems_Comprobantes_Ventas
+        Assert.Equal(272.0, items.traerImporteComprobantes_Ventas_x_Cliente_HastaFecha(9001, False, "True"), 6)
+        Assert.Equal(272.0, items.traerImporteComprobantes_Ventas_x_Cliente_PorMes(9001, False, "True", 3, 2024), 6)
+        Assert.Equal(272.0, items.traerImporteComprobantes_Ventas_x_Cliente_HastaFechaVencimiento(9001, False), 6)
+        Assert.Equal(3.0, items.getTotalEvolucionVentas_x_Cliente("", New Date(2024, 3, 1), New Date(2024, 3, 31), 9001), 6)
+        Limpiar() : Quitar()
+    End Sub
+
+    <Fact>
     Public Sub NumeracionDuplicadosActualizacionYAnulacion()
         Base() : Limpiar()
         Dim id1 As Long = NuevoComprobante("7")

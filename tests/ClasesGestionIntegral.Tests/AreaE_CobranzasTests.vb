@@ -46,6 +46,7 @@ Public Class AreaE_CobranzasTests
                "DELETE FROM comprobantes_retenciones WHERE fk_id_cliente IN (9501, 9502);" &
                "DELETE FROM tipos_comprobantes_retenciones WHERE des_tipo_comprobante_retencion LIKE 'E RET%';" &
                "DELETE FROM items_comprobantes_ventas WHERE fk_id_comprobante_venta BETWEEN 9501 AND 9599;" &
+               "DELETE FROM percepciones_x_comprobantes_ventas WHERE fk_id_comprobante_venta BETWEEN 9501 AND 9599;" &
                "DELETE FROM cheques_en_pagos WHERE fk_id_cheque BETWEEN 9501 AND 9599;"
         For Each par In {"operarios:id_operario", "clientes_zonas:id_cliente_zona", "provincias:id_provincia", "clientes:id_cliente",
                          "tipos_recibos:id_tipo_recibo", "cajas:id_caja", "monedas:id_moneda", "planes_de_cuentas:id_plan_de_cuenta",
@@ -511,6 +512,15 @@ Public Class AreaE_CobranzasTests
         Assert.Equal(2, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 0, 9501, 9501).Tables(0).Rows.Count)
         Assert.Equal(1, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 9502).Tables(0).Rows.Count)
         Assert.Equal(0, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 0, 0, 9502).Tables(0).Rows.Count)
+        ' A credit note of two items (121) with a perception of 100 lowers the box to 79, not below zero;
+        ' a second perception row of 10 leaves 69.
+        Comprobante(9503, 9502, "activo", 1, 50)
+        Ejecutar("INSERT INTO items_comprobantes_ventas (fk_id_comprobante_venta, can_item_comprobante_venta, imp_neto_item_comprobante_venta, porc_desc_item_comprobante_venta, porc_iva_item_comprobante_venta, imp_int_item_comprobante_venta) VALUES (9503, 1, 50, 0, 21, 0);" &
+                 "INSERT INTO percepciones_x_comprobantes_ventas (fk_id_comprobante_venta, imp_percepcion) VALUES (9503, 100)")
+        Ejecutar("INSERT INTO notas_creditos_ventas_en_recibos (fk_id_recibo, fk_id_caja, fk_id_comprobante_venta, imp_comprobante_venta) VALUES (@p0, 9501, 9503, -221)", id)
+        Assert.Equal(2, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 0, 9501, 9501).Tables(0).Rows.Count)
+        Ejecutar("INSERT INTO percepciones_x_comprobantes_ventas (fk_id_comprobante_venta, imp_percepcion) VALUES (9503, 10)")
+        Assert.Equal(2, cuentas.getCuentasImputacionRecibosDetallado_DataSet(Desde, Hasta, 0, 9501, 9501).Tables(0).Rows.Count)
 
         Assert.True(cuenta.existeCuentaImputacionRecibo_x_Recibo(id))
         Assert.True(cuenta.eliminarCuentaImputacionRecibo_x_Recibo(id))
