@@ -1196,7 +1196,7 @@ Public Class clsComprobantes_Compras
     query += ",0) "
     ' Only vouchers whose balance exceeds Global_dblRedondeo are kept. Leftovers up to that amount
     ' do not appear. The value is concatenated into the SQL text.
-    query += " > " & Global_dblRedondeo & ")  "
+    query += " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")  "
     query += "GROUP BY "
     query += "cc.id_comprobante_compra, "
     query += "cc.fec_comprobante_compra, "
