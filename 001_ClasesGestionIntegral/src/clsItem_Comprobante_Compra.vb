@@ -73,11 +73,11 @@ Public Class clsItem_Comprobante_Compra
         query &= "fk_id_plan_de_cuenta, "
         query &= "fk_id_cuenta_imputacion_item_compra) "
 
-        query &= "VALUES (" & CDbl(v_can_item_comprobante_compra) & ", "
-        query &= CDbl(v_porc_iva_item_comprobante_compra) & ", "
-        query &= CDbl(v_imp_neto_item_comprobante_compra) & ", "
-        query &= CDbl(v_imp_int_item_comprobante_compra) & ", "
-        query &= CDbl(v_porc_desc_item_comprobante_compra) & ", "
+        query &= "VALUES (" & CDbl(v_can_item_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_porc_iva_item_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_neto_item_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_int_item_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_porc_desc_item_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Quantity and rates go through CDbl, so fractional values are kept. The foreign keys go
         ' through CLng, so an id such as 12.6 is rounded to 13.
         query &= CLng(v_fk_id_comprobante_compra) & ", "
