@@ -33,7 +33,6 @@ Public Class clsCheque_en_Pago
     Public Function guardarCheque_en_Pago() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Cheques_en_Pagos "
         query &= "(fk_id_pago, "
@@ -45,6 +44,7 @@ Public Class clsCheque_en_Pago
         query &= CLng(v_fk_id_caja) & ", "
         query &= CLng(v_fk_id_cheque) & ") "
 
+        conPostgreSQL.openConection("")
         guardarCheque_en_Pago = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
