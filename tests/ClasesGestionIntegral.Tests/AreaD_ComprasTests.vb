@@ -269,6 +269,68 @@ Public Class AreaD_ComprasTests
         Assert.Equal("NOTA CREDITO A", tipos.getTipos_Comprobantes_Compras_DataSet("", "True").Tables(0).Rows(0).Item("Comprobante"))
     End Sub
 
+    ''' <summary>Saves a special regime of the amount given on a voucher.</summary>
+    Private Sub GuardarRegimen(ByVal idCC As Long, ByVal importe As String)
+        Dim rxc As New clsRegimen_Especial_x_Comprobante_Compra
+        rxc.nuevoregimen_especial_x_comprobante_compra()
+        rxc.setfk_id_comprobante_compra(CStr(idCC))
+        rxc.setfk_id_regimen_especial("0")
+        rxc.setimp_regimen_especial_x_comprobante_compra(importe)
+        rxc.guardarRegimen_Especial_x_Comprobante_Compra()
+    End Sub
+
+    <Fact>
+    Public Sub InformesDeComprasRegimenUnaVezPorComprobanteYOrdenPorFecha()
+        Ejecutar("INSERT INTO proveedores (id_proveedor, raz_soc_proveedor, cuit_proveedor, prov_proveedor) VALUES (4002, 'PROVEEDOR DOS', '20-2', 'SANTA FE')")
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        ' Supplier 4001: two items of 10 with a regime of 15 in March, one item of 5 in February
+        ' (40 in all); supplier 4002: one item of 45.
+        Dim idMarzo = GuardarComprobante(4001, 60, "0")
+        GuardarItem(idMarzo, "1", "10", "0", "0", "0", idCuenta, "")
+        GuardarItem(idMarzo, "1", "10", "0", "0", "0", idCuenta, "")
+        GuardarRegimen(idMarzo, "15")
+        Dim idFebrero = GuardarComprobante(4001, 61, "0")
+        GuardarItem(idFebrero, "1", "5", "0", "0", "0", idCuenta, "")
+        Ejecutar("UPDATE comprobantes_compras SET fec_comprobante_compra = '2024-02-10' WHERE id_comprobante_compra = " & idFebrero)
+        Dim idDos = GuardarComprobante(4001, 62, "0")
+        GuardarItem(idDos, "1", "45", "0", "0", "0", idCuenta, "")
+        Ejecutar("UPDATE comprobantes_compras SET fk_id_proveedor = 4002 WHERE id_comprobante_compra = " & idDos)
+
+        Dim compras As New clsComprobantes_Compras
+        ' Without a grouping field the totals come in one row; the regime counts once.
+        Dim total As DataTable = compras.getComprobantes_Compras_Agrupadas_DataSet("True").Tables(0)
+        Assert.Equal(1, total.Rows.Count)
+        Assert.Equal(15.0, CDbl(total.Rows(0).Item("Reg. Esp.")), 6)
+        Assert.Equal(85.0, CDbl(total.Rows(0).Item("Total")), 6)
+        Dim porProvincia As DataTable = compras.getComprobantes_Compras_Agrupadas_DataSet("True", , , "PROVINCIA").Tables(0)
+        Assert.Equal({45.0, 40.0}, porProvincia.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r.Item("Total"))).ToArray())
+
+        ' The supplier's vouchers come by date, February before March.
+        Dim lista = compras.getComprobantes_Compras_x_idProveedor_DesdeFecha_DataSet(4001, False, "", "True").Tables(0)
+        Assert.Equal({idFebrero, idMarzo}, lista.Rows.Cast(Of DataRow).Select(Function(r) CLng(r.Item("ID"))).ToArray())
+
+        ' Ranked by net plus regimes: 4002 with 45 before 4001 with 40.
+        Dim top = New clsItems_Comprobantes_Compras().getTopComprasProveedores_Dataset("True", #2/1/2024#, #3/31/2024#, 10).Tables(0)
+        Assert.Equal({4002L, 4001L}, top.Rows.Cast(Of DataRow).Select(Function(r) CLng(r.Item("ID"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ImputacionesPorEstadoResultadoSinCuentaCorriente()
+        Ejecutar("INSERT INTO tipos_comprobantes_compras (id_tipo_comprobante_compra, des_tipo_comprobante_compra, letra, es_nc, es_ctacte, stock, en_cuenta_corriente_suma, discrimina_iva, se_incluye_en_libro_iva) " &
+                 "VALUES (4003, 'TICKET', 'X', false, false, true, false, false, true)")
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        GuardarItem(GuardarComprobante(4001, 80, "0"), "1", "100", "21", "0", "0", idCuenta, "")
+        GuardarItem(GuardarComprobante(4003, 81, "0"), "1", "40", "0", "0", "0", idCuenta, "")
+
+        ' Without current-account types included only the current-account voucher counts.
+        Dim ci As New clsCuentas_Imputacion_Items_Compras
+        Dim sinCtaCte = ci.getImputacionesContablesCompras_x_EstadoResultado_DataSet("2024-03-01", "2024-03-31", False, "", "").Tables(0)
+        Assert.Equal(1, sinCtaCte.Rows.Count)
+        Assert.Equal(100.0, CDbl(sinCtaCte.Rows(0).Item("Total")), 6)
+        Dim todos = ci.getImputacionesContablesCompras_x_EstadoResultado_DataSet("2024-03-01", "2024-03-31", True, "", "").Tables(0)
+        Assert.Equal(140.0, CDbl(todos.Rows(0).Item("Total")), 6)
+    End Sub
+
     <Fact>
     Public Sub NotaCreditoCompraSobreUnComprobante()
         Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
@@ -530,6 +592,35 @@ Public Class AreaD_ComprasTests
         Assert.Equal(1190.0, pago.traerImportePagoSinImputar(idPago), 6)
         Assert.True(pago.eliminarPago(idPago))
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM pagos"))
+    End Sub
+
+    <Fact>
+    Public Sub ImputacionesDePagosEnCajaNotaConRegimenUnaVez()
+        Ejecutar("INSERT INTO cajas (id_caja, des_caja) VALUES (4001, 'CAJA')")
+        Ejecutar("INSERT INTO efectivo_medio_de_pago (id_efectivo_medio_de_pago, imp_efectivo_medio_de_pago, imp_equivalente_peso) VALUES (4001, 50, 2)")
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        ' A credit note of two items of 20 and a regime of 30: 70 against cash of 100 in the box.
+        Dim idNC = GuardarComprobante(4002, 3, "0")
+        GuardarItem(idNC, "1", "20", "0", "0", "0", idCuenta, "")
+        GuardarItem(idNC, "1", "20", "0", "0", "0", idCuenta, "")
+        GuardarRegimen(idNC, "30")
+
+        Dim idPago = GuardarPago("16")
+        Dim e As New clsEfectivo_Medio_De_Pago_en_Pago
+        e.nuevoEfectivo_Medio_de_Pago_en_Pago() : e.setfk_id_pago(CStr(idPago)) : e.setfk_id_caja("4001") : e.setfk_id_efectivo_medio_de_pago("4001")
+        Assert.True(e.guardarEfectivo_Medio_de_Pago_en_Pago())
+        Dim ncp As New clsNota_Credito_Compra_en_Pago
+        ncp.nuevoNotaCreditoCompra_en_Pago() : ncp.setfk_id_pago(CStr(idPago)) : ncp.setfk_id_caja("4001") : ncp.setfk_id_comprobante_compra(CStr(idNC))
+        Assert.True(ncp.guardarNotaCreditoCompra_en_Pago())
+        Dim cipp As New clsCuenta_Imputacion_Pago_x_Pago
+        cipp.nuevaCuentaImputacionPago_x_Pago() : cipp.setimp_cuenta_imputacion_pago_x_pago("30")
+        cipp.setfk_id_cuenta_imputacion_item_compra(CStr(idCuenta)) : cipp.setfk_id_pago(CStr(idPago))
+        Assert.True(cipp.guardarCuentaImputacionPago_x_Pago())
+
+        ' 100 - 70 leaves 30 in the box, so the payment is listed.
+        Dim detalle As DataSet = New clsCuentas_Imputacion_Pagos_x_Pagos().getCuentasImputacionPagosDetallado_DataSet(idCaja:=4001)
+        Assert.Equal(1, detalle.Tables(0).Rows.Count)
+        Assert.Equal(idPago, CLng(detalle.Tables(0).Rows(0).Item("ID")))
     End Sub
 
     <Fact>
