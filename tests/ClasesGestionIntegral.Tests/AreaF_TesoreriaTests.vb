@@ -172,6 +172,37 @@ Public Class AreaF_TesoreriaTests
     End Sub
 
     <Fact>
+    Public Sub ChequesEnMovimientosDeFondos_EgresadosIngresadosAntesCuentanUnaVez()
+        ' A cheque that came in through two movements before the range and left inside it counts once.
+        Dim idCaja As Long = NuevaCaja("Caja Egresos F")
+        Dim idCheque As Long = NuevoCheque("4401", NuevoBanco("Banco Egresos F"), "100", "2026-06-30")
+        Dim idIngreso As Long = NuevoTipoMovimiento("Ingreso egresos F", True)
+        For Each d In {({"2026-05-02", idIngreso, True}), ({"2026-05-03", idIngreso, True}), ({"2026-05-10", NuevoTipoMovimiento("Egreso egresos F", False), False})}
+            Dim idMf As Long = NuevoMovimientoFondo(idCaja, d(1), d(2), d(0))
+            With New clsCheque_en_Movimento_Fondo
+                .setfk_id_movimiento_fondo(idMf) : .setfk_id_caja(idCaja) : .setfk_id_cheque(idCheque)
+                Assert.True(.guardarCheque_en_MovimientoFondo())
+            End With
+        Next
+        Assert.Equal(100.0, New clsCheques_en_Movimientos_Fondos().traerImporte_Cheques_en_Egresados_en_MovimientosFondos_IngresadosPorMF_EntreHasta("", "2026-05-10", "2026-05-10", idCaja, "Egreso"))
+    End Sub
+
+    <Fact>
+    Public Sub ChequesPropios_EntreFechaOrdenadosPorSemanaAlCambiarDeAnio()
+        ' 2027-01-01 is in ISO week 53 of 2026, so it comes before 2027-01-05 (week 1 of 2027).
+        Dim idCuenta As Long = NuevaCuenta("P-ISO", NuevoBanco("Banco Semanas F"))
+        For Each d In {({"910005", "2027-01-05"}), ({"910001", "2027-01-01"})}
+            With New clsCheque_Propio
+                .setnro_cheque_propio(d(0)) : .setimp_cheque_propio("10") : .setfec_ven_cheque_propio(d(1)) : .setestado_cheque_propio("ACTIVO")
+                .setfk_id_cuenta_bancaria(idCuenta) : .settipo_cheque_propio("Diferido") : .setfec_ent_cheque_propio("2026-12-20")
+                Assert.True(.guardarCheque_Propio())
+            End With
+        Next
+        Dim lista = Filas(New clsCheques_Propios().getCheques_Propios_EntreFecha_DataSet("2026-12-28", "2027-01-10", "", idCuenta))
+        Assert.Equal("910001 910005", String.Join(" ", lista.Cast(Of DataRow)().Select(Function(r) CStr(r("Número")))))
+    End Sub
+
+    <Fact>
     Public Sub MovimientosDeCuentaBancaria_SaldoHastaFechaVisadoYConciliacion()
         Dim idCuenta As Long = NuevaCuenta("555", NuevoBanco("Banco Saldo F"))
         Dim idOtra As Long = NuevaCuenta("556", NuevoBanco("Banco Otro F"))
@@ -234,6 +265,9 @@ Public Class AreaF_TesoreriaTests
         Dim listaDep = Filas(depositos.getDepositos_Efectivo_a_Cuentas_Bancarias_DataSet("A-1"))
         Assert.Equal(2, listaDep.Count)
         Assert.Equal("A-1", listaDep(0)("Cuenta"))
+        ' The complete listing filters by cash box when one is given.
+        Assert.Equal(2, Filas(depositos.getDepositos_Efectivo_a_Cuentas_Bancarias_Completo_DataSet(idA, IDCaja:=idCaja)).Count)
+        Assert.Equal(0, Filas(depositos.getDepositos_Efectivo_a_Cuentas_Bancarias_Completo_DataSet(idA, IDCaja:=NuevaCaja("Caja Sin Depósitos F"))).Count)
 
         With New clsExtraccion_Efectivo_de_Cuenta_Bancaria
             .setnro_extraccion_efectivo_de_cuenta_bancaria("E1") : .setimp_extraccion_efectivo_de_cuenta_bancaria("30")
@@ -525,6 +559,9 @@ Public Class AreaF_TesoreriaTests
             .setfk_id_movimiento_caja(idMovCaja) : .setfk_id_cheque(idCheque)
             Assert.True(.guardarCheque_en_MovimientoCaja())
         End With
+        Dim enCaja As New clsCheque_en_Movimiento_Caja
+        Assert.True(enCaja.getCheque_en_MovimientoCaja_x_idCheque(idCheque))
+        Assert.Equal(Ultimo("cheques_en_movimientos_caja"), enCaja.getid_cheque_en_movimiento_caja())
         Assert.True(New clsCheque().actualizarEstado_de_Cheque_a_Cobrado(idCheque))
         Assert.Equal("Cobrado", New clsCheque().getestado_cheque(idCheque))
     End Sub
