@@ -690,4 +690,24 @@ Public Class AreaF_TesoreriaTests
         Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
     End Sub
 
+    ' ---------------------------------------------------------------- 7. Mends: bank movements
+
+    <Fact>
+    Public Sub MovimientosDeCuentaBancaria_EntreFechaOrdenaPorSemanaIsoEnElCambioDeAno()
+        Dim idCuenta As Long = NuevaCuenta("557", NuevoBanco("Banco Semana F"))
+        ' 2027-01-01 falls in ISO week 53 of 2026, 2027-01-05 in week 1 of 2027.
+        For Each d In {({"2001", "2027-01-05"}), ({"2002", "2027-01-01"})}
+            With New clsMovimiento_Cuenta_Bancaria
+                .setnro_movimiento_cuenta_bancaria(d(0)) : .setimp_movimiento_cuenta_bancaria("10") : .setfec_movimiento_cuenta_bancaria(d(1))
+                .setfk_id_cuenta_bancaria(idCuenta) : .setfk_id_plan_de_cuenta(PLAN) : .settipo_movimiento_cuenta_bancaria("Crédito")
+                .setobs_movimiento_cuenta_bancaria("")
+                Assert.True(.guardarMovimiento_Cuenta_Bancaria())
+            End With
+        Next
+        Dim filasSemana = Filas(New clsMovimientos_Cuentas_Bancarias().getMovimientos_Cuentas_Bancarias_EntreFecha_DataSet("2026-12-28", "2027-01-10", "", idCuenta))
+        Assert.Equal(2, filasSemana.Count)
+        Assert.Equal("2002", filasSemana(0)("Número"))
+        Assert.Equal("2001", filasSemana(1)("Número"))
+    End Sub
+
 End Class
