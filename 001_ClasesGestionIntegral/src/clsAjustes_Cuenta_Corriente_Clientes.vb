@@ -305,7 +305,7 @@ Public Class clsAjustes_Cuenta_Corriente_Clientes
         query &= "WHERE raccc.fk_id_ajuste_cuenta_corriente_cliente = accc.id_ajuste_cuenta_corriente_cliente)"
         query &= ",0) "
         query &= ") "
-        query &= " > " & Global_dblRedondeo & ")  "
+        query &= " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")  "
         query &= "ORDER BY accc.fec_ajuste_cuenta_corriente_cliente "
 
         getAjustes_Cuenta_Corrientes_Clientes_Impagos_DataSet = conPostgreSQL.consultas_DataSet(query)
