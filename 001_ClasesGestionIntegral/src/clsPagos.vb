@@ -1391,7 +1391,7 @@ Public Class clsPagos
         ' Global_dblRedondeo is the tolerance. A balance equal to or below it counts as fully
         ' applied and the payment is hidden. If the tolerance is zero or positive, negative
         ' balances, where more was applied than paid, are hidden too.
-        query = query + " > " & Global_dblRedondeo
+        query = query + " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
         query = query + " ORDER BY p.fec_pago"
 
@@ -2485,7 +2485,7 @@ Public Class clsPagos
 
         ' CStr writes the tolerance into the SQL as text. Balances equal to or below it are
         ' hidden.
-        query = query + " > " & CStr(Global_dblRedondeo) & " "
+        query = query + " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
 
         If fechaDesde <> "" Then
             fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
