@@ -764,7 +764,7 @@ Public Class clsRecibos
         ' are returned; a remainder equal to it is dropped. Example: paid 1000, 600 applied to
         ' invoices and 150 to an adjustment leaves 250, which is kept only if 250 >
         ' Global_dblRedondeo.
-        query += "> " & Global_dblRedondeo & " "
+        query += "> " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
 
         If fechaDesde <> "" Then
 
@@ -2391,7 +2391,7 @@ Public Class clsRecibos
         ' getSaldosRecibos_x_idCliente_DesdeFecha_DataSet. A receipt whose remainder equals the
         ' threshold is left out. No space is appended here, so the next fragment has to start with
         ' one.
-        query += "> " & Global_dblRedondeo
+        query += "> " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
         query += " ORDER BY r.fec_recibo"
 
