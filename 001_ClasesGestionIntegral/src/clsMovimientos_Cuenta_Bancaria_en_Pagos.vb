@@ -208,13 +208,10 @@ Public Class clsMovimientos_Cuenta_Bancaria_en_Pagos
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
             query &= "AND (mcb.fec_movimiento_cuenta_bancaria BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
-        ' The sort key is the year followed by the padded week, such as the year then " 05", so
-        ' text order follows week order within a year. date_part week is the ISO week. Early
-        ' January days can therefore carry week 52 or 53 and sort at the end of their calendar
-        ' year, and late December days in week 01 sort at its start. Rows within one week have no
-        ' set order.
+        ' The sort key is the ISO year followed by the padded week, such as the year then " 05", so
+        ' text order follows week order within a year. Rows within one week have no set order.
         query &= "ORDER BY "
-        query &= "date_part('year'::text, mcb.fec_movimiento_cuenta_bancaria) || to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
+        query &= "date_part('isoyear'::text, mcb.fec_movimiento_cuenta_bancaria) || to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
