@@ -191,10 +191,9 @@ Public Class clsMovimientos_Cuenta_Bancaria_en_Movimientos_Fondos
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
             query = query & "AND (mcb.fec_movimiento_cuenta_bancaria BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
-        ' Ordering is by week number only. A range crossing a year boundary mixes weeks of both
-        ' years, and rows inside a week come in no set order.
+        ' Ordering is by ISO year and week number; rows inside a week come in no set order.
         query &= "ORDER BY "
-        query &= "to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
+        query &= "date_part('isoyear'::text, mcb.fec_movimiento_cuenta_bancaria) || to_char(date_part('WEEK'::text, mcb.fec_movimiento_cuenta_bancaria),'00') "
 
         getMovimientos_Cuenta_Bancaria_en_MovimientosFondos_EntreFecha_Dataset = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
