@@ -325,11 +325,12 @@ Public Class clsRecibos_en_Comprobantes_Ventas
         query += "(SUM(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta)) "
         query += "+ "
         query += "Coalesce( "
-        ' The inner SELECT is a scalar subquery. An invoice with more than one perception row
-        ' raises an error here, and its value is added once per joined item row.
-        query += "SUM((SELECT (pcv.imp_percepcion) "
+        ' The inner SELECT sums all perception rows of the invoice, and it counts only on the
+        ' invoice's first item row, so the perception is added once per invoice.
+        query += "SUM((SELECT SUM(pcv.imp_percepcion) "
         query += "FROM percepciones_x_comprobantes_ventas AS pcv "
         query += "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query += "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query += "), 0 ) "
         query += "FROM "
         query += "Comprobantes_ventas AS cv, "
