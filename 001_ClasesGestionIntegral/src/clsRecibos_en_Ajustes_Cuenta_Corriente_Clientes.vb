@@ -222,9 +222,10 @@ Public Class clsRecibos_en_Ajustes_Cuenta_Corriente_Clientes
         query &= "+ "
         ' Perceptions are read through a correlated subquery on each credit note.
         query &= "Coalesce( "
-        query &= "SUM((SELECT (pcv.imp_percepcion) "
+        query &= "SUM((SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query &= "), 0 ) "
         query &= "FROM "
         query &= "Comprobantes_ventas AS cv, "
