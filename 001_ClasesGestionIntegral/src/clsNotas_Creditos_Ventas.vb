@@ -58,13 +58,13 @@ Public Class clsNotas_Creditos_Ventas
         query &= "),0) "
         query &= "* cv.porc_desc_comprobante_venta /100 "
         query &= "+ "
-        ' The perception subquery runs once per item row, so a voucher with 3 items and perception
-        ' 50 adds 150. It must return at most one row per voucher, or PostgreSQL rejects the
-        ' query.
+        ' The perception subquery sums all perception rows of the voucher and counts only on the
+        ' voucher's first item row, so a voucher with 3 items and perception 50 adds 50.
         query &= "SUM(Coalesce( "
-        query &= "(SELECT pcv.imp_percepcion "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query &= ", 0 )) "
         query &= " AS ""Importe"" "
         query &= "FROM Items_Comprobantes_Ventas AS icv, "
