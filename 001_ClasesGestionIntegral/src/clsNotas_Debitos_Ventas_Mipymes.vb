@@ -78,13 +78,13 @@ Public Class clsNotas_Debitos_Ventas_Mipymes
         query &= "),0) "
         query &= "* cv.porc_desc_comprobante_venta /100 "
         query &= "+ "
-        ' The perception is taken once per item row, so a note with 2 items and a perception of 30
-        ' adds 60. The subquery must find at most one perception per voucher, or PostgreSQL
-        ' rejects the query.
+        ' The perception rows of the voucher are summed and taken only on its first item row, so a
+        ' note with 2 items and a perception of 30 adds 30.
         query &= "SUM(Coalesce( "
-        query &= "(SELECT pcv.imp_percepcion "
+        query &= "(SELECT SUM(pcv.imp_percepcion) "
         query &= "FROM percepciones_x_comprobantes_ventas AS pcv "
         query &= "WHERE pcv.fk_id_comprobante_venta = cv.id_comprobante_venta) "
+        query &= "* (CASE WHEN icv.id_item_comprobante_venta = (SELECT MIN(icv2.id_item_comprobante_venta) FROM Items_Comprobantes_Ventas AS icv2 WHERE icv2.fk_id_comprobante_venta = cv.id_comprobante_venta) THEN 1 ELSE 0 END) "
         query &= ", 0 )) "
         query &= " AS ""Importe"" "
         query &= "FROM Items_Comprobantes_Ventas AS icv, "
