@@ -400,8 +400,8 @@ Public Class AreaC_VentasTests
         Assert.Equal(idFac, nc.traer_idComprobanteOriginal_x_id_comprobante_nota_credito(idNC))
         Assert.True(nc.existeNotaCredito_x_Comprobante_Ventas(idFac))
         Assert.True(nc.existeNota_Credito_Activa_x_Comprobante_Ventas(idFac))
-        ' 250 of net, 52.5 of VAT, 5 of internal tax and the perception once per item row (2 x 10).
-        Assert.Equal(327.5, New clsNotas_Creditos_Ventas().getSumaImporte_Notas_Creditos_Ventas_x_ComprobanteVenta(idFac), 6)
+        ' 250 of net, 52.5 of VAT, 5 of internal tax and the perception once for the note (10).
+        Assert.Equal(317.5, New clsNotas_Creditos_Ventas().getSumaImporte_Notas_Creditos_Ventas_x_ComprobanteVenta(idFac), 6)
 
         ' en_recibo: a new note is outside any receipt until it is flagged.
         Assert.True(nc.existeNota_Credito_Sin_Incluir_En_recibo_x_IDCliente(9001))
@@ -428,6 +428,10 @@ Public Class AreaC_VentasTests
         Assert.True(nd.existeNotaCredito_x_Comprobante_Ventas(idFac))
         Assert.True(nd.existeNota_Credito_Activa_x_Comprobante_Ventas(idFac))
         Assert.Equal(133.1, New clsNotas_Debitos_Ventas_Mipymes().getSumaImporte_Notas_Debitos_Ventas_Mipymes_x_ComprobanteVenta(idFac), 6)
+        ' A second item and a perception of 10: (242 + 24.2) + 10, the perception once for the note.
+        NuevoItem(idND, "1", "100")
+        NuevaPercepcion(idND, "10")
+        Assert.Equal(276.2, New clsNotas_Debitos_Ventas_Mipymes().getSumaImporte_Notas_Debitos_Ventas_Mipymes_x_ComprobanteVenta(idFac), 6)
         Assert.True(nd.eliminarNota_Debito_Venta_Mipyme(idND))
         Assert.False(nd.existeNotaCredito_x_Comprobante_Ventas(idFac))
         Limpiar() : Quitar()

@@ -120,6 +120,9 @@ Public Class AreaE_CobranzasTests
                  "INSERT INTO tarjetas_credito (id_tarjeta_credito, des_tarjeta_credito) VALUES (9501, 'VISA E');" &
                  "INSERT INTO movimientos_tarjeta_credito (id_movimiento_tarjeta_credito, nro_movimiento_tarjeta_credito, estado_movimiento_tarjeta_credito, imp_movimiento_tarjeta_credito, fk_id_tarjeta_credito) VALUES (9501, 'CUPON-1', 'Pendiente', 400, 9501)")
         Comprobante(9502, 9502, "activo", 1, 50)
+        ' A second item and a perception of 10 make the credit note 2 x 60.5 + 10 = 131.
+        Ejecutar("INSERT INTO items_comprobantes_ventas (fk_id_comprobante_venta, can_item_comprobante_venta, imp_neto_item_comprobante_venta, porc_desc_item_comprobante_venta, porc_iva_item_comprobante_venta, imp_int_item_comprobante_venta) VALUES (9502, 1, 50, 0, 21, 0);" &
+                 "INSERT INTO percepciones_x_comprobantes_ventas (fk_id_comprobante_venta, imp_percepcion) VALUES (9502, 10)")
 
         Dim o As New clsOtro_Medio_De_Pago_en_Recibo
         o.nuevoOtro_Medio_de_Pago_en_Recibo() : o.setfk_id_recibo(CStr(id)) : o.setfk_id_caja("9501") : o.setfk_id_otro_medio_de_pago("9501")
@@ -134,7 +137,7 @@ Public Class AreaE_CobranzasTests
         mtc.nuevoMovimiento_Tarjeta_Credito_en_Recibo() : mtc.setfk_id_recibo(CStr(id)) : mtc.setfk_id_caja("9501") : mtc.setfk_id_movimiento_tarjeta_credito("9501")
         Assert.True(mtc.guardarMovimiento_Tarjeta_Credito_en_Recibo())
         Dim nc As New clsNota_Credito_Venta_en_Recibo
-        nc.nuevoNotaCreditoVenta_en_Recibo() : nc.setfk_id_recibo(CStr(id)) : nc.setfk_id_caja("9501") : nc.setfk_id_comprobante_venta("9502") : nc.setimp_comprobante_venta("-60.5")
+        nc.nuevoNotaCreditoVenta_en_Recibo() : nc.setfk_id_recibo(CStr(id)) : nc.setfk_id_caja("9501") : nc.setfk_id_comprobante_venta("9502") : nc.setimp_comprobante_venta("-131")
         Assert.True(nc.guardarNotaCreditoVenta_en_Recibo())
         Dim ret As New clsComprobante_Retencion
         ret.nuevoComprobante_Retencion()
@@ -146,14 +149,17 @@ Public Class AreaE_CobranzasTests
         retEnRecibo.setfk_id_comprobante_retencion(New clsComprobantes_Retenciones().MaximoValor())
         Assert.True(retEnRecibo.guardarComprobante_Retencion_en_Recibo())
 
-        ' Cash counts at its peso rate (100 + 10 x 350), withholdings by their size, the credit note subtracts.
-        Dim total As Double = 100 + 3500 + 50 + 300 + 200 + 400 + 25 - 60.5
+        ' Cash counts at its peso rate (100 + 10 x 350), withholdings by their size, the credit note subtracts
+        ' with its perception counted once.
+        Dim total As Double = 100 + 3500 + 50 + 300 + 200 + 400 + 25 - 131
         Assert.Equal(total, New clsRecibo().traerImporteRecibo(id), 6)
+        Assert.Equal(total, New clsRecibo().traerImporteReciboSinImputar(id), 6)
         Dim recibos As New clsRecibos
         Assert.Equal(total, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "True", "2026-03-16"), 6)
-        Assert.Equal(total + 60.5, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "", "2026-03-16", "", "True"), 6)
+        Assert.Equal(total + 131, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "", "2026-03-16", "", "True"), 6)
         Assert.Equal(0.0, recibos.traerImporteRecibos_x_Cliente_HastaFecha(9501, "False", "2026-03-16"), 6)
         Assert.Equal(total, Celda(recibos.getRecibos_DataSet("True", Desde, Hasta, "15", "e uno"), "ID", id, "Importe"), 6)
+        Assert.Equal(total, Celda(recibos.getSaldosRecibos_x_idClienteOLD_DesdeFecha_DataSet(9501, Desde, "True"), "ID", id, "Importe"), 6)
 
         ' Per cash box: the second box only holds the foreign cash.
         Dim caja2 As DataRow = Fila(recibos.getRecibosCaja_DataSet("", Desde, Hasta, 9502), "ID", id)
@@ -161,7 +167,7 @@ Public Class AreaE_CobranzasTests
         Assert.Equal(3500.0, CDbl(caja2("Importe")), 6)
         Dim caja1 As DataRow = Fila(recibos.getRecibosCaja_DataSet("", Desde, Hasta, 9501), "ID", id)
         Assert.Equal(total - 3500, CDbl(caja1("Importe")), 6)
-        Assert.Equal(-60.5, CDbl(caja1("N.C.")), 6)
+        Assert.Equal(-131.0, CDbl(caja1("N.C.")), 6)
         Assert.Equal(110.0, New clsEfectivos_Medio_De_Pago_en_Recibos().traerImporte_Efectivo_enRecibos(Desde, Hasta, 0, 9501), 6)
         Assert.Equal(3600.0, Celda(New clsEfectivos_Medio_De_Pago_en_Recibos().getEfectivo_Medio_de_Pago_en_Recibos_Dataset("True", Desde, Hasta), "ID", 9501, "Pesos"), 6)
         Assert.Equal(300.0, New clsCheques_en_Recibos().traerImporte_Cheques_en_Recibos_HastaFecha("True", "2026-03-16", 9501), 6)
