@@ -43,7 +43,7 @@ Public Class clsCheques_en_Movimientos_Caja
     Public Function traerImporte_Cheques_Cobrados_IngresadosPorMF_EntreHasta(Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT cmc.id_cheque_en_movimiento_caja, c.imp_cheque "
         query &= "FROM Cheques_en_movimientos_fondos AS cmf, "
         query &= "cheques_en_movimientos_caja AS cmc, "
         query &= "movimientos_caja AS mc, "
@@ -52,8 +52,8 @@ Public Class clsCheques_en_Movimientos_Caja
         query &= "WHERE cmf.fk_id_movimiento_fondo = mf.id_movimiento_fondo "
         query &= "AND cmc.fk_id_movimiento_caja = mc.id_movimiento_caja "
         query &= "AND mf.es_ingreso = True "
-        ' Both link tables join on the cheque, so a cheque with several link rows is summed once
-        ' per combination.
+        ' Both link tables join on the cheque; the outer SUM takes each cash link row once, however
+        ' many fund-movement link rows the cheque has.
         query &= "AND cmc.fk_id_cheque = c.id_cheque "
         query &= "AND cmf.fk_id_cheque = c.id_cheque "
         If FiltroIDCaja <> 0 Then
@@ -69,6 +69,7 @@ Public Class clsCheques_en_Movimientos_Caja
             ' movement has to fall on a day before the first day of the period.
             query &= "AND (mf.fec_movimiento_fondo < '" & fechaDesde & "') "
         End If
+        query &= ") AS t "
         conPostgreSQL.consultas(query)
         ' SUM with no matching rows returns one NULL row, handled by obtenerNumeroNoNulo; 0.0
         ' covers an empty result.
@@ -87,7 +88,7 @@ Public Class clsCheques_en_Movimientos_Caja
     Public Function traerImporte_Cheques_Cobrados_IngresadosPorMF_Caja(Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT cmc.id_cheque_en_movimiento_caja, c.imp_cheque "
         query &= "FROM Cheques_en_movimientos_fondos AS cmf, "
         query &= "cheques_en_movimientos_caja AS cmc, "
         query &= "movimientos_caja AS mc, "
@@ -106,6 +107,7 @@ Public Class clsCheques_en_Movimientos_Caja
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
             query &= "AND (mc.fec_movimiento_caja BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
+        query &= ") AS t "
         conPostgreSQL.consultas(query)
         If Not conPostgreSQL.estaVacio Then
             traerImporte_Cheques_Cobrados_IngresadosPorMF_Caja = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe"))
@@ -121,7 +123,7 @@ Public Class clsCheques_en_Movimientos_Caja
     Public Function traerImporte_Cheques_Cobrados_IngresadosPorMF_FechaHasta(ByVal fechaHasta As String, ByVal IDCaja As Long) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT cmc.id_cheque_en_movimiento_caja, c.imp_cheque "
         query &= "FROM Cheques_en_movimientos_fondos AS cmf, "
         query &= "cheques_en_movimientos_caja AS cmc, "
         query &= "movimientos_caja AS mc, "
@@ -138,6 +140,7 @@ Public Class clsCheques_en_Movimientos_Caja
         ' 23:59:59.
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         query &= "AND (mc.fec_movimiento_caja < '" & fechaHasta & "') "
+        query &= ") AS t "
         conPostgreSQL.consultas(query)
         If Not conPostgreSQL.estaVacio Then
             traerImporte_Cheques_Cobrados_IngresadosPorMF_FechaHasta = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe"))
