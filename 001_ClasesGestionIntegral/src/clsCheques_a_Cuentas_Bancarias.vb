@@ -178,7 +178,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT ccb.id_cheque_a_cuenta_bancaria, c.imp_cheque "
         query = query & "FROM Cheques_en_movimientos_fondos AS cmf, "
         query = query & "Cheques_a_Cuentas_Bancarias AS ccb, "
         query = query & "Cheques AS c, "
@@ -198,6 +198,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
             ' it.
             query = query & "AND (mf.fec_movimiento_fondo < '" & fechaDesde & "') "
         End If
+        query = query & ") AS t "
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio Then
@@ -215,7 +216,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT ccb.id_cheque_a_cuenta_bancaria, c.imp_cheque "
         query = query & "FROM Cheques_en_movimientos_fondos AS cmf, "
         query = query & "Cheques_a_Cuentas_Bancarias AS ccb, "
         query = query & "Cheques AS c, "
@@ -232,6 +233,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
             fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
             query = query & "AND (c.fec_dep_cheque BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
+        query = query & ") AS t "
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio Then
@@ -250,7 +252,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        query = "SELECT SUM(c.imp_cheque) AS ""Importe"" "
+        query = "SELECT SUM(t.imp_cheque) AS ""Importe"" FROM (SELECT DISTINCT ccb.id_cheque_a_cuenta_bancaria, c.imp_cheque "
         query = query & "FROM Cheques_en_movimientos_fondos AS cmf, "
         query = query & "Cheques_a_Cuentas_Bancarias AS ccb, "
         query = query & "Cheques AS c, "
@@ -264,6 +266,7 @@ Public Class clsCheques_a_Cuentas_Bancarias
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
         query = query & "AND (c.fec_dep_cheque < '" & fechaHasta & "') "
 
+        query = query & ") AS t "
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio Then
