@@ -185,6 +185,19 @@ Public Class AreaF_TesoreriaTests
             End With
         Next
         Assert.Equal(100.0, New clsCheques_en_Movimientos_Fondos().traerImporte_Cheques_en_Egresados_en_MovimientosFondos_IngresadosPorMF_EntreHasta("", "2026-05-10", "2026-05-10", idCaja, "Egreso"))
+
+        ' The same cheque, cashed and deposited inside the range, also counts once in those totals.
+        With New clsCheque_en_Movimiento_Caja
+            .setfk_id_movimiento_caja(NuevoMovimientoCaja(idCaja, "100", "1", "2026-05-10", "False")) : .setfk_id_cheque(idCheque)
+            Assert.True(.guardarCheque_en_MovimientoCaja())
+        End With
+        Assert.Equal(100.0, New clsCheques_en_Movimientos_Caja().traerImporte_Cheques_Cobrados_IngresadosPorMF_EntreHasta("2026-05-10", "2026-05-10", idCaja))
+        With New clsCheque_a_Cuenta_Bancaria
+            .setfk_id_cuenta_bancaria(NuevaCuenta("E-44", NuevoBanco("Banco Depósitos F"))) : .setfk_id_cheque(idCheque)
+            Assert.True(.guardarCheque_a_Cuenta_Bancaria())
+        End With
+        Assert.True(New clsCheque().actualizarEstado_de_Cheque_a_Depositado(idCheque, "2026-05-10", "OP-44"))
+        Assert.Equal(100.0, New clsCheques_a_Cuentas_Bancarias().traerImporte_Cheques_Depositados_IngresadosPorMF_EntreHasta("2026-05-10", "2026-05-10", idCaja))
     End Sub
 
     <Fact>
