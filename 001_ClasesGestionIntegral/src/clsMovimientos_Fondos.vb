@@ -44,6 +44,7 @@ Public Class clsMovimientos_Fondos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "mf.id_movimiento_fondo AS ""ID"", "
@@ -251,7 +252,9 @@ Public Class clsMovimientos_Fondos
 
         getMovimientosFondos_DataSet = conPostgreSQL.consultas_DataSet(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -315,6 +318,7 @@ Public Class clsMovimientos_Fondos
                                                  Optional ByVal FiltroIDCaja As Long = 0, Optional ByVal strIngresoEgreso As String = "") As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "mf.id_movimiento_fondo AS ""ID"", "
@@ -588,7 +592,9 @@ Public Class clsMovimientos_Fondos
 
         getMovimientosFondosCaja_DataSet = conPostgreSQL.consultas_DataSet(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -885,6 +891,7 @@ Public Class clsMovimientos_Fondos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "mfc.des_grupo_estado_resultado AS ""Grupo"", "
@@ -1026,7 +1033,9 @@ Public Class clsMovimientos_Fondos
 
         getMovimientosFondos_EntreFecha_Dataset = conPostgreSQL.consultas_DataSet(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
