@@ -44,7 +44,7 @@ Public Class clsMovimientos_Tarjeta_Credito_a_Cuentas_Bancarias
     End Function
 
     Public Function getid_cheque_a_cuenta_bancaria() As Long
-        Return CLng(conPostgreSQL.getCampo("id_cheque_a_cuenta_bancaria"))
+        Return CLng(conPostgreSQL.getCampo("id_movimiento_tarjeta_credito_a_cuenta_bancaria"))
     End Function
 
     Public Function siguiente() As Boolean
