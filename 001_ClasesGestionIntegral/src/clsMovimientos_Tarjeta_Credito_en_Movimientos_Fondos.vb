@@ -155,11 +155,18 @@ Public Class clsMovimientos_Tarjeta_Credito_en_Movimientos_Fondos
             query = query & "AND mtcmf.fk_id_caja = " & FiltroIDCaja & " "
         End If
 
-        ' fechaHasta is optional in the signature, but CDate("") throws, so a date must be passed.
+        ' fechaHasta is optional in the signature. When it is empty, no upper date bound is applied.
         ' The bound is midnight at the start of that day with strict <, so movements on that day
         ' itself are excluded.
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
-        query = query & "AND (mf.fec_movimiento_fondo < '" & fechaHasta & "') "
+        If fechaHasta <> "" Then
+            Try
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
+            query = query & "AND (mf.fec_movimiento_fondo < '" & fechaHasta & "') "
+        End If
         ' This fixed lower bound means fund movements dated before this literal are never summed.
         query = query & "AND (mf.fec_movimiento_fondo >= '2009-07-29 23:24:43') "
 
