@@ -53,8 +53,6 @@ Public Class clsNota_Credito_Compra
     Public Function guardarNota_Credito_Compra() As Boolean
         ' Both setters must have run since nuevaNota_Credito_Compra, because CLng of an empty or
         ' non-numeric string throws InvalidCastException before the insert is sent.
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Notas_Creditos_Compras "
         query += "(fk_id_comprobante_compra, "
         query += "fk_id_comprobante_nota_credito_compra, "
@@ -64,6 +62,8 @@ Public Class clsNota_Credito_Compra
         ' A new note starts outside any payment, and actualizarNotaCreditoCompra_en_Pago_TRUE
         ' marks it as used.
         query += "False) "
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarNota_Credito_Compra = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -145,9 +145,10 @@ Public Class clsNota_Credito_Compra
             existeNota_Credito_Compra = False
         Else
             existeNota_Credito_Compra = True
-            ' Only the id is copied from the row, and the two foreign keys that were selected stay
-            ' as they were.
+            ' The id and both selected foreign keys are copied from the row.
             v_id_nota_credito_compra = util.obtenerValorNoNulo(conPostgreSQL.getCampo("id_nota_credito_compra"))
+            v_fk_id_comprobante_compra = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_comprobante_compra"))
+            v_fk_id_comprobante_nota_credito_compra = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_comprobante_nota_credito_compra"))
         End If
         conPostgreSQL.closeConection()
     End Function
@@ -284,9 +285,8 @@ Public Class clsNota_Credito_Compra
         query += "SET en_pago = True "
         query += "WHERE en_pago = False "
         query += "AND fk_id_comprobante_nota_credito_compra IN (SELECT fk_id_comprobante_compra FROM notas_creditos_compras_en_pagos) "
-        ' This overwrites the first update's result, so the return value reports only this second
-        ' update.
-        actualizarNotasCreditosCompras_Sueltas = conPostgreSQL.actualizacion(query)
+        ' This result is combined with the first update's, so the return value reports both updates.
+        actualizarNotasCreditosCompras_Sueltas = conPostgreSQL.actualizacion(query) And actualizarNotasCreditosCompras_Sueltas
         conPostgreSQL.closeConection()
     End Function
 
