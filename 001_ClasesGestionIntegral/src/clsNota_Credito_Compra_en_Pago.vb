@@ -23,8 +23,6 @@ Public Class clsNota_Credito_Compra_en_Pago
     End Sub
 
     Function guardarNotaCreditoCompra_en_Pago() As Boolean
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         'armo la sentencia sql si no hay errores
         query = "INSERT INTO Notas_Creditos_Compras_en_Pagos "
         query = query & "(fk_id_pago, "
@@ -35,6 +33,8 @@ Public Class clsNota_Credito_Compra_en_Pago
         query = query & "VALUES (" & CType(v_fk_id_pago, Long) & ", "
         query = query & CType(v_fk_id_caja, Long) & ", "
         query = query & CType(v_fk_id_comprobante_compra, Long) & ") "
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         Dim estado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return estado
