@@ -53,8 +53,6 @@ Public Class clsNota_Credito_Venta
     Public Function guardarNota_Credito_Venta() As Boolean
         ' Both setters must have run since nuevaNota_Credito_Venta, because CLng of an empty or
         ' non-numeric string throws InvalidCastException before the insert is sent.
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Notas_Creditos_Ventas "
         query += "(fk_id_comprobante_venta, "
         query += "fk_id_comprobante_nota_credito_venta, "
@@ -64,6 +62,8 @@ Public Class clsNota_Credito_Venta
         ' A new note starts outside any receipt, and actualizarNotaCreditoVenta_en_Recibo_TRUE
         ' marks it as used.
         query += "False) "
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarNota_Credito_Venta = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -125,9 +125,10 @@ Public Class clsNota_Credito_Venta
             existeNota_Credito_Venta = False
         Else
             existeNota_Credito_Venta = True
-            ' Only the id is copied from the row, and the two foreign keys that were selected stay
-            ' as they were.
+            ' The id and the two foreign keys that were selected are copied from the row.
             v_id_nota_credito_venta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("id_nota_credito_venta"))
+            v_fk_id_comprobante_venta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_comprobante_venta"))
+            v_fk_id_comprobante_nota_credito_venta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_comprobante_nota_credito_venta"))
         End If
         conPostgreSQL.closeConection()
     End Function
