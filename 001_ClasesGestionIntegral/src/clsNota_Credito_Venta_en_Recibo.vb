@@ -31,8 +31,6 @@ Public Class clsNota_Credito_Venta_en_Recibo
     ''' fresh from nuevoNotaCreditoVenta_en_Recibo cannot be saved until every setter has run.
     ''' </summary>
     Public Function guardarNotaCreditoVenta_en_Recibo() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Notas_Creditos_Ventas_en_Recibos "
         query = query & "(fk_id_recibo, "
         query = query & "fk_id_caja, "
@@ -40,8 +38,10 @@ Public Class clsNota_Credito_Venta_en_Recibo
         query = query & "fk_id_comprobante_venta) "
         query = query & "VALUES (" & CLng(v_fk_id_recibo) & ", "
         query = query & CLng(v_fk_id_caja) & ", "
-        query = query & CDbl(v_imp_comprobante_venta) & ", "
+        query = query & CDbl(v_imp_comprobante_venta).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_comprobante_venta) & ") "
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarNotaCreditoVenta_en_Recibo = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
