@@ -309,7 +309,9 @@ Public Class clsOperario
         query = "UPDATE operarios "
         query += "SET contrasena_usuario = '" & escaparTexto(v_contrasena_usuario) & "' "
         query += "WHERE (id_operario = " & idOperario & ")"
-        conPostgreSQL.actualizacion(query)
+        If Not conPostgreSQL.actualizacion(query) Then
+            MensajedeError = "No se pudo actualizar la contraseña del operario."
+        End If
         conPostgreSQL.closeConection()
     End Sub
 
@@ -577,7 +579,7 @@ Public Class clsOperario
         conPostgreSQL.openConection("")
         query = "SELECT * "
         query += "FROM operarios "
-        query += "WHERE id_operario <> " & id_operario & " "
+        query += "WHERE id_operario = " & id_operario & " "
 
         conPostgreSQL.consultas(query)
 
