@@ -71,9 +71,6 @@ Public Class clsOrden_Produccion
         ' nuevoOrden_Produccion fails while the statement is built, before anything reaches the
         ' database. All three dates are always written, so all three date setters must be called
         ' first.
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Ordenes_Produccion "
         query = query & "("
         query = query & "fec_orden_produccion, "
@@ -96,7 +93,7 @@ Public Class clsOrden_Produccion
         ' The order number is written as an Integer, so it must fit Int32. existeOP takes an
         ' Integer as well.
         query = query & CInt(v_nro_orden_produccion) & ", "
-        query = query & CDbl(v_can_orden_produccion) & ", "
+        query = query & CDbl(v_can_orden_produccion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Doubling single quotes keeps the text inside its literal, so it's is sent as 'it''s'.
         query = query & "'" & Replace(v_estado_orden_produccion, "'", "''") & "', "
         ' CBool renders as True or False, which PostgreSQL reads as boolean keywords without
@@ -107,9 +104,11 @@ Public Class clsOrden_Produccion
         query = query & CLng(v_fk_id_producto_deposito) & ", "
         query = query & CLng(v_fk_id_operario) & ", "
         query = query & CLng(v_fk_id_producto) & ", "
-        query = query & CDbl(v_can_producto_formula) & ") "
+        query = query & CDbl(v_can_producto_formula).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarOrden_Produccion = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -120,9 +119,6 @@ Public Class clsOrden_Produccion
         ' Rewrites the row given by idOP, not the id held in v_id_orden_produccion.
         ' nro_orden_produccion, fec_carga_orden_produccion and fk_id_producto are not in the SET
         ' list, so this class never changes them after insertion.
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE Ordenes_Produccion "
         query = query & "SET fec_orden_produccion = '" & v_fec_orden_produccion & "', "
         ' An empty change date leaves the stored column as it is. The field is empty after
@@ -133,15 +129,17 @@ Public Class clsOrden_Produccion
         query = query & "es_ctacte = " & CBool(v_es_ctacte) & ", "
         query = query & "fk_id_producto_deposito = " & CLng(v_fk_id_producto_deposito) & ", "
         query = query & "estado_orden_produccion = '" & Replace(v_estado_orden_produccion, "'", "''") & "', "
-        query = query & "can_orden_produccion = " & CDbl(v_can_orden_produccion) & ", "
+        query = query & "can_orden_produccion = " & CDbl(v_can_orden_produccion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "obs_orden_produccion = '" & Replace(v_obs_orden_produccion, "'", "''") & "', "
         query = query & "fk_id_operario = " & CLng(v_fk_id_operario) & ", "
         ' This is the last assignment and has no trailing comma, so a column added after it needs
         ' a comma here.
-        query = query & "can_producto_formula  = " & CDbl(v_can_producto_formula) & " "
+        query = query & "can_producto_formula  = " & CDbl(v_can_producto_formula).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         ' Without this condition every order in the table would be rewritten.
         query = query & "WHERE (id_orden_produccion = " & idOP & ")"
 
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         actualizarOrden_Produccion = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
 
