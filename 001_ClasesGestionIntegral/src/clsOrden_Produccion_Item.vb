@@ -57,9 +57,6 @@ Public Class clsOrden_Produccion_Item
         ' All numeric fields must be set before this call. An empty string makes CDbl, CInt or
         ' CLng throw InvalidCastException while the statement is built. fk_id_orden_produccion
         ' must hold the id of the order header the item belongs to.
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Ordenes_Produccion_Items "
         query = query & "("
         query = query & "can_orden_produccion_item, "
@@ -72,17 +69,20 @@ Public Class clsOrden_Produccion_Item
         query = query & "fk_id_producto"
         query = query & ") "
         query = query & "VALUES ("
-        query = query & CDbl(v_can_orden_produccion_item) & ", "
+        query = query & CDbl(v_can_orden_produccion_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' CInt requires the item number to fit Int32 and rounds fractional text to the nearest
         ' whole number, with halves going to the even value.
         query = query & CInt(v_item_orden_produccion_item) & ", "
-        query = query & CDbl(v_porc_iva_orden_produccion_item) & ", "
-        query = query & CDbl(v_imp_neto_orden_produccion_item) & ", "
+        query = query & CDbl(v_porc_iva_orden_produccion_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_neto_orden_produccion_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Doubling single quotes keeps the observation text inside its literal.
         query = query & "'" & Replace(v_obs_orden_produccion_item, "'", "''") & "', "
         query = query & CLng(v_fk_id_producto_deposito) & ", "
         query = query & CLng(v_fk_id_orden_produccion) & ", "
         query = query & CLng(v_fk_id_producto) & ") "
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarOrdenProduccionItem = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
