@@ -74,8 +74,6 @@ Public Class clsOrden_de_Compra_Proveedor
     ''' while the statement is built. The id is not listed, so the database assigns it.
     ''' </summary>
     Public Function guardarOrden_de_Compra_Proveedor() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Ordenes_de_Compras_Proveedores "
         query &= "(fec_orden_de_compra_proveedor, "
         query &= "fec_ent_orden_de_compra_proveedor, "
@@ -100,7 +98,7 @@ Public Class clsOrden_de_Compra_Proveedor
         ' The order number must fit in an Int32, because CInt throws an OverflowException above
         ' 2147483647.
         query &= CInt(v_nro_orden_de_compra_proveedor) & ", "
-        query &= CDbl(v_porc_desc_orden_de_compra_proveedor) & ", "
+        query &= CDbl(v_porc_desc_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Doubling single quotes keeps a quote inside the SQL literal, so O'Brien is written as
         ' 'O''Brien'.
         query &= "'" & Replace(v_estado_orden_de_compra_proveedor, "'", "''") & "', "
@@ -109,12 +107,14 @@ Public Class clsOrden_de_Compra_Proveedor
         query &= "'" & Replace(v_destino_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "'" & Replace(v_nota_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "'" & Replace(v_lugar_entrega_orden_de_compra_proveedor, "'", "''") & "', "
-        query &= CDbl(v_imp_moneda) & ", "
+        query &= CDbl(v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_moneda) & ", "
         query &= CLng(v_fk_id_operario) & ", "
         query &= CLng(v_fk_id_transporte) & ", "
         query &= CLng(v_fk_id_proveedor) & ", "
         query &= CLng(v_fk_id_condicion_compra) & ") "
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarOrden_de_Compra_Proveedor = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -125,25 +125,25 @@ Public Class clsOrden_de_Compra_Proveedor
     ''' guardar applies.
     ''' </summary>
     Public Function actualizarOrden_de_Compra_Proveedor(ByVal idOCP As Long) As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "UPDATE Ordenes_de_Compras_Proveedores "
         query &= "SET fec_orden_de_compra_proveedor = '" & v_fec_orden_de_compra_proveedor & "', "
         query &= "fec_ent_orden_de_compra_proveedor = '" & v_fec_ent_orden_de_compra_proveedor & "', "
-        query &= "porc_desc_orden_de_compra_proveedor = " & CDbl(v_porc_desc_orden_de_compra_proveedor) & ", "
+        query &= "porc_desc_orden_de_compra_proveedor = " & CDbl(v_porc_desc_orden_de_compra_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "obs_orden_de_compra_proveedor = '" & Replace(v_obs_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "estado_orden_de_compra_proveedor = '" & Replace(v_estado_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "lugar_entrega_orden_de_compra_proveedor = '" & Replace(v_lugar_entrega_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "referencia_orden_de_compra_proveedor = '" & Replace(v_referencia_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "destino_orden_de_compra_proveedor = '" & Replace(v_destino_orden_de_compra_proveedor, "'", "''") & "', "
         query &= "nota_orden_de_compra_proveedor = '" & Replace(v_nota_orden_de_compra_proveedor, "'", "''") & "', "
-        query &= "imp_moneda = " & CDbl(v_imp_moneda) & ", "
+        query &= "imp_moneda = " & CDbl(v_imp_moneda).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_operario = " & CLng(v_fk_id_operario) & ", "
         query &= "fk_id_moneda = " & CLng(v_fk_id_moneda) & ", "
         query &= "fk_id_transporte = " & CLng(v_fk_id_transporte) & ", "
         query &= "fk_id_proveedor = " & CLng(v_fk_id_proveedor) & ", "
         query &= "fk_id_condicion_compra  = " & CLng(v_fk_id_condicion_compra) & " "
         query &= "WHERE (id_orden_de_compra_proveedor = " & idOCP & ")"
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         actualizarOrden_de_Compra_Proveedor = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Function
