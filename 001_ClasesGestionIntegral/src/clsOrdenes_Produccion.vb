@@ -39,6 +39,7 @@ Public Class clsOrdenes_Produccion
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query = query + "op.id_orden_produccion AS ""ID"", "
@@ -118,7 +119,9 @@ Public Class clsOrdenes_Produccion
         query = query + "ORDER BY op.fec_orden_produccion "
 
         getOrdenes_Produccion_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -130,6 +133,7 @@ Public Class clsOrdenes_Produccion
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query = query + "SUM(op.can_orden_produccion * op.can_producto_formula) "
@@ -164,7 +168,9 @@ Public Class clsOrdenes_Produccion
             traerProductos_en_OP_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -176,6 +182,7 @@ Public Class clsOrdenes_Produccion
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query = query + "op.id_orden_produccion AS ""ID"", "
@@ -211,7 +218,9 @@ Public Class clsOrdenes_Produccion
         query = query + "ORDER BY op.fec_orden_produccion "
 
         getProducto_en_OP_idProducto_DesdeFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
