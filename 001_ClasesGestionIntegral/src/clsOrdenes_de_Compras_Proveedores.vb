@@ -170,8 +170,13 @@ Public Class clsOrdenes_de_Compras_Proveedores
         ' throws on text it cannot read. Each bound is widened to the whole day, so equal dates
         ' cover that day.
         If fechaDesde <> "" And fechaHasta <> "" Then
-            fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
-            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Try
+                fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
 
             ' Any other value of strTiposFechas adds no date filter.
             Select Case strTiposFechas
