@@ -22,6 +22,9 @@ Public Class clsOtro_Medio_De_Pago
 
     Public Function guardarOtro_Medio_de_Pago() As Boolean
 
+        ' The amount must be a numeric string, because CDbl throws on an empty value.
+        Dim importe As String = CDbl(v_imp_otro_medio_de_pago).ToString(System.Globalization.CultureInfo.InvariantCulture)
+
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         '
@@ -32,8 +35,7 @@ Public Class clsOtro_Medio_De_Pago
         query += "imp_otro_medio_de_pago) "
         ' Doubling single quotes keeps a description such as O'Brien inside one SQL literal.
         query += "VALUES ('" & Replace(v_des_otro_medio_de_pago, "'", "''") & "', "
-        ' The amount must be a numeric string, because CDbl throws on an empty value.
-        query += "" & (CDbl(v_imp_otro_medio_de_pago)) & ") "
+        query += "" & importe & ") "
 
         Dim insercion As Boolean = conPostgreSQL.insercion(query)
 
