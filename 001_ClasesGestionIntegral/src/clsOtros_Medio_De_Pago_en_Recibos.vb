@@ -62,8 +62,13 @@ Public Class clsOtros_Medio_De_Pago_en_Recibos
         ' Both dates are needed for the filter, and each is widened to a whole day so BETWEEN
         ' includes both end days.
         If fechaDesde <> "" And fechaHasta <> "" Then
-            fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") + " 00:00:00"
-            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 23:59:59"
+            Try
+                fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") + " 00:00:00"
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 23:59:59"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
             query += "AND (r.fec_recibo BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
 
@@ -103,8 +108,13 @@ Public Class clsOtros_Medio_De_Pago_en_Recibos
         query += "AND ompr.fk_id_otro_medio_de_pago = omp.id_otro_medio_de_pago "
 
         If fechaDesde <> "" And fechaHasta <> "" Then
-            fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") + " 00:00:00"
-            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 23:59:59"
+            Try
+                fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") + " 00:00:00"
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 23:59:59"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
             query += "AND (r.fec_recibo BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
 
@@ -149,10 +159,16 @@ Public Class clsOtros_Medio_De_Pago_en_Recibos
         If FiltroIDCaja <> 0 Then
             query += "AND ompr.fk_id_caja = " & FiltroIDCaja & " "
         End If
-        ' fechaHasta is required, because CDate on the default empty string throws
-        ' InvalidCastException.
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 00:00:00"
-        query += "AND (r.fec_recibo < '" & fechaHasta & "') "
+        ' An empty fechaHasta applies no date bound.
+        If fechaHasta <> "" Then
+            Try
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") + " 00:00:00"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
+            query += "AND (r.fec_recibo < '" & fechaHasta & "') "
+        End If
 
         conPostgreSQL.consultas(query)
         Dim Importe As Double
