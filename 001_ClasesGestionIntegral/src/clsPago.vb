@@ -469,6 +469,27 @@ Public Class clsPago
         query &= " + "
 
         query &= "Coalesce("
+        query &= "(SELECT SUM(edb.imp_efectivo_deposito_bancario * edb.imp_equivalente_peso) "
+        query &= "FROM "
+        query &= "Efectivo_Deposito_Bancario AS edb, "
+        query &= "Efectivo_Deposito_Bancario_en_Pagos AS edbp "
+        query &= "WHERE "
+        query &= "edb.id_efectivo_deposito_bancario = edbp.fk_id_efectivo_deposito_bancario "
+        query &= "AND edbp.fk_id_pago = p.id_pago) "
+        query &= ",0)"
+
+        query &= " + "
+
+        query &= "Coalesce("
+        query &= "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query &= "FROM "
+        query &= "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query &= "WHERE tcpp.fk_id_pago = p.id_pago) "
+        query &= ",0)"
+
+        query &= " + "
+
+        query &= "Coalesce("
         query &= "(SELECT SUM(omp.imp_otro_medio_de_pago) "
         query &= "FROM "
         query &= "Otro_Medio_de_Pago AS omp, "
@@ -546,9 +567,11 @@ Public Class clsPago
         query &= "Coalesce( "
         ' Special-regime amounts are summed per credit note; Coalesce keeps a note without regimes
         ' from turning the credit-note term into NULL.
-        query &= "SUM( (SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
-        query &= "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-        query &= "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra)) "
+        query &= "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
+        query &= "FROM regimenes_especiales_x_comprobantes_compras AS recc, "
+        query &= "Notas_Creditos_Compras_en_Pagos AS nccpre "
+        query &= "WHERE recc.fk_id_comprobante_compra = nccpre.fk_id_comprobante_compra "
+        query &= "AND nccpre.fk_id_pago = p.id_pago) "
         query &= ", 0 ) "
         query &= "FROM Comprobantes_Compras AS cc, "
         query &= "Items_Comprobantes_Compras AS icc, "
@@ -614,8 +637,7 @@ Public Class clsPago
         query &= " + "
 
         query &= "Coalesce("
-        ' Bank cash deposits and own credit cards count here but are not part of traerImportePago,
-        ' so the two totals differ for payments that use them.
+        ' Bank cash deposits and own credit cards count here as they do in traerImportePago.
         query &= "(SELECT SUM(edb.imp_efectivo_deposito_bancario * edb.imp_equivalente_peso) "
         query &= "FROM "
         query &= "Efectivo_Deposito_Bancario AS edb, "
