@@ -32,7 +32,6 @@ Public Class clsPago_Saldo_Sin_Imputar_En_Pago
 
     Public Function guardarPago_Saldo_Sin_Imputar_En_Pago() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO pagos_saldos_sin_imputar_en_pago "
         query += "(fk_id_pago, "
         query += "imp_pago_saldo_sin_imputar_en_pago, "
@@ -41,10 +40,11 @@ Public Class clsPago_Saldo_Sin_Imputar_En_Pago
         ' fk_id_pago, the amount and fk_id_pago_con_saldo must all hold numeric text; an empty
         ' value throws before the insert runs.
         query += "VALUES (" & CLng(v_fk_id_pago) & ", "
-        query += CDbl(v_imp_pago_saldo_sin_imputar_en_pago) & ", "
+        query += CDbl(v_imp_pago_saldo_sin_imputar_en_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Single quotes in the description are doubled to keep it a single SQL string literal.
         query += "'" + Replace(v_des_pago_saldo_sin_imputar_en_pago, "'", "''") + "', "
         query += CLng(v_fk_id_pago_con_saldo) & ") "
+        conPostgreSQL.openConection("")
         guardarPago_Saldo_Sin_Imputar_En_Pago = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
