@@ -38,6 +38,7 @@ Public Class clsPago_en_Ajuste_Cuenta_Corriente_Proveedor
     Public Function guardarPago_en_Ajuste_Cuenta_Corriente_Proveedor() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         Call conPostgreSQL.openConection("")
+        Try
 
         ' The id is not supplied; the database assigns it.
         query = "INSERT INTO pagos_en_ajustes_cuenta_corriente_proveedores "
@@ -47,13 +48,15 @@ Public Class clsPago_en_Ajuste_Cuenta_Corriente_Proveedor
         query = query & "fk_id_ajuste_cuenta_corriente_proveedor) "
 
         query = query & "VALUES (" & CLng(v_fk_id_pago) & ", "
-        query = query & CDbl(v_imp_pago_en_ajuste_cuenta_corriente_proveedor) & ", "
+        query = query & CDbl(v_imp_pago_en_ajuste_cuenta_corriente_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CBool(v_es_saldo_pago_anterior) & ", "
         query = query & CLng(v_fk_id_ajuste_cuenta_corriente_proveedor) & ") "
 
         guardarPago_en_Ajuste_Cuenta_Corriente_Proveedor = conPostgreSQL.insercion(query)
 
-        Call conPostgreSQL.closeConection()
+        Finally
+            Call conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getMensajedeError() As String
@@ -112,7 +115,7 @@ Public Class clsPago_en_Ajuste_Cuenta_Corriente_Proveedor
     End Sub
 
     Public Function getes_saldo_pago_anterior() As Long
-        getes_saldo_pago_anterior = CLng(v_es_saldo_pago_anterior)
+        getes_saldo_pago_anterior = CLng(CBool(v_es_saldo_pago_anterior))
     End Function
 
     ''' <summary>
