@@ -139,6 +139,27 @@ Public Class clsPagos_en_Ajustes_Cuentas_Corrientes_Proveedores
         query = query & " + "
 
         query = query & "Coalesce("
+        query = query & "(SELECT SUM(edb.imp_efectivo_deposito_bancario * edb.imp_equivalente_peso) "
+        query = query & "FROM "
+        query = query & "Efectivo_Deposito_Bancario AS edb, "
+        query = query & "Efectivo_Deposito_Bancario_en_Pagos AS edbp "
+        query = query & "WHERE "
+        query = query & "edb.id_efectivo_deposito_bancario = edbp.fk_id_efectivo_deposito_bancario "
+        query = query & "AND edbp.fk_id_pago = p.id_pago) "
+        query = query & ",0)"
+
+        query = query & " + "
+
+        query = query & "Coalesce("
+        query = query & "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query & "FROM "
+        query = query & "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query & "WHERE tcpp.fk_id_pago = p.id_pago) "
+        query = query & ",0)"
+
+        query = query & " + "
+
+        query = query & "Coalesce("
         query = query & "(SELECT SUM(omp.imp_otro_medio_de_pago) "
         query = query & "FROM "
         query = query & "Otro_Medio_de_Pago AS omp, "
@@ -226,9 +247,10 @@ Public Class clsPagos_en_Ajustes_Cuentas_Corrientes_Proveedores
         'SE AGREGA EL IMPORTE DEL REGIMEN ESPECIAL
         query = query & "+ "
         query = query & "Coalesce( "
-        query = query & "SUM( (SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
-        query = query & "FROM regimenes_especiales_x_comprobantes_compras AS recc "
-        query = query & "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra)) "
+        query = query & "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) "
+        query = query & "FROM regimenes_especiales_x_comprobantes_compras AS recc, Notas_Creditos_Compras_en_Pagos AS nccpre "
+        query = query & "WHERE recc.fk_id_comprobante_compra = nccpre.fk_id_comprobante_compra AND nccpre.fk_id_pago = p.id_pago "
+        query = query & "AND EXISTS (SELECT 1 FROM Items_Comprobantes_Compras AS iccre WHERE iccre.fk_id_comprobante_compra = nccpre.fk_id_comprobante_compra)) "
         query = query & ", 0 ) "
 
         query = query & "FROM Comprobantes_Compras AS cc, "
