@@ -42,7 +42,6 @@ Public Class clsPago_en_Comprobante_Compra
     ''' </summary>
     Public Function guardarPago_en_Comprobante_Compra() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Pagos_en_Comprobantes_Compras "
         query += "(fk_id_pago, "
@@ -52,13 +51,14 @@ Public Class clsPago_en_Comprobante_Compra
         query += "fk_id_comprobante_compra) "
         query += "VALUES ("
         query += CLng(v_fk_id_pago) & ", "
-        query += CDbl(v_imp_pago_en_comprobante_compra) & ", "
-        query += CDbl(v_imp_neto_pago_en_comprobante_compra) & ", "
+        query += CDbl(v_imp_pago_en_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += CDbl(v_imp_neto_pago_en_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' CBool turns "False" into False, and concatenation writes the bare word False. PostgreSQL
         ' reads that word as a boolean literal, so it needs no quotes.
         query += CBool(v_es_saldo_pago_anterior) & ", "
         query += CLng(v_fk_id_comprobante_compra) & ") "
 
+        conPostgreSQL.openConection("")
         ' The result of insercion is stored before the connection is closed, so the caller still
         ' gets it.
         guardarPago_en_Comprobante_Compra = conPostgreSQL.insercion(query)
@@ -139,7 +139,7 @@ Public Class clsPago_en_Comprobante_Compra
     End Function
 
     Public Function getes_saldo_pago_anterior() As Long
-        getes_saldo_pago_anterior = v_es_saldo_pago_anterior
+        getes_saldo_pago_anterior = CLng(CBool(v_es_saldo_pago_anterior))
     End Function
 
     Public Function eliminarPago_en_Comprobante_Compra_x_idPago(ByVal idPago As Long) As Boolean
@@ -506,8 +506,9 @@ Public Class clsPagos_en_Comprobantes_Compras
             "p.nro_pago " &
             "AS ""Salida"", " &
             "pro.raz_soc_proveedor AS ""Proveedor"", "
-        ' Payment amount. It adds retentions, cash times imp_equivalente_peso, other means, bank
-        ' movements and third-party cheques. Own cheques are added as an absolute value, and
+        ' Payment amount. It adds retentions, cash times imp_equivalente_peso, bank cash deposits
+        ' times imp_equivalente_peso, own credit cards, other means, bank movements and third-party
+        ' cheques. Own cheques are added as an absolute value, and
         ' credit notes applied to the payment are subtracted using the same total formula as
         ' invoices. Each Coalesce turns a missing part into 0, so one empty subquery does not make
         ' the whole sum NULL. Worked example: cash 100 at 1, an own cheque stored as -50, and a
@@ -527,6 +528,23 @@ Public Class clsPagos_en_Comprobantes_Compras
             "WHERE " &
             "emp.id_efectivo_medio_de_pago = empp.fk_id_efectivo_medio_de_pago " &
             "AND empp.fk_id_pago = p.id_pago) " &
+            ",0)" &
+            " + " &
+            "Coalesce(" &
+            "(SELECT SUM(edb.imp_efectivo_deposito_bancario * edb.imp_equivalente_peso) " &
+            "FROM " &
+            "Efectivo_Deposito_Bancario AS edb, " &
+            "Efectivo_Deposito_Bancario_en_Pagos AS edbp " &
+            "WHERE " &
+            "edb.id_efectivo_deposito_bancario = edbp.fk_id_efectivo_deposito_bancario " &
+            "AND edbp.fk_id_pago = p.id_pago) " &
+            ",0)" &
+            " + " &
+            "Coalesce(" &
+            "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) " &
+            "FROM " &
+            "tarjetas_creditos_propias_en_pagos AS tcpp " &
+            "WHERE tcpp.fk_id_pago = p.id_pago) " &
             ",0)" &
             " + " &
             "Coalesce(" &
@@ -591,9 +609,11 @@ Public Class clsPagos_en_Comprobantes_Compras
             "(SUM(icc.can_item_comprobante_compra * icc.imp_int_item_comprobante_compra)) " &
             "+ " &
             "Coalesce( " &
-            "SUM( (SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) " &
+            "(SELECT SUM(recc.imp_regimen_especial_x_comprobante_compra) " &
             "FROM regimenes_especiales_x_comprobantes_compras AS recc " &
-            "WHERE recc.fk_id_comprobante_compra = cc.id_comprobante_compra)) " &
+            "WHERE recc.fk_id_comprobante_compra IN " &
+            "(SELECT nccp2.fk_id_comprobante_compra FROM Notas_Creditos_Compras_en_Pagos AS nccp2 " &
+            "WHERE nccp2.fk_id_pago = p.id_pago)) " &
             ", 0 ) " &
             "FROM Comprobantes_Compras AS cc, " &
             "Items_Comprobantes_Compras AS icc, " &
