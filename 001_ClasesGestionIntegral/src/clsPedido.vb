@@ -126,7 +126,6 @@ Public Class clsPedido
     ''' </summary>
     Public Function guardarPedido() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Pedidos "
         query = query & "(fec_pedido, "
@@ -174,7 +173,7 @@ Public Class clsPedido
         query = query & "'" + textoSQL(v_obs_pedido) + "', "
         query = query & "'" + textoSQL(v_nota_pedido) + "', "
         query = query & CBool(v_es_remoto) & ", "
-        query = query & CDbl(v_porc_desc_pedido) & ", "
+        query = query & CDbl(v_porc_desc_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_tipo_comprobante_venta) & ", "
         query = query & CLng(v_fk_id_producto_deposito) & ", "
         query = query & CLng(v_fk_id_operario) & ", "
@@ -196,6 +195,7 @@ Public Class clsPedido
         query = query & CLng(v_fk_id_cliente) & ", "
         query = query & CLng(v_fk_id_condicion_venta) & ") "
 
+        conPostgreSQL.openConection("")
         guardarPedido = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -315,7 +315,6 @@ Public Class clsPedido
     ''' </summary>
     Public Function actualizarPedido(ByVal id_pedido As Long) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Pedidos "
         query = query + "SET nro_pedido = " & CLng(v_nro_pedido) & ", "
@@ -344,7 +343,7 @@ Public Class clsPedido
 
         query = query + "fk_id_transporte = " & CLng(v_fk_id_transporte) & ", "
 
-        query = query + "porc_desc_pedido = " & CDbl(v_porc_desc_pedido) & ", "
+        query = query + "porc_desc_pedido = " & CDbl(v_porc_desc_pedido).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query + "obs_pedido = '" + textoSQL(v_obs_pedido) + "', "
         query = query + "nota_pedido = '" + textoSQL(v_nota_pedido) + "', "
         query = query + "repetir = " & CBool(v_repetir) & ", "
@@ -353,6 +352,7 @@ Public Class clsPedido
         query = query + "orden_compra_pedido = '" + textoSQL(v_orden_compra_pedido) + "' "
         query = query + "WHERE (id_pedido = " + CStr(id_pedido) + ")"
 
+        conPostgreSQL.openConection("")
         actualizarPedido = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Function
