@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 
 ''' <summary>
 ''' Holds one cart row's fields as strings. Each database method opens its own connection and closes
@@ -41,7 +42,6 @@ Public Class clsPedido_Carrito
     ''' </summary>
     Public Function guardarPedidoCarriro() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Pedidos_Carrito "
         query += "(fec_pedido, "
         query += "imp_int_pedido, "
@@ -54,13 +54,14 @@ Public Class clsPedido_Carrito
         ' The date is quoted as text and relies on setfec_pedido having already put it in
         ' year-month-day hour:minute:second form.
         query += "VALUES ('" + v_fec_pedido + "', "
-        query += CStr(CDbl(v_imp_int_pedido)) + ", "
-        query += CStr(CDbl(v_porc_desc_pedido)) + ", "
-        query += CStr(CDbl(v_porc_iva_pedido)) + ", "
-        query += CStr(CDbl(v_imp_neto_pedido)) + ", "
+        query += CDbl(v_imp_int_pedido).ToString(CultureInfo.InvariantCulture) + ", "
+        query += CDbl(v_porc_desc_pedido).ToString(CultureInfo.InvariantCulture) + ", "
+        query += CDbl(v_porc_iva_pedido).ToString(CultureInfo.InvariantCulture) + ", "
+        query += CDbl(v_imp_neto_pedido).ToString(CultureInfo.InvariantCulture) + ", "
         query += CStr(CLng(v_fk_id_producto)) + ", "
         query += CStr(CLng(v_fk_id_cliente)) + ", "
-        query += CStr(CDbl(v_can_pedido)) + ") "
+        query += CDbl(v_can_pedido).ToString(CultureInfo.InvariantCulture) + ") "
+        conPostgreSQL.openConection("")
         guardarPedidoCarriro = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -110,7 +111,7 @@ Public Class clsPedido_Carrito
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         query = "UPDATE Pedidos_Carrito "
-        query += "SET can_pedido = " + CStr(cant) + " "
+        query += "SET can_pedido = " + cant.ToString(CultureInfo.InvariantCulture) + " "
         query += "WHERE (id_pedido_carrito = " + CStr(idPedidoCarrito) + ")"
         actualizarCantidad = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
@@ -123,7 +124,7 @@ Public Class clsPedido_Carrito
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         query = "UPDATE Pedidos_Carrito "
-        query += "SET can_pedido = can_pedido + " + CStr(cant) + " "
+        query += "SET can_pedido = can_pedido + " + cant.ToString(CultureInfo.InvariantCulture) + " "
         query += "WHERE (id_pedido_carrito = " + CStr(idPedidoCarrito) + ")"
         sumarCantidad = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
