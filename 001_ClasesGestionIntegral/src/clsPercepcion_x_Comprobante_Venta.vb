@@ -60,12 +60,12 @@ Public Class clsPercepcion_x_Comprobante_Venta
         ' text, so 7.5 becomes 8.
         query = query & "VALUES (" & _
                     CLng(v_fk_id_comprobante_venta) & ", " & _
-                    CDbl(v_porc_alicuota) & ", " & _
-                    CDbl(v_imp_percepcion) & ", " & _
+                    CDbl(v_porc_alicuota).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & _
+                    CDbl(v_imp_percepcion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & _
                     CInt(v_anio_aplicacion) & ", " & _
                     CInt(v_nro_percepcion) & ", " & _
                     CLng(v_fk_id_percepcion) & ", " & _
-                    CDbl(v_imp_base_imponible) & ") "
+                    CDbl(v_imp_base_imponible).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
 
         ' The value from insercion is returned unchanged.
         guardarPercepcion_x_Comprobante_Venta = conPostgreSQL.insercion(query)
