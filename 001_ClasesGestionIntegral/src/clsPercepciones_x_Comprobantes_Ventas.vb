@@ -186,7 +186,7 @@ Public Class clsPercepciones_x_Comprobantes_Ventas
         query += "AND tcv.es_ctacte = True "
         conPostgreSQL.consultas(query)
 
-        If Not conPostgreSQL.estaVacio Then
+        If Not conPostgreSQL.estaVacio AndAlso conPostgreSQL.getCampo("Fecha") <> "" Then
             ' The Date from CDate is converted to the String return value using the current
             ' culture's date format.
             traerFechaPrimerPercepcionPorCliente = CDate(util.obtenerValorNoNulo(conPostgreSQL.getCampo("Fecha")))
