@@ -35,6 +35,7 @@ Public Class clsPlan_de_Cuenta
     ' Funcion para Guardar Plan_de_Cuenta
     Function guardarPlanDeCuenta() As Boolean
         ' Each method creates its own connection in conPostgreSQL and closes it before returning.
+        Dim codigo As Long = CLng(v_cod_plan_de_cuenta)
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -53,7 +54,7 @@ Public Class clsPlan_de_Cuenta
         ' The code is written unquoted as a number. CLng throws on an empty or non-numeric code,
         ' so setcod_plan_de_cuenta must run with a number before saving. It also rounds decimals
         ' to even, e.g. "12.5" gives 12.
-        query += CLng(v_cod_plan_de_cuenta) & ")"
+        query += codigo & ")"
 
         Dim res As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
@@ -96,6 +97,7 @@ Public Class clsPlan_de_Cuenta
     End Sub
 
     Function actualizarPlanDeCuenta(ByVal idPlanDeCuenta As Long) As Boolean
+        Dim codigo As Long = CLng(v_cod_plan_de_cuenta)
         'conectamos con la base
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
@@ -109,7 +111,7 @@ Public Class clsPlan_de_Cuenta
         query += "es_patrimonial = '" & textoSQL(v_es_patrimonial) & "', "
         query += "des_plan_de_cuenta = '" & textoSQL(v_des_plan_de_cuenta) & "', "
         ' Same CLng rule as on insert: the code must be numeric or this throws.
-        query += "cod_plan_de_cuenta = " & CLng(v_cod_plan_de_cuenta) & " "
+        query += "cod_plan_de_cuenta = " & codigo & " "
         query += "WHERE (id_plan_de_cuenta = " & idPlanDeCuenta & ")"
 
         Dim res As Boolean = conPostgreSQL.actualizacion(query)
