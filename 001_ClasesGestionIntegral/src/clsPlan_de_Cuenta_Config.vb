@@ -141,12 +141,13 @@ Public Class clsPlan_de_Cuenta_Config
         ' so any earlier result held by that variable is lost.
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "UPDATE planes_de_cuentas_config "
         ' Every field must hold text that converts to a whole number in Long range before this
         ' runs. CLng("") throws, so right after nuevoPlanDeCuentaConfig each of the seventeen
-        ' account fields has to be set first, or the method stops here before the connection
-        ' opened above is closed. Passing each value through CLng and back means only the
+        ' account fields has to be set first, or the method stops here and the connection
+        ' opened above is closed without saving. Passing each value through CLng and back means only the
         ' converted number goes into the SQL, so "0042" is written as 42.
         query = query & "SET fk_id_plan_de_cuenta_cliente = " & CStr(CLng(v_fk_id_plan_de_cuenta_cliente)) & ", "
         query = query & "fk_id_plan_de_cuenta_debitofiscal = " & CStr(CLng(v_fk_id_plan_de_cuenta_debitofiscal)) & ", "
@@ -179,7 +180,9 @@ Public Class clsPlan_de_Cuenta_Config
 
         conPostgreSQL.actualizacion(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
