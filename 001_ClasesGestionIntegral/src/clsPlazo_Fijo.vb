@@ -51,9 +51,6 @@ Public Class clsPlazo_Fijo
     ''' </summary>
     Public Function guardarPlazo_Fijo() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO plazos_fijos "
         query &= "(fec_venc_plazo_fijo, "
         query &= "obs_plazo_fijo, "
@@ -69,7 +66,10 @@ Public Class clsPlazo_Fijo
         query &= "'" & v_fec_plazo_fijo & "', "
         query &= CLng(v_fk_id_cuenta_bancaria) & ", "
         query &= CLng(v_fk_id_operario) & ", "
-        query &= CDbl(v_imp_plazo_fijo) & ") "
+        query &= CDbl(v_imp_plazo_fijo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarPlazo_Fijo = conPostgreSQL.insercion(query)
 
@@ -83,14 +83,14 @@ Public Class clsPlazo_Fijo
     ''' </summary>
     Public Function actualizarPlazoFijo_a_Acreditado(ByVal idPlazo_Fijo As Long) As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE plazos_fijos "
         query &= "SET fec_visado_acreditado_plazo_fijo = '" & v_fec_visado_acreditado_plazo_fijo & "', "
-        query &= "imp_ret_ganancias = " & CDbl(v_imp_ret_ganancias) & ", "
-        query &= "imp_intereses = " & CDbl(v_imp_intereses) & " "
+        query &= "imp_ret_ganancias = " & CDbl(v_imp_ret_ganancias).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "imp_intereses = " & CDbl(v_imp_intereses).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query &= "WHERE (id_plazo_fijo = " & idPlazo_Fijo & ")"
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         actualizarPlazoFijo_a_Acreditado = conPostgreSQL.actualizacion(query)
 
