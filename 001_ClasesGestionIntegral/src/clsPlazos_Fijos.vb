@@ -14,12 +14,15 @@ Public Class clsPlazos_Fijos
         ' cursor helpers at the end of the class act on whichever query ran last.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' On an empty table MAX yields a single row holding NULL, not zero rows.
         query = "SELECT MAX(id_plazo_fijo) AS idPlazoFijo FROM plazos_fijos"
         conPostgreSQL.consultas(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
         Return conPostgreSQL.getCampo("idPlazoFijo")
     End Function
@@ -30,6 +33,7 @@ Public Class clsPlazos_Fijos
     Public Function getPlazos_Fijos_DataSet(Optional ByVal Filtro As String = "") As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -54,9 +58,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' Lists deposits started up to fechaHasta that were still unapproved at that moment. Both zero
@@ -68,6 +73,7 @@ Public Class clsPlazos_Fijos
                                                                 Optional ByVal FiltroNro As String = "") As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -115,9 +121,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' General listing. Each argument left at its default adds no condition, and IDCaja restricts
@@ -133,6 +140,7 @@ Public Class clsPlazos_Fijos
                                                      ) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -199,9 +207,10 @@ Public Class clsPlazos_Fijos
 
         resultado = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return resultado
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -213,6 +222,7 @@ Public Class clsPlazos_Fijos
                                                                           ByVal strVisado As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -251,9 +261,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -266,6 +277,7 @@ Public Class clsPlazos_Fijos
                                                         ByVal strVisado As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -307,9 +319,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' Both dates are needed for the range. The extra Dia and Semana columns are derived from the
@@ -321,6 +334,7 @@ Public Class clsPlazos_Fijos
                                                       Optional ByVal IDCuentaBancaria As Long = 0) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -365,9 +379,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' The account is mandatory. fechaHasta includes its whole day on the start date.
@@ -377,6 +392,7 @@ Public Class clsPlazos_Fijos
                                                                           ByVal strVisado As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -414,9 +430,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' The credited variant of the method above. It filters on the maturity date, including its
@@ -427,6 +444,7 @@ Public Class clsPlazos_Fijos
                                                                           ByVal strVisado As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -464,9 +482,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     ''' <summary>
     ''' The account is mandatory. The start-date range applies only when both dates are given.
@@ -477,6 +496,7 @@ Public Class clsPlazos_Fijos
                                                                           ByVal strVisado As String) As DataSet
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "pf.id_plazo_fijo AS ""ID"", "
@@ -514,9 +534,10 @@ Public Class clsPlazos_Fijos
 
         Dim mDataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return mDataSet
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -527,6 +548,7 @@ Public Class clsPlazos_Fijos
                                                       ByVal fechaHasta As String) As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(pf.imp_plazo_fijo) "
@@ -552,7 +574,9 @@ Public Class clsPlazos_Fijos
             traerImportePLazosFijos_EntreFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function traerImportePlazos_Fijos_HastaFecha(Optional ByVal idCuentaBancaria As Long = 0, _
@@ -560,6 +584,7 @@ Public Class clsPlazos_Fijos
                                                         Optional ByVal strVisado As String = "") As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(pf.imp_plazo_fijo) "
@@ -598,13 +623,16 @@ Public Class clsPlazos_Fijos
             traerImportePlazos_Fijos_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
     Public Function traerImportePlazos_Fijos_Acreditados_HastaFecha(Optional ByVal idCuentaBancaria As Long = 0, _
                                                         Optional ByVal fechaHasta As String = "", _
                                                         Optional ByVal strVisado As String = "") As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         ' Principal and interest are added row by row before summing. A row whose imp_intereses is
@@ -644,7 +672,9 @@ Public Class clsPlazos_Fijos
             traerImportePlazos_Fijos_Acreditados_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -655,6 +685,7 @@ Public Class clsPlazos_Fijos
                                                         Optional ByVal fechaHasta As String = "") As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(pf.imp_plazo_fijo) "
@@ -677,7 +708,9 @@ Public Class clsPlazos_Fijos
             traerImportePlazos_Fijos_HastaFechaConciliacionBancaria = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -688,6 +721,7 @@ Public Class clsPlazos_Fijos
                                                         Optional ByVal fechaHasta As String = "") As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(pf.imp_plazo_fijo + pf.imp_intereses) "
@@ -713,7 +747,9 @@ Public Class clsPlazos_Fijos
             traerImportePlazos_Fijos_Acreditados_HastaFechaConciliacionBancaria = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -722,6 +758,7 @@ Public Class clsPlazos_Fijos
     Public Function traerImportePlazos_Fijos_aCuentasBancarias() As Double
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "SUM(pf.imp_plazo_fijo) "
@@ -738,7 +775,9 @@ Public Class clsPlazos_Fijos
             traerImportePlazos_Fijos_aCuentasBancarias = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     '###################################################################################################################
