@@ -71,8 +71,6 @@ Public Class clsPresupuesto
         Dim conexionExitosa As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Presupuestos "
         query = query & "(fec_presupuesto, "
         query = query & "fec_vig_presupuesto, "
@@ -98,7 +96,7 @@ Public Class clsPresupuesto
         ' unquoted as boolean literals.
         query = query & CBool(v_sumarizar_presupuesto) & ", "
         query = query & CBool(v_stock) & ", "
-        query = query & CDbl(v_porc_desc_presupuesto) & ", "
+        query = query & CDbl(v_porc_desc_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "'" & textoSQL(v_estado_presupuesto) & "', "
         ' A blank reminder date stores NULL, and the description is saved as '' even when one was
         ' set, so a description without a date is dropped. Trim throws if the field is Nothing, so
@@ -115,6 +113,7 @@ Public Class clsPresupuesto
         query = query & CLng(v_fk_id_moneda) & ", "
         query = query & CLng(v_fk_id_operario) & ") "
 
+        conPostgreSQL.openConection("")
         conexionExitosa = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -209,8 +208,6 @@ Public Class clsPresupuesto
         Dim conexionExitosa As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE Presupuestos "
         query = query & "SET fec_presupuesto = '" & v_fec_presupuesto & "', "
         query = query & "fec_vig_presupuesto = '" & v_fec_vig_presupuesto & "', "
@@ -238,12 +235,13 @@ Public Class clsPresupuesto
         query = query & "nota_presupuesto = '" & textoSQL(v_nota_presupuesto) & "', "
         query = query & "sumarizar_presupuesto = " & CBool(v_sumarizar_presupuesto) & ", "
         query = query & "stock = " & CBool(v_stock) & ", "
-        query = query & "porc_desc_presupuesto = " & CDbl(v_porc_desc_presupuesto) & ", "
+        query = query & "porc_desc_presupuesto = " & CDbl(v_porc_desc_presupuesto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' This is the last assignment, so it has no trailing comma before WHERE. Any new column
         ' must go above it.
         query = query & "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query = query & "WHERE (id_presupuesto = " & idPresupuesto & ")"
 
+        conPostgreSQL.openConection("")
         conexionExitosa = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
