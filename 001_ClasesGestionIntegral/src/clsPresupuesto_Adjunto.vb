@@ -30,8 +30,6 @@ Public Class clsPresupuesto_Adjunto
     End Sub
 
     Public Function guardarPresupuesto_Adjunto() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO presupuestos_adjuntos "
         query += "(path_presupuesto_adjunto, "
         query += "fk_id_presupuesto) "
@@ -40,6 +38,8 @@ Public Class clsPresupuesto_Adjunto
         query += "VALUES ('" & Replace(v_path_presupuesto_adjunto, "'", "''") & "', "
         ' CLng throws on an empty or non-numeric id before any SQL is sent.
         query += CLng(v_fk_id_presupuesto) & ") "
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarPresupuesto_Adjunto = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
