@@ -40,6 +40,7 @@ Public Class clsPresupuesto_x_Cliente
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO presupuestos_x_clientes "
         query = query & "(fk_id_cliente, "
@@ -53,7 +54,9 @@ Public Class clsPresupuesto_x_Cliente
 
         guardarPresupuesto_x_Cliente = conPostgreSQL.insercion(query)
 
+        Finally
         conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
