@@ -48,6 +48,7 @@ Public Class clsPresupuestos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query = query & "p.id_presupuesto AS ""ID"", "
@@ -208,7 +209,9 @@ Public Class clsPresupuestos
         query = query & "ORDER BY p.fec_presupuesto"
 
         getPresupuestos_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
