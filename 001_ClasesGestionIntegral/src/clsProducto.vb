@@ -120,6 +120,7 @@ Public Class clsProducto
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO Productos "
         query = query & "(des_producto, "
@@ -169,7 +170,7 @@ Public Class clsProducto
         ' it.
         query = query & "VALUES ('" & v_des_producto.Replace("'", " ") & "', "
         query = query & "'" & Replace(v_nomenclatura_ncm, "'", "''") & "', "
-        query = query & CDbl(v_costo_producto) & ", "
+        query = query & CDbl(v_costo_producto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Both dates go in quoted exactly as held. The setters format them as yyyy-MM-dd HH:mm:ss,
         ' which PostgreSQL reads whatever the client culture is. After nuevoProducto they are "".
         query = query & "'" & v_fec_ult_producto_costo & "', "
@@ -202,7 +203,7 @@ Public Class clsProducto
         ' setters received.
         If CBool(v_incluir_en_comparativa) Then
             query = query & "'" & Replace(v_cod_comparativa, "'", "''") & "', "
-            query = query & CDbl(v_costo_comparativa) & ", "
+            query = query & CDbl(v_costo_comparativa).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
             query = query & CLng(v_fk_id_proveedor) & ", "
         Else
             query = query & "null, "
@@ -223,7 +224,9 @@ Public Class clsProducto
 
         guardarProducto = conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -419,11 +422,12 @@ Public Class clsProducto
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "UPDATE productos "
         query = query & "SET des_producto = '" & v_des_producto.Replace("'", " ") & "', "
         query = query & "nomenclatura_ncm = '" & Replace(v_nomenclatura_ncm, "'", "''") & "', "
-        query = query & "costo_producto = " & CDbl(v_costo_producto) & ", "
+        query = query & "costo_producto = " & CDbl(v_costo_producto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' An empty margin leaves the stored porc_gan_producto as it was. Every other numeric field
         ' must hold a number, or its cast throws.
         If v_porc_gan_producto <> "" Then
@@ -453,7 +457,7 @@ Public Class clsProducto
         ' the same update.
         If CBool(v_incluir_en_comparativa) Then
             query = query & "cod_comparativa = '" & Replace(v_cod_comparativa, "'", "''") & "', "
-            query = query & "costo_comparativa = " & CDbl(v_costo_comparativa) & ", "
+            query = query & "costo_comparativa = " & CDbl(v_costo_comparativa).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
             query = query & "fk_id_proveedor = " & CLng(v_fk_id_proveedor) & ", "
         Else
             query = query & "cod_comparativa = null, "
@@ -475,7 +479,9 @@ Public Class clsProducto
 
         actualizarProducto = conPostgreSQL.actualizacion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -700,6 +706,7 @@ Public Class clsProducto
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
@@ -708,7 +715,7 @@ Public Class clsProducto
         If boolActDetalle Then
             query = query & "des_producto = '" & Replace(v_des_producto, "'", "''") & "', "
         End If
-        query = query & "costo_producto = " & CDbl(v_costo_producto) & ", "
+        query = query & "costo_producto = " & CDbl(v_costo_producto).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo = '" & fechaActual & "', "
         query = query & "fec_ult_producto_costo_comparativa = '" & fechaActual & "', "
         query = query & "cod_producto = '" & Replace(v_cod_producto, "'", "''") & "', "
@@ -731,7 +738,9 @@ Public Class clsProducto
 
         actualizarProductoImportar = conPostgreSQL.actualizacion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -747,7 +756,7 @@ Public Class clsProducto
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
         query = "UPDATE productos "
-        query = query & "SET costo_producto = " & costo & ", "
+        query = query & "SET costo_producto = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo = '" & fechaActual & "' "
         query = query & "WHERE (cod_producto = '" & Replace(codProducto, "'", "''") & "')"
 
@@ -765,7 +774,7 @@ Public Class clsProducto
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
         query = "UPDATE productos "
-        query = query & "SET costo_producto = " & costo & ", "
+        query = query & "SET costo_producto = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo = '" & fechaActual & "' "
         query = query & "WHERE (id_producto = " & IDProducto & ")"
 
@@ -919,7 +928,7 @@ Public Class clsProducto
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
         query = "UPDATE productos "
-        query = query & "Set costo_producto = " & dblcosto & ", "
+        query = query & "Set costo_producto = " & dblcosto.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo = '" & fechaActual & "' "
         query = query & "WHERE id_producto = " & idProducto & ""
 
@@ -940,7 +949,7 @@ Public Class clsProducto
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
         query = "UPDATE productos "
-        query = query & "Set costo_comparativa = " & dblcosto & ", "
+        query = query & "Set costo_comparativa = " & dblcosto.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo_comparativa = '" & fechaActual & "' "
         query = query & "WHERE id_producto = " & idProducto & ""
 
@@ -2315,7 +2324,7 @@ Public Class clsProducto
         Dim fechaActual As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
         query = "UPDATE productos "
-        query = query & "SET costo_producto = " & costo & ", "
+        query = query & "SET costo_producto = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_ult_producto_costo = '" & fechaActual & "' "
         query = query & "WHERE (id_producto = " & IDProducto & ") "
 
@@ -2398,7 +2407,7 @@ Public Class clsProducto
         conPostgreSQL.openConection("")
 
         query = "UPDATE productos "
-        query = query & "SET costo_comparativa = " & costo & " "
+        query = query & "SET costo_comparativa = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query = query & "WHERE (id_producto = " & IDProducto & ") "
 
         actualizarCostoComparativaProducto = conPostgreSQL.actualizacion(query)
