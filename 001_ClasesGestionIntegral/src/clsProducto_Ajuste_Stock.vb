@@ -41,7 +41,6 @@ Public Class clsProducto_Ajuste_Stock
     ''' </summary>
     Public Function guardarProductoAjustesStock() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_ajustes_stock "
         query &= "(fec_producto_ajuste_stock, "
@@ -53,9 +52,9 @@ Public Class clsProducto_Ajuste_Stock
         query &= "fk_id_producto) "
         ' Doubling single quotes is SQL's escape inside a string literal.
         query &= "VALUES ('" & Replace(v_fec_producto_ajuste_stock, "'", "''") & "', "
-        ' The numbers are converted and then concatenated back to text, both in the current
-        ' culture's format.
-        query &= CDbl(v_can_producto_ajuste_stock) & ", "
+        ' The numbers are converted in the current culture's format; the quantity is written back
+        ' with the invariant culture's decimal point.
+        query &= CDbl(v_can_producto_ajuste_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "'" & Replace(v_des_producto_ajuste_stock, "'", "''") & "', "
         ' CBool accepts "True", "False" or a numeric string. The Boolean concatenates as True or
         ' False, which PostgreSQL reads as a boolean literal.
@@ -64,6 +63,7 @@ Public Class clsProducto_Ajuste_Stock
         query &= CLng(v_fk_id_operario) & ", "
         query &= CLng(v_fk_id_producto) & ") "
 
+        conPostgreSQL.openConection("")
         Dim Inserto As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -111,11 +111,10 @@ Public Class clsProducto_Ajuste_Stock
     ''' </summary>
     Public Sub actualizarProductoAjustesStock(ByVal idProductoAjustesStock As Long)
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE productos_ajustes_stock "
         query &= "SET fec_producto_ajuste_stock  = '" & Replace(v_fec_producto_ajuste_stock, "'", "''") & "', "
-        query &= "can_producto_ajuste_stock  = " & CDbl(v_can_producto_ajuste_stock) & ", "
+        query &= "can_producto_ajuste_stock  = " & CDbl(v_can_producto_ajuste_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "des_producto_ajuste_stock  = '" & Replace(v_des_producto_ajuste_stock, "'", "''") & "', "
         query &= "es_ctacte = " & CBool(v_es_ctacte) & ", "
         query &= "fk_id_producto = " & CLng(v_fk_id_producto) & ", "
@@ -123,6 +122,7 @@ Public Class clsProducto_Ajuste_Stock
         query &= "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query &= "WHERE (id_producto_ajuste_stock  = " & idProductoAjustesStock & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Sub
