@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Globalization
 Imports System.Math
 Imports ClasesConexionGestionIntegral
 
@@ -51,7 +52,7 @@ Public Class clsProducto_Costo
         query += "VALUES ('" & v_fec_producto_costo & "', "
         ' CDbl and CLng throw on empty or non-numeric text, so the amount, operator and product
         ' setters must all be called before saving. nuevaProductoCosto leaves them empty.
-        query += CDbl(v_imp_producto_costo) & ", "
+        query += CDbl(v_imp_producto_costo).ToString(CultureInfo.InvariantCulture) & ", "
         query += CLng(v_fk_id_operario) & ", "
         query += CLng(v_fk_id_producto) & ") "
 
@@ -62,7 +63,7 @@ Public Class clsProducto_Costo
         If boolActualizarCostoFormulas = True Then
             'Actualizo los costos de los items de formulas
             query = "UPDATE productos_formulas_items "
-            query += "SET imp_neto_producto_formula_item = " & CDbl(v_imp_producto_costo) & " "
+            query += "SET imp_neto_producto_formula_item = " & CDbl(v_imp_producto_costo).ToString(CultureInfo.InvariantCulture) & " "
             query += "WHERE (fk_id_producto = " & CLng(v_fk_id_producto) & ")"
 
             boolRetorno = conPostgreSQL.actualizacion(query)
@@ -74,7 +75,7 @@ Public Class clsProducto_Costo
 
         'Cargo el último costo en productos
         query = "UPDATE productos "
-        query += "SET costo_producto = " & CDbl(v_imp_producto_costo) & ", "
+        query += "SET costo_producto = " & CDbl(v_imp_producto_costo).ToString(CultureInfo.InvariantCulture) & ", "
         query += "fec_ult_producto_costo = '" & strHoraServidor & "' "
         query += "WHERE (id_producto = " & CLng(v_fk_id_producto) & ")"
 
@@ -120,7 +121,7 @@ Public Class clsProducto_Costo
                     ' Derived history rows reuse the date and operator of the cost that triggered
                     ' them.
                     query += "VALUES ('" & v_fec_producto_costo & "', "
-                    query += impPF_Nuevo & ", "
+                    query += impPF_Nuevo.ToString(CultureInfo.InvariantCulture) & ", "
                     query += CLng(v_fk_id_operario) & ", "
                     query += idPFI_PP & ") "
 
@@ -131,7 +132,7 @@ Public Class clsProducto_Costo
                     If boolActualizarCostoFormulas = True Then
                         'Actualizo los costos de los items de formulas
                         query = "UPDATE productos_formulas_items "
-                        query += "SET imp_neto_producto_formula_item = " & impPF_Nuevo & " "
+                        query += "SET imp_neto_producto_formula_item = " & impPF_Nuevo.ToString(CultureInfo.InvariantCulture) & " "
                         query += "WHERE (fk_id_producto = " & idPFI_PP & ")"
 
                         boolRetorno = conPostgreSQL.actualizacion(query)
@@ -139,7 +140,7 @@ Public Class clsProducto_Costo
 
                     'Cargo el último costo en productos
                     query = "UPDATE productos "
-                    query += "SET costo_producto = " & impPF_Nuevo & ", "
+                    query += "SET costo_producto = " & impPF_Nuevo.ToString(CultureInfo.InvariantCulture) & ", "
                     query += "fec_ult_producto_costo = '" & strHoraServidor & "' "
                     query += "WHERE (id_producto = " & idPFI_PP & ")"
 
@@ -212,7 +213,7 @@ Public Class clsProducto_Costo
 
     ''' <summary>
     ''' The inner joins to operarios and productos mean a cost row with a missing operator or
-    ''' product loads nothing. v_fk_id_operario and v_des_operario are not set here.
+    ''' product loads nothing.
     ''' </summary>
     Public Sub getProductoCosto(ByVal idPC As Long)
         conPostgreSQL = New clsConectarPostgreSQL
@@ -241,6 +242,8 @@ Public Class clsProducto_Costo
         v_fec_producto_costo = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))
         v_fk_id_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto"))
         v_des_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto"))
+        v_fk_id_operario = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_operario"))
+        v_des_operario = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_operario"))
 
     End Sub
 
