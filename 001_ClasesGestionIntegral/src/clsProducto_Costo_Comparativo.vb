@@ -41,20 +41,24 @@ Public Class clsProducto_Costo_Comparativo
     ''' built, before any SQL runs.
     ''' </summary>
     Public Function guardarProductoCostoComparativo() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO productos_costos_comparativos "
         query = query & "(fec_producto_costo_comparativo, "
         query = query & "imp_producto_costo_comparativo, "
         query = query & "fk_id_operario, "
         query = query & "fk_id_producto) "
         query = query & "VALUES ('" & v_fec_producto_costo_comparativo & "', "
-        query = query & CDbl(v_imp_producto_costo_comparativo) & ", "
+        query = query & CDbl(v_imp_producto_costo_comparativo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_operario) & ", "
         query = query & CLng(v_fk_id_producto) & ") "
 
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
+
         Dim status As Boolean = conPostgreSQL.insercion(query)
+        If Not status Then
+            conPostgreSQL.closeConection()
+            Return False
+        End If
 
         ' The product is stamped with the current clock time, not with the record's own date, in
         ' the same layout the date setter uses.
