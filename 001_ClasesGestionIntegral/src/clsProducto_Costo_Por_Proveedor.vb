@@ -53,7 +53,6 @@ Public Class clsProducto_Costo_Por_Proveedor
     ''' </summary>
     Public Function guardarProductoCostoPorProveedor() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_costos_por_proveedor "
         query += "(fec_vig_producto_costo_por_proveedor, "
@@ -75,11 +74,12 @@ Public Class clsProducto_Costo_Por_Proveedor
         query += "" & CBool(v_es_activo) & ", "
         ' CDbl and CLng also throw on an empty string, so the cost and all three ids must be set
         ' before this insert runs.
-        query += "" & CDbl(v_costo_unit_producto_costo_por_proveedor) & ", "
+        query += "" & CDbl(v_costo_unit_producto_costo_por_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "" & CLng(v_fk_id_proveedor) & ", "
         query += "" & CLng(v_fk_id_operario) & ", "
         query += "" & CLng(v_fk_id_producto) & ") "
 
+        conPostgreSQL.openConection("")
         Dim resultado = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return resultado
@@ -88,11 +88,10 @@ Public Class clsProducto_Costo_Por_Proveedor
 
     Public Function actualizarCostoPorProveedor(ByVal idProductoCostoPorProveedor As Long) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE productos_costos_por_proveedor "
         query += "SET fec_vig_producto_costo_por_proveedor = '" & sqlTexto(v_fec_vig_producto_costo_por_proveedor) & "', "
-        query += "costo_unit_producto_costo_por_proveedor = " & CDbl(v_costo_unit_producto_costo_por_proveedor) & ", "
+        query += "costo_unit_producto_costo_por_proveedor = " & CDbl(v_costo_unit_producto_costo_por_proveedor).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "cod_producto_costo_por_proveedor = '" & sqlTexto(v_cod_producto_costo_por_proveedor) & "', "
         query += "des_producto_costo_por_proveedor = '" & sqlTexto(v_des_producto_costo_por_proveedor) & "', "
         query += "obs_producto_costo_por_proveedor = '" & sqlTexto(v_obs_producto_costo_por_proveedor) & "', "
@@ -104,6 +103,7 @@ Public Class clsProducto_Costo_Por_Proveedor
         ' record can be written back under another id.
         query += "WHERE (id_producto_costo_por_proveedor  = " & idProductoCostoPorProveedor & ")"
 
+        conPostgreSQL.openConection("")
         Dim resultado = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
         Return resultado
@@ -160,7 +160,7 @@ Public Class clsProducto_Costo_Por_Proveedor
         Dim ahora As String = Format(dtVigencia, "yyyy-MM-dd")
 
         query = "UPDATE productos_costos_por_proveedor "
-        query += "SET costo_unit_producto_costo_por_proveedor = " & costo & ", "
+        query += "SET costo_unit_producto_costo_por_proveedor = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query += "fec_vig_producto_costo_por_proveedor = '" & ahora & "' "
         query += "WHERE (cod_producto_costo_por_proveedor = '" & sqlTexto(strCodProductoCostoPorProveedor) & "') "
         query += "AND (fk_id_proveedor = " & IDProveedor & ") "
@@ -353,6 +353,7 @@ Public Class clsProducto_Costo_Por_Proveedor
 
         v_porc_bon_total_escalonado_proveedor = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("porc_bon_total_escalonado_proveedor"))
         v_fk_id_operario = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("fk_id_operario"))
+        v_raz_soc_proveedor = util.obtenerValorNoNulo(conPostgreSQL.getCampo("raz_soc_proveedor"))
         v_des_operario = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("des_operario"))
 
     End Sub
@@ -407,6 +408,7 @@ Public Class clsProducto_Costo_Por_Proveedor
 
         v_porc_bon_total_escalonado_proveedor = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("porc_bon_total_escalonado_proveedor"))
         v_fk_id_operario = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("fk_id_operario"))
+        v_raz_soc_proveedor = util.obtenerValorNoNulo(conPostgreSQL.getCampo("raz_soc_proveedor"))
         v_des_operario = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("des_operario"))
 
     End Sub
