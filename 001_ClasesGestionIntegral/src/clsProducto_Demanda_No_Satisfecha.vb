@@ -37,6 +37,7 @@ Public Class clsProducto_Demanda_No_Satisfecha
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        Try
         query = "INSERT INTO productos_demanda_no_satisfecha "
         query = query & "(fec_producto_demanda_no_satisfecha, "
         query = query & "fk_id_cliente, "
@@ -54,7 +55,9 @@ Public Class clsProducto_Demanda_No_Satisfecha
         ' afterwards.
         guardarProductoDemandaNoSatisfecha = conPostgreSQL.insercion(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
