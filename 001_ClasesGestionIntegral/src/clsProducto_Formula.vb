@@ -51,7 +51,7 @@ Public Class clsProducto_Formula
         query &= "fk_id_operario, "
         query &= "fk_id_producto) "
         query &= "VALUES ('" & v_fec_ult_act_producto_formula & "', "
-        query &= CDbl(v_can_producto_formula) & ", "
+        query &= CDbl(v_can_producto_formula).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Observations may contain apostrophes. Doubling them keeps the text a single literal.
         query &= "'" & Replace(v_obs_producto_formula, "'", "''") & "', "
         query &= CLng(v_fk_id_operario) & ", "
@@ -73,7 +73,7 @@ Public Class clsProducto_Formula
         query = "UPDATE productos_formulas "
         query &= "SET obs_producto_formula = '" & Replace(v_obs_producto_formula, "'", "''") & "', "
         query &= "fec_ult_act_producto_formula = '" & v_fec_ult_act_producto_formula & "', "
-        query &= "can_producto_formula = " & CDbl(v_can_producto_formula) & ", "
+        query &= "can_producto_formula = " & CDbl(v_can_producto_formula).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query &= "WHERE (fk_id_producto = " & idProducto & ")"
 
@@ -178,6 +178,8 @@ Public Class clsProducto_Formula
         v_fk_id_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto"))
         v_des_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto"))
         v_des_producto_unidad_de_medida = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto_unidad_de_medida"))
+        v_fk_id_operario = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_operario"))
+        v_des_operario = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_operario"))
 
     End Sub
 
