@@ -80,12 +80,12 @@ Public Class clsProducto_Formula_Item
         ' CDbl, CInt and CLng parse with the current culture and throw on empty or non-numeric
         ' text. In that case insercion is never called and the connection opened above is not
         ' closed.
-        query &= CDbl(v_can_producto_formula_item) & ", "
+        query &= CDbl(v_can_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Apostrophes are doubled so they stay inside the SQL literal. For example, it's becomes
         ' it''s.
         query &= "'" & Replace(v_obs_producto_formula_item, "'", "''") & "', "
-        query &= CDbl(v_porc_iva_producto_formula_item) & ", "
-        query &= CDbl(v_imp_neto_producto_formula_item) & ", "
+        query &= CDbl(v_porc_iva_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_neto_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' CInt rounds half to even, so "2.5" is stored as 2 and "3.5" as 4. Values outside Int32
         ' throw.
         query &= CInt(v_item_producto_formula_item) & ", "
@@ -111,9 +111,9 @@ Public Class clsProducto_Formula_Item
         query = "UPDATE productos_formulas_items "
         query &= "SET obs_producto_formula_item = '" & Replace(v_obs_producto_formula_item, "'", "''") & "', "
         query &= "fec_ult_act_producto_formula_item = '" & v_fec_ult_act_producto_formula_item & "', "
-        query &= "can_producto_formula_item = " & CDbl(v_can_producto_formula_item) & ", "
-        query &= "imp_neto_producto_formula_item = " & CDbl(v_imp_neto_producto_formula_item) & ", "
-        query &= "porc_iva_producto_formula_item = " & CDbl(v_porc_iva_producto_formula_item) & ", "
+        query &= "can_producto_formula_item = " & CDbl(v_can_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "imp_neto_producto_formula_item = " & CDbl(v_imp_neto_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "porc_iva_producto_formula_item = " & CDbl(v_porc_iva_producto_formula_item).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_producto = " & CLng(v_fk_id_producto) & " "
         query &= "WHERE (id_producto_formula_item = " & idPFI & ")"
 
@@ -150,7 +150,7 @@ Public Class clsProducto_Formula_Item
         ' This matches on fk_id_producto, not on the line id. The new unit cost is written to
         ' every line that uses the product, across all recipes.
         query = "UPDATE productos_formulas_items "
-        query &= "SET imp_neto_producto_formula_item = " & dblCosto & " "
+        query &= "SET imp_neto_producto_formula_item = " & dblCosto.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query &= "WHERE (fk_id_producto = " & idProducto & ")"
 
         Dim can As Boolean = conPostgreSQL.actualizacion(query)
