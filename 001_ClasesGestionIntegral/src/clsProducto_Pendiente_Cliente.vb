@@ -44,8 +44,6 @@ Public Class clsProducto_Pendiente_Cliente
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO productos_pendientes_clientes "
         query = query & "(fec_producto_pendiente_cliente, "
         query = query & "estado_producto_pendiente_cliente, "
@@ -62,13 +60,14 @@ Public Class clsProducto_Pendiente_Cliente
         ' CDbl and CLng throw if the field is empty or not numeric. After
         ' nuevaProductoPendienteCliente, quantity, customer, operator and product must all be set
         ' before saving.
-        query = query & CDbl(v_can_producto_pendiente_cliente) & ", "
+        query = query & CDbl(v_can_producto_pendiente_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_cliente) & ", "
         query = query & CLng(v_fk_id_operario) & ", "
         query = query & CLng(v_fk_id_producto) & ") "
 
         ' The new row's id is not returned here. clsProductos_Pendientes_Clientes.MaximoValor
         ' reads the highest id in the table.
+        conPostgreSQL.openConection("")
         guardarProductoPendienteCliente = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -83,11 +82,9 @@ Public Class clsProducto_Pendiente_Cliente
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         query = "UPDATE productos_pendientes_clientes "
         query = query & "SET fec_producto_pendiente_cliente = '" & Replace(v_fec_producto_pendiente_cliente, "'", "''") & "', "
-        query = query & "can_producto_pendiente_cliente = " & CDbl(v_can_producto_pendiente_cliente) & ", "
+        query = query & "can_producto_pendiente_cliente = " & CDbl(v_can_producto_pendiente_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "estado_producto_pendiente_cliente = '" & Replace(v_estado_producto_pendiente_cliente, "'", "''") & "', "
         query = query & "obs_producto_pendiente_cliente = '" & Replace(v_obs_producto_pendiente_cliente, "'", "''") & "', "
         query = query & "fk_id_producto = " & CLng(v_fk_id_producto) & ", "
@@ -95,6 +92,7 @@ Public Class clsProducto_Pendiente_Cliente
         query = query & "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query = query & "WHERE (id_producto_pendiente_cliente  = " & idProductoPendienteCliente & ")"
 
+        conPostgreSQL.openConection("")
         actualizarProductoPendienteCliente = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
@@ -110,7 +108,7 @@ Public Class clsProducto_Pendiente_Cliente
         conPostgreSQL.openConection("")
 
         query = "UPDATE productos_pendientes_clientes "
-        query = query & "SET can_producto_pendiente_cliente = " & cantidad & " "
+        query = query & "SET can_producto_pendiente_cliente = " & cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query = query & "WHERE (id_producto_pendiente_cliente  = " & idProductoPendienteCliente & ")"
 
         actualizarCantidadProductoPendienteCliente = conPostgreSQL.actualizacion(query)
