@@ -24,11 +24,13 @@ Public Class clsProducto_Rubro
     End Sub
 
     ''' <summary>
-    ''' No id is sent, so the row gets whatever id the table assigns. CDbl parses and formats
-    ''' with the current culture. Empty or non-numeric text throws InvalidCastException before
+    ''' No id is sent, so the row gets whatever id the table assigns. CDbl parses with the
+    ''' current culture; the value is written with invariant culture. Empty or non-numeric text throws InvalidCastException before
     ''' the insert runs.
     ''' </summary>
     Public Function guardarRubro_Producto() As Boolean
+
+        Dim porcRubro As Double = CDbl(v_porc_precio_producto_rubro)
 
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
@@ -37,7 +39,7 @@ Public Class clsProducto_Rubro
         query += "(des_producto_rubro, "
         query += "porc_precio_producto_rubro) "
         query += "VALUES ('" & Replace(v_des_producto_rubro, "'", "''") & "', "
-        query += CDbl(v_porc_precio_producto_rubro) & ") "
+        query += porcRubro.ToString("R", CultureInfo.InvariantCulture) & ") "
 
         guardarRubro_Producto = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
@@ -102,12 +104,14 @@ Public Class clsProducto_Rubro
     ''' </summary>
     Public Function actualizarRubro_Producto(ByVal idRubroProducto As Long) As Boolean
 
+        Dim porcRubro As Double = CDbl(v_porc_precio_producto_rubro)
+
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
 
         query = "UPDATE productos_rubros "
         query += "SET des_producto_rubro = '" & Replace(v_des_producto_rubro, "'", "''") & "', "
-        query += "porc_precio_producto_rubro = " & CDbl(v_porc_precio_producto_rubro) & " "
+        query += "porc_precio_producto_rubro = " & porcRubro.ToString("R", CultureInfo.InvariantCulture) & " "
         query += "WHERE (id_producto_rubro = " & idRubroProducto & ")"
 
         actualizarRubro_Producto = conPostgreSQL.actualizacion(query)
