@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 
 ''' <summary>
 ''' One stock row per product and deposit. Values are held as strings: set them with the setters,
@@ -34,7 +35,6 @@ Public Class clsProducto_Stock
 
     Public Function guardarProductoStock() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_stocks "
         query &= "(stock_producto, "
@@ -42,10 +42,11 @@ Public Class clsProducto_Stock
         query &= "fk_id_producto) "
         ' CDbl and CLng throw on an empty string, so all three setters must be called after
         ' nuevoProductoStock.
-        query &= "VALUES (" & CDbl(v_stock_producto) & ", "
+        query &= "VALUES (" & CDbl(v_stock_producto).ToString(CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_producto_deposito) & ", "
         query &= CLng(v_fk_id_producto) & ") "
 
+        conPostgreSQL.openConection("")
         guardarProductoStock = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -123,6 +124,7 @@ Public Class clsProducto_Stock
         v_fk_id_producto_deposito = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto_deposito"))
         v_fk_id_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto"))
         v_des_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto"))
+        v_des_prodcuto_deposito = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto_deposito"))
 
     End Sub
 
@@ -183,9 +185,9 @@ Public Class clsProducto_Stock
 
         query = "UPDATE productos_stocks "
         If boolSuma = True Then
-            query &= "SET stock_producto = stock_producto + " & dblCantidad & " "
+            query &= "SET stock_producto = stock_producto + " & dblCantidad.ToString(CultureInfo.InvariantCulture) & " "
         Else
-            query &= "SET stock_producto = stock_producto - " & dblCantidad & " "
+            query &= "SET stock_producto = stock_producto - " & dblCantidad.ToString(CultureInfo.InvariantCulture) & " "
         End If
         ' Every row matching the product and deposit is changed. If no row matches, nothing
         ' changes and no row is created.
