@@ -44,19 +44,18 @@ Public Class clsProducto_Stock_Deposito
     Public Function guardarProductoStockDeposito() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         Me.query = "INSERT INTO productos_stock_depositos "
         Me.query += "(stock_minimo_deposito, "
         Me.query += "stock_ideal_deposito, "
         Me.query += "fk_id_producto_deposito, "
         Me.query += "fk_id_producto) "
         Me.query += "VALUES ("
-        Me.query += CDbl(Me.v_stock_minimo_deposito) & ", "
-        Me.query += CDbl(Me.v_stock_ideal_deposito) & ", "
+        Me.query += CDbl(Me.v_stock_minimo_deposito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += CDbl(Me.v_stock_ideal_deposito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += CLng(Me.v_fk_id_producto_deposito) & ", "
         Me.query += CLng(Me.v_fk_id_producto) & ") "
 
+        conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.insercion(Me.query)
 
         conPostgreSQL.closeConection()
@@ -98,13 +97,12 @@ Public Class clsProducto_Stock_Deposito
     Public Function actualizarProductoStockDeposito(ByVal idProductoStockDeposito As Long) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         Me.query = "UPDATE productos_stock_depositos "
-        Me.query += "SET stock_minimo_deposito  = " & CDbl(Me.v_stock_minimo_deposito) & ", "
-        Me.query += "stock_ideal_deposito  = " & CDbl(Me.v_stock_ideal_deposito) & ", "
+        Me.query += "SET stock_minimo_deposito  = " & CDbl(Me.v_stock_minimo_deposito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        Me.query += "stock_ideal_deposito  = " & CDbl(Me.v_stock_ideal_deposito).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         Me.query += "fk_id_producto_deposito = " & CLng(Me.v_fk_id_producto_deposito) & " "
         Me.query += "WHERE (id_producto_stock_deposito = " & idProductoStockDeposito & ")"
+        conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.actualizacion(Me.query)
 
         conPostgreSQL.closeConection()
