@@ -35,8 +35,6 @@ Public Class clsProducto_Tipo
     Public Function guardarTipo_Producto() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         Me.query = "INSERT INTO productos_tipos "
         Me.query += "(des_producto_tipo, "
         Me.query += "es_materia_prima, "
@@ -50,6 +48,8 @@ Public Class clsProducto_Tipo
         Me.query += CBool(Me.v_es_materia_prima) & ", "
         Me.query += CBool(Me.v_incluir_compras) & ", "
         Me.query += CBool(Me.v_incluir_ventas) & ") "
+
+        conPostgreSQL.openConection("")
 
         Dim resultado As Boolean = conPostgreSQL.insercion(Me.query)
 
@@ -89,14 +89,13 @@ Public Class clsProducto_Tipo
     Public Function actualizarTipo_Producto(ByVal idTipoProducto As Long) As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
 
-        conPostgreSQL.openConection("")
-
         Me.query = "UPDATE productos_tipos "
         Me.query += "SET des_producto_tipo = '" & Replace(Me.v_des_producto_tipo, "'", "''") & "', "
         Me.query += "es_materia_prima = " & CBool(Me.v_es_materia_prima) & ", "
         Me.query += "incluir_ventas = " & CBool(Me.v_incluir_ventas) & ", "
         Me.query += "incluir_compras = " & CBool(Me.v_incluir_compras) & " "
         Me.query += "WHERE (id_producto_tipo = " & idTipoProducto & ")"
+        conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.actualizacion(Me.query)
 
         conPostgreSQL.closeConection()
