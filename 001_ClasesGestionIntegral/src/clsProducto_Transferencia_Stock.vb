@@ -55,7 +55,6 @@ Public Class clsProducto_Transferencia_Stock
         ' Each call replaces the connection object held in conPostgreSQL, so any result another
         ' method left there is lost.
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_transferencias_stock "
         query += "(fec_producto_transferencia_stock, "
@@ -70,8 +69,8 @@ Public Class clsProducto_Transferencia_Stock
         ' already formatted. The other values are converted first, so non-numeric text throws here
         ' instead of reaching the SQL.
         query += "VALUES ('" + v_fec_producto_transferencia_stock + "', "
-        query += CStr(CDbl(v_can_producto_transferencia_stock)) + ", "
-        query += CStr(CDbl(v_costo_producto_transferencia_stock)) + ", "
+        query += CDbl(v_can_producto_transferencia_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) + ", "
+        query += CDbl(v_costo_producto_transferencia_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) + ", "
         ' CStr of a Boolean gives "True" or "False", which PostgreSQL reads as boolean keywords.
         ' CBool accepts those words or numeric text: "0" is False and any other number is True.
         query += CStr(CBool(v_es_ctacte)) + ", "
@@ -80,6 +79,7 @@ Public Class clsProducto_Transferencia_Stock
         query += CStr(CLng(v_fk_id_producto_deposito_origen)) + ", "
         query += CStr(CLng(v_fk_id_producto)) + ") "
 
+        conPostgreSQL.openConection("")
         guardarProductoTransferenciaStock = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -92,12 +92,11 @@ Public Class clsProducto_Transferencia_Stock
     Public Function actualizarProductoTransferenciaStock(ByVal idproducto_transferencia_stock As Long) As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE productos_transferencias_stock "
         query += "SET fec_producto_transferencia_stock = '" + v_fec_producto_transferencia_stock + "', "
-        query += "can_producto_transferencia_stock = " + CStr(CDbl(v_can_producto_transferencia_stock)) + ", "
-        query += "costo_producto_transferencia_stock = " + CStr(CDbl(v_costo_producto_transferencia_stock)) + ", "
+        query += "can_producto_transferencia_stock = " + CDbl(v_can_producto_transferencia_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) + ", "
+        query += "costo_producto_transferencia_stock = " + CDbl(v_costo_producto_transferencia_stock).ToString(System.Globalization.CultureInfo.InvariantCulture) + ", "
         query += "es_ctacte = " + CStr(CBool(v_es_ctacte)) + ", "
         query += "fk_id_operario = " + CStr(CLng(v_fk_id_operario)) + ", "
         query += "fk_id_producto_deposito_destino = " + CStr(CLng(v_fk_id_producto_deposito_destino)) + ", "
@@ -105,6 +104,7 @@ Public Class clsProducto_Transferencia_Stock
         query += "fk_id_producto = " + CStr(CLng(v_fk_id_producto)) + " "
         query += "WHERE (id_producto_transferencia_stock = " + CStr(idproducto_transferencia_stock) + ")"
 
+        conPostgreSQL.openConection("")
         actualizarProductoTransferenciaStock = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
