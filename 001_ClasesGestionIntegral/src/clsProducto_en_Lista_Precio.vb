@@ -47,7 +47,6 @@ Public Class clsProducto_en_Lista_Precio
 
     Public Function guardarProductoEnListaPrecio() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_en_listas_precios "
         query = query & "(fec_producto_en_lista_precio, "
@@ -61,8 +60,8 @@ Public Class clsProducto_en_Lista_Precio
         ' setfec_producto_en_lista_precio. If it was never set, it is the empty string from
         ' nuevoProductoEnListaPrecio.
         query = query & "VALUES ('" & v_fec_producto_en_lista_precio & "', "
-        query = query & CDbl(v_porc_producto_en_lista_precio) & ", "
-        query = query & CDbl(v_imp_producto_en_lista_precio) & ", "
+        query = query & CDbl(v_porc_producto_en_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_producto_en_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Single quotes are doubled so a description such as O'Brien stays inside one SQL string
         ' literal.
         query = query & "'" & Replace(v_des_producto_en_lista_precio, "'", "''") & "', "
@@ -74,6 +73,7 @@ Public Class clsProducto_en_Lista_Precio
 
         ' The insert result is taken before closing, so the caller gets it even though the
         ' connection is already closed.
+        conPostgreSQL.openConection("")
         Dim blnRetorno As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -121,18 +121,18 @@ Public Class clsProducto_en_Lista_Precio
 
     Public Sub actualizarProductoEnListaPrecio(ByVal idProductoEnListaPrecio As Long)
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE productos_en_listas_precios "
         query = query & "SET fec_producto_en_lista_precio  = '" & v_fec_producto_en_lista_precio & "', "
-        query = query & "porc_producto_en_lista_precio  = " & CDbl(v_porc_producto_en_lista_precio) & ", "
-        query = query & "imp_producto_en_lista_precio = " & CDbl(v_imp_producto_en_lista_precio) & ", "
+        query = query & "porc_producto_en_lista_precio  = " & CDbl(v_porc_producto_en_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & "imp_producto_en_lista_precio = " & CDbl(v_imp_producto_en_lista_precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "des_producto_en_lista_precio  = '" & Replace(v_des_producto_en_lista_precio, "'", "''") & "', "
         query = query & "fk_id_producto = " & CLng(v_fk_id_producto) & ", "
         query = query & "fk_id_lista_precio = " & CLng(v_fk_id_lista_precio) & ", "
         query = query & "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query = query & "WHERE (id_producto_en_lista_precio  = " & idProductoEnListaPrecio & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion((query))
         conPostgreSQL.closeConection()
     End Sub
@@ -152,7 +152,7 @@ Public Class clsProducto_en_Lista_Precio
         ' Matches on product and list, not on the entry id, so every row for that pair gets the
         ' new amount and the current time. The percentage and description are left unchanged.
         query = "UPDATE productos_en_listas_precios "
-        query = query & "SET imp_producto_en_lista_precio = " & dblImporte & ", "
+        query = query & "SET imp_producto_en_lista_precio = " & dblImporte.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & "fec_producto_en_lista_precio = '" & strFechaGrab & "' "
         query = query & "WHERE (fk_id_lista_precio = " & IDListaPrecio & ") "
         query = query & "AND (fk_id_producto = " & IDProducto & ") "
