@@ -44,7 +44,6 @@ Public Class clsProducto_en_Lista_Precio_Historico
     ''' </summary>
     Public Function guardarProductoEnListaPrecioHistorico() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_en_listas_precios_historicos "
         query &= "(fec_producto_en_lista_precio_historico, "
@@ -58,12 +57,13 @@ Public Class clsProducto_en_Lista_Precio_Historico
         query &= "VALUES ('" & v_fec_producto_en_lista_precio_historico & "', "
         ' CDbl and CLng run while the text is being built. Non-numeric text throws here, before
         ' any statement reaches the database.
-        query &= CDbl(v_porc_producto_en_lista_precio_historico) & ", "
-        query &= CDbl(v_imp_producto_en_lista_precio_historico) & ", "
+        query &= CDbl(v_porc_producto_en_lista_precio_historico).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= CDbl(v_imp_producto_en_lista_precio_historico).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_lista_precio) & ", "
         query &= CLng(v_fk_id_operario) & ", "
         query &= CLng(v_fk_id_producto) & ") "
 
+        conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -110,16 +110,16 @@ Public Class clsProducto_en_Lista_Precio_Historico
     ''' </summary>
     Public Sub actualizarProductoEnListaPrecioHistorico(ByVal idProductoEnListaPrecioHistorico As Long)
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "UPDATE productos_en_listas_precios_historicos "
         query &= "SET fec_producto_en_lista_precio_historico  = '" & v_fec_producto_en_lista_precio_historico & "', "
-        query &= "porc_producto_en_lista_precio_historico  = " & CDbl(v_porc_producto_en_lista_precio_historico) & ", "
-        query &= "imp_producto_en_lista_precio_historico = " & CDbl(v_imp_producto_en_lista_precio_historico) & ", "
+        query &= "porc_producto_en_lista_precio_historico  = " & CDbl(v_porc_producto_en_lista_precio_historico).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "imp_producto_en_lista_precio_historico = " & CDbl(v_imp_producto_en_lista_precio_historico).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_producto = " & CLng(v_fk_id_producto) & ", "
         query &= "fk_id_lista_precio = " & CLng(v_fk_id_lista_precio) & ", "
         query &= "fk_id_operario = " & CLng(v_fk_id_operario) & " "
         query &= "WHERE (id_producto_en_lista_precio_historico  = " & idProductoEnListaPrecioHistorico & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
     End Sub
@@ -135,7 +135,7 @@ Public Class clsProducto_en_Lista_Precio_Historico
         ' Same minute precision as the date setter, so dates written here and there compare alike.
         fNow = Format(Now, "yyyy-MM-dd HH:mm")
         query = "UPDATE productos_en_listas_precios_historicos "
-        query &= "SET imp_producto_en_lista_precio_historico = " & dblImporte & ", "
+        query &= "SET imp_producto_en_lista_precio_historico = " & dblImporte.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fec_producto_en_lista_precio_historico = '" & fNow & "' "
         query &= "WHERE (fk_id_lista_precio = " & IDListaPrecio & ") "
         query &= "AND (fk_id_producto = " & IDProducto & ") "
