@@ -32,7 +32,6 @@ Public Class clsProducto_x_Item_Comprobante_Venta
         ' Every method replaces the shared connection object with a new one and closes it
         ' before returning.
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        mdlClasesSistema.conPostgreSQL.openConection("")
 
         query = "INSERT INTO Productos_x_Items_Comprobantes_Ventas "
         query = query + "(fk_id_producto, "
@@ -47,6 +46,7 @@ Public Class clsProducto_x_Item_Comprobante_Venta
         End If
         query = query & CLng(v_fk_id_item_comprobante_venta) & ") "
 
+        mdlClasesSistema.conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -99,7 +99,7 @@ Public Class clsProducto_x_Item_Comprobante_Venta
         v_fk_id_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto"))
         v_fk_id_item_comprobante_venta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_item_comprobante_venta"))
         v_des_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto"))
-        v_fk_id_pedido = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_pedido"))
+        v_fk_id_pedido = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("fk_id_pedido"))
 
     End Sub
 
@@ -112,13 +112,13 @@ Public Class clsProducto_x_Item_Comprobante_Venta
         query = query + "p.id_producto, "
         query = query + "p.cod_producto, "
         query = query + "p.des_producto "
-        ' With || in PostgreSQL, a NULL pre_producto turns the whole description NULL. The
-        ' alias keeps the column name des_producto in both branches.
+        ' A NULL pre_producto is read as an empty string. The alias keeps the column name
+        ' des_producto in both branches.
         If mostrarPresentacion Then
             query = query + " || "
             query = query + "' '"
             query = query + " || "
-            query = query + "p.pre_producto AS des_producto "
+            query = query + "COALESCE(p.pre_producto, '') AS des_producto "
         End If
         query = query + "FROM Productos_x_Items_Comprobantes_Ventas AS picv, "
         query = query + "Productos AS p "
@@ -316,16 +316,16 @@ Public Class clsProducto_x_Item_Comprobante_Venta
         query = query + "((icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.imp_neto_item_comprobante_venta)) / 100)) "
         query = query + "/ 100)) "
         query = query + "As ""Neto"", "
-        ' Total is the summed Neto plus the summed VAT on it. Example: Neto 115.5 with VAT 21
+        ' Total is the Neto plus the VAT on it. Example: Neto 115.5 with VAT 21
         ' gives 115.5 + 24.255 = 139.755. Lines of one invoice with equal quantity and Neto
-        ' fall into one group, so Total adds them all while Neto shows one.
-        query = query + "SUM(((icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.imp_neto_item_comprobante_venta)) / 100)) "
+        ' fall into one group, so Total averages them to show one unit, like Neto.
+        query = query + "AVG(((icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.imp_neto_item_comprobante_venta)) / 100)) "
         query = query + "+ "
         query = query + "(cv.porc_desc_comprobante_venta * "
         query = query + "((icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.imp_neto_item_comprobante_venta)) / 100)) "
         query = query + "/ 100) ) "
         query = query + "+ "
-        query = query + "SUM(icv.porc_iva_item_comprobante_venta * "
+        query = query + "AVG(icv.porc_iva_item_comprobante_venta * "
         query = query + "(((icv.imp_neto_item_comprobante_venta) + ((icv.porc_desc_item_comprobante_venta * (icv.imp_neto_item_comprobante_venta)) / 100)) "
         query = query + "+ "
         query = query + "(cv.porc_desc_comprobante_venta * "
