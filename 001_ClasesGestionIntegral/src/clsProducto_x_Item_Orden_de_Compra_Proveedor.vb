@@ -30,14 +30,14 @@ Public Class clsProducto_x_Item_Orden_de_Compra_Proveedor
     ''' </summary>
     Public Function guardarProducto_x_Item_Orden_de_Compra_Proveedor() As Boolean
 
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Productos_x_Items_Ordenes_de_Compras_Proveedores "
         query = query + "(fk_id_producto, "
         query = query + "fk_id_item_orden_de_compra_proveedor) "
         query = query + "VALUES (" & CLng(v_fk_id_producto) & ", "
         query = query & CLng(v_fk_id_item_orden_de_compra_proveedor) & ") "
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarProducto_x_Item_Orden_de_Compra_Proveedor = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
