@@ -48,14 +48,14 @@ Public Class clsProducto_x_Item_Pedido
     ''' by nuevoProducto_x_Item_Pedido.
     ''' </summary>
     Public Function guardarProducto_x_Item_Pedido() As Boolean
-        mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        mdlClasesSistema.conPostgreSQL.openConection("")
-
         query = "INSERT INTO Productos_x_Items_Pedidos "
         query += "(fk_id_producto, "
         query += "fk_id_item_pedido) "
         query += "VALUES (" & CLng(v_fk_id_producto) & ", "
         query += CLng(v_fk_id_item_pedido) & ") "
+
+        mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
+        mdlClasesSistema.conPostgreSQL.openConection("")
 
         Dim i As Boolean = mdlClasesSistema.conPostgreSQL.insercion(query)
 
@@ -122,12 +122,12 @@ Public Class clsProducto_x_Item_Pedido
         query += "p.cod_producto, "
         query += "p.des_producto "
         ' The concatenation keeps the alias des_producto, so the same getCampo call reads it
-        ' either way. In PostgreSQL a NULL pre_producto makes the whole description NULL.
+        ' either way. A NULL pre_producto is read as an empty string.
         If mostrarPresentacion Then
             query += " || "
             query += "' '"
             query += " || "
-            query += "p.pre_producto AS des_producto "
+            query += "COALESCE(p.pre_producto, '') AS des_producto "
         End If
         query += "FROM Productos_x_Items_Pedidos AS pip, "
         query += "Productos AS p "
