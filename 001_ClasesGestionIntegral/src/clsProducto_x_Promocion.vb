@@ -53,9 +53,6 @@ Public Class clsProducto_x_Promocion
 
     Public Function guardarProducto_x_Promocion() As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO productos_x_promociones "
 
         query &= "(can_producto_x_promocion, "
@@ -65,13 +62,16 @@ Public Class clsProducto_x_Promocion
         query &= "fk_id_producto) "
 
         ' CDbl and CLng throw on empty or non-numeric text, so all four numeric setters must be
-        ' called after nuevaProducto_x_Promocion. CStr writes the current culture's decimal
-        ' separator, so the statement expects a culture that uses a dot.
-        query &= "VALUES (" & CStr(CDbl(v_can_producto_x_promocion)) & ", "
+        ' called after nuevaProducto_x_Promocion. The numbers are written with a dot as decimal
+        ' separator, whatever the current culture.
+        query &= "VALUES (" & CDbl(v_can_producto_x_promocion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "'" & Replace(v_obs_producto_x_promocion, "'", "''") & "', "
-        query &= CStr(CDbl(v_imp_neto_producto_x_promocion)) & ", "
+        query &= CDbl(v_imp_neto_producto_x_promocion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CStr(CLng(v_fk_id_promocion)) & ", "
         query &= CStr(CLng(v_fk_id_producto)) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         guardarProducto_x_Promocion = conPostgreSQL.insercion(query)
 
@@ -84,18 +84,18 @@ Public Class clsProducto_x_Promocion
     ''' </summary>
     Public Function actualizarProducto_x_Promocion(ByVal idProducto_x_Promocion As Long) As Boolean
 
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "UPDATE productos_x_promociones "
 
-        query &= "SET can_producto_x_promocion = " & CStr(CDbl(v_can_producto_x_promocion)) & ", "
-        query &= "imp_neto_producto_x_promocion = " & CStr(CDbl(v_imp_neto_producto_x_promocion)) & ", "
+        query &= "SET can_producto_x_promocion = " & CDbl(v_can_producto_x_promocion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query &= "imp_neto_producto_x_promocion = " & CDbl(v_imp_neto_producto_x_promocion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "obs_producto_x_promocion = '" & Replace(v_obs_producto_x_promocion, "'", "''") & "', "
         query &= "fk_id_producto = " & CStr(CLng(v_fk_id_producto)) & ", "
         query &= "fk_id_promocion = " & CStr(CLng(v_fk_id_promocion)) & " "
 
         query &= "WHERE (id_producto_x_promocion  = " & CStr(idProducto_x_Promocion) & ")"
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         actualizarProducto_x_Promocion = conPostgreSQL.actualizacion(query)
 
@@ -231,6 +231,7 @@ Public Class clsProducto_x_Promocion
         v_fk_id_producto = CStr(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto")))
         v_fk_id_promocion = CStr(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_promocion")))
         v_des_producto = CStr(util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto")))
+        v_des_promocion = CStr(util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_promocion")))
         v_obs_producto_x_promocion = CStr(util.obtenerValorNoNulo(conPostgreSQL.getCampo("obs_producto_x_promocion")))
 
     End Sub
