@@ -56,10 +56,11 @@ Partial Public Class clsProductos
         strUbicacion = Replace(Replace(strUbicacion, "\", "\\"), "'", "''")
         strPresentacion = Replace(Replace(strPresentacion, "\", "\\"), "'", "''")
 
-        ' The connection is opened before the query text is built and closed only after the
-        ' DataSet is returned by consultas_DataSet.
+        ' The connection is opened before the query text is built and closed once the query has
+        ' run or failed.
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
 
         query = "SELECT p.id_producto AS ""ID"", "
@@ -68,6 +69,12 @@ Partial Public Class clsProductos
 
         query += "p.des_producto AS ""Detalle"", "
 
+        ' A rounding type other than these six turns rounding off.
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+            Case Else
+                boolRedondea = False
+        End Select
         ' The CEIL( and CAST( opened here are closed by the text appended in the rounding Select
         ' Case below. Both blocks must stay in step, or the SQL will not parse.
         If boolRedondea = True Then
@@ -531,7 +538,7 @@ Partial Public Class clsProductos
                 query += "or (TO_ASCII(pr.des_producto_rubro, 'LATIN1') ILIKE E'" & Filtro & "')) "
 
             End If
-            If Filtro1 <> "" Then
+            If Filtro <> "" And Filtro1 <> "" Then
                 Filtro1 = "%" & Filtro1 & "%"
                 query += "OR ((TO_ASCII(p.des_producto, 'LATIN1') ILIKE E'" & Filtro1 & "') "
                 query += "or (TO_ASCII(p.cod_producto, 'LATIN1') ILIKE E'" & Filtro1 & "') "
@@ -656,9 +663,11 @@ Partial Public Class clsProductos
 
 
         Dim dtsProductos As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
 
         Return dtsProductos
+        Finally
+        conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
