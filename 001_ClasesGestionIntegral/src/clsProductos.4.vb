@@ -16,7 +16,7 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-
+        Try
 
         query = "SELECT p.id_producto AS ""ID"", "
         query += "p.cod_producto AS ""Código"", "
@@ -494,7 +494,9 @@ Partial Public Class clsProductos
         query += "ORDER BY p.des_producto "
 
         getProductosEnDepositoATransferir_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -507,7 +509,7 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-
+        Try
         ' CDate reads the text with the current culture and throws InvalidCastException if it is
         ' not a date. The result is the end of that day, in yyyy-MM-dd 23:59:59 form.
         If strHastaFecha <> "" Then
@@ -582,7 +584,9 @@ Partial Public Class clsProductos
         query += "ORDER BY p.des_producto "
 
         getProductosEnDepositos_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
