@@ -132,10 +132,11 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' Detalle is description, " - ", code or EAN, then optionally " " and presentation. For
-        ' example, "Tornillo", "T10" and "x100" give "Tornillo - T10 x100". In PostgreSQL, || with
-        ' a NULL operand yields NULL, so a NULL EAN or presentation makes the whole Detalle NULL.
+        ' example, "Tornillo", "T10" and "x100" give "Tornillo - T10 x100". A NULL EAN or
+        ' presentation counts as empty text.
         query = "SELECT "
         query &= "p.id_producto AS ""ID"", "
         query &= "p.cod_producto AS ""Código"", "
@@ -147,13 +148,13 @@ Partial Public Class clsProductos
             query &= "p.cod_producto "
         Else
             query &= " || "
-            query &= "p.ean_producto "
+            query &= "COALESCE(p.ean_producto, '') "
         End If
         If mostrarPresentacion = True Then
             query &= " || "
             query &= "' '"
             query &= " || "
-            query &= "p.pre_producto "
+            query &= "COALESCE(p.pre_producto, '') "
         End If
         query &= "AS ""Detalle"", "
         ' DetalleCodigoDescripcion puts the code first. The same example gives "T10 - Tornillo".
@@ -222,9 +223,10 @@ Partial Public Class clsProductos
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return ds
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -406,6 +408,7 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' An empty string means no date condition, so every movement counts. Otherwise CDate
         ' parses the text with the current culture and throws InvalidCastException if it cannot.
@@ -553,9 +556,10 @@ Partial Public Class clsProductos
             dblImporte = 0
         End If
 
-        conPostgreSQL.closeConection()
-
         Return dblImporte
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -563,6 +567,7 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' 23:59:59 makes the whole given day count. A movement stamped with fractional seconds
         ' after 23:59:59 on that day falls outside the cutoff.
@@ -706,9 +711,10 @@ Partial Public Class clsProductos
             dblImporte = 0
         End If
 
-        conPostgreSQL.closeConection()
-
         Return dblImporte
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -730,7 +736,7 @@ Partial Public Class clsProductos
         ' inside the literal.
         query &= "AND p.cod_comparativa = '" & Replace(strCodigoComparativa, "'", "''") & "' "
         query &= "AND p.incluir_en_comparativa = True "
-        query &= "AND p.discontinuado = True "
+        query &= "AND p.discontinuado = False "
         query &= "ORDER BY pro.raz_soc_proveedor "
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
