@@ -11,6 +11,7 @@ Partial Public Class clsProductos
         Dim Dataset As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         ' Assigning instead of appending resets the class-level query field at each call.
         query = "SELECT "
         query = query & "p.id_producto AS ""ID"", "
@@ -254,7 +255,9 @@ Partial Public Class clsProductos
         ' Rows are sorted by product description.
         query = query & "ORDER BY p.des_producto "
         Dataset = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         Return Dataset
     End Function
     ''' <summary>
@@ -266,6 +269,7 @@ Partial Public Class clsProductos
         Dim Dataset As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query = query & "p.id_producto AS ""ID"", "
         query = query & "p.cod_producto AS ""Código"", "
@@ -385,7 +389,9 @@ Partial Public Class clsProductos
         End If
         query = query & "ORDER BY p.des_producto "
         Dataset = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         Return Dataset
     End Function
 End Class
