@@ -33,6 +33,7 @@ Partial Public Class clsProductos
 
         ' Both openings must be added together with the closing text in the Select below. Adding
         ' one without the other breaks the parentheses.
+        If boolRedondea AndAlso Array.IndexOf(New String() {"Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"}, strTipoRedondeo) < 0 Then boolRedondea = False
         If boolRedondea Then query &= "CEIL("
         If boolRedondea Then query &= "CAST("
 
@@ -145,9 +146,9 @@ Partial Public Class clsProductos
             End If
         End If
 
-        ' CEIL(CAST( is already open from above, and only these six labels close it. With
-        ' boolRedondea set, strTipoRedondeo must match one of them exactly, or the SQL is left
-        ' unbalanced. Every case rounds up, never to nearest. For example, 1677.06 becomes 1677.1
+        ' CEIL(CAST( is already open from above, and only these six labels close it. Any other
+        ' strTipoRedondeo turns boolRedondea off above, so nothing is opened or closed. Every
+        ' case rounds up, never to nearest. For example, 1677.06 becomes 1677.1
         ' with "Centecimal", and 1386 becomes 1390 with steps of 5 or 10 and 1400 with steps of 50
         ' or 100.
         If boolRedondea Then
