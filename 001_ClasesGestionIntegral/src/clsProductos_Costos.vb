@@ -71,6 +71,12 @@ Public Class clsProductos_Costos
         query &= "0.0 AS ""% Variación"", "
         query &= "0.0 AS ""Costo Nuevo"", "
         query &= "'' AS ""Fecha Costo Nuevo"", "
+        ' A rounding type other than these six turns rounding off.
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+            Case Else
+                boolRedondea = False
+        End Select
         ' CEIL( and CAST( are opened here and only closed by the rounding cases below. So
         ' everything in between, p.imp_tributo included, is rounded as one amount.
         If boolRedondea Then
@@ -319,9 +325,8 @@ Public Class clsProductos_Costos
         End If
 
 
-        ' This Select closes the CEIL( and CAST( opened before the price, so whenever boolRedondea
-        ' is True, strTipoRedondeo must match one of these cases exactly as written. Any other
-        ' value leaves both parentheses open and the statement fails. Each case rounds up to the
+        ' This Select closes the CEIL( and CAST( opened before the price; any other
+        ' strTipoRedondeo turned boolRedondea off there. Each case rounds up to the
         ' next step. With "Enteros de 5 en 5", 123.40 becomes CEIL(24.68) * 5 = 125. With
         ' "Centecimal", 12.34 becomes CEIL(123.4) * 0.10 = 12.40. "Decimal" rounds up to the next
         ' whole unit, so 12.34 becomes 13.
@@ -407,14 +412,14 @@ Public Class clsProductos_Costos
     ''' limited to products with a cost entry between fechaDesde and fechaHasta.
     ''' </summary>
     Public Function getProductosCostosVariacion_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, Optional ByVal idRubro As Long = 0, Optional ByVal idMarca As Long = 0, Optional ByVal Filtro As String = "", Optional ByVal boolRedondea As Boolean = False, Optional ByVal boolUtilizaPorcentajeProducto As Boolean = False, Optional ByVal boolUtilizaPorcentajeIVA As Boolean = True, Optional ByVal boolIncluyeTributoPrecio As Boolean = False, Optional ByVal strTipoRedondeo As String = "", Optional ByVal IDListaPrecio As Long = 0, Optional ByVal boolUtilizaImporteManual As Boolean = False) As System.Data.DataSet
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         ' CDate parses with the current culture and throws on text it cannot read as a date. Each
         ' day is widened to 00:00:00 through 23:59:59 so that BETWEEN takes both days whole. The
         ' same date for desde and hasta covers that one day.
         fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         query = "SELECT p.id_producto AS ""ID"", "
         ' This column is the constant False for every row.
@@ -427,6 +432,12 @@ Public Class clsProductos_Costos
         query &= "0.0 AS ""% Variación"", "
         query &= "0.0 AS ""Costo Nuevo"", "
         query &= "'' AS ""Fecha Costo Nuevo"", "
+        ' A rounding type other than these six turns rounding off.
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+            Case Else
+                boolRedondea = False
+        End Select
         If boolRedondea Then
             query &= "CEIL("
         End If
@@ -736,11 +747,11 @@ Public Class clsProductos_Costos
     ''' range, without a sale price.
     ''' </summary>
     Public Function getProductosCostosVariacionOLD_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, Optional ByVal idRubro As Long = 0, Optional ByVal idMarca As Long = 0, Optional ByVal Filtro As String = "") As System.Data.DataSet
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         query = "SELECT p.id_producto AS ""ID"", "
 
@@ -822,11 +833,11 @@ Public Class clsProductos_Costos
     End Function
 
     Public Function getProductosCostosComparativaVariacion_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, Optional ByVal idRubro As Long = 0, Optional ByVal idMarca As Long = 0, Optional ByVal Filtro As String = "") As System.Data.DataSet
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
         fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         query = "SELECT p.id_producto AS ""ID"", "
 
