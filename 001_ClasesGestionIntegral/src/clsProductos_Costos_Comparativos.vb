@@ -55,6 +55,11 @@ Public Class clsProductos_Costos_Comparativos
     ''' record in the date range. A rubro or marca of 0 means no filter on it.
     ''' </summary>
     Public Function getProductosCostosComparativosVariacion_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, Optional ByVal idRubro As Long = 0, Optional ByVal idMarca As Long = 0) As DataSet
+        ' CDate reads the text with the current culture and throws if it cannot parse it. The
+        ' range runs from 00:00:00 of the first day to 23:59:59 of the last, so both days are
+        ' included; a time after 23:59:59 with fractional seconds falls outside.
+        fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
+        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -84,11 +89,6 @@ Public Class clsProductos_Costos_Comparativos
         End If
         query &= "AND p.id_producto IN "
         query &= "(SELECT DISTINCT pcc.fk_id_producto FROM Productos_Costos_Comparativos pcc "
-        ' CDate reads the text with the current culture and throws if it cannot parse it. The
-        ' range runs from 00:00:00 of the first day to 23:59:59 of the last, so both days are
-        ' included; a time after 23:59:59 with fractional seconds falls outside.
-        fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
         query &= "WHERE pcc.fec_producto_costo_comparativo BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
 
         getProductosCostosComparativosVariacion_DataSet = conPostgreSQL.consultas_DataSet(query)
