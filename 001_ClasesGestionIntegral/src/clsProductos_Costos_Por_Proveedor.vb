@@ -137,8 +137,13 @@ Public Class clsProductos_Costos_Por_Proveedor
         ' the added times make both end days fully included.
         If fechaDesde <> "" And fechaHasta <> "" Then
             ' PostgreSQL reads yyyy-MM-dd regardless of its DateStyle setting.
-            fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
-            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Try
+                fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Catch
+                mdlClasesSistema.conPostgreSQL.closeConection()
+                Throw
+            End Try
 
             query += "AND (pcpp.fec_vig_producto_costo_por_proveedor BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
