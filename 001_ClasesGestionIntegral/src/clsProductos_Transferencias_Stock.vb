@@ -195,13 +195,13 @@ Public Class clsProductos_Transferencias_Stock
             query += "AND pts.fk_id_producto_deposito_origen = " + CStr(FiltroIDDepositoOrigen) + " "
         End If
 
-        ' Strict > against midnight means a transfer stamped exactly 00:00:00 on fechaDesde is not
-        ' listed, while the rest of that day is. With
-        ' traerCantidadProductosTransferenciasStock_HastaFecha on the same date, that row appears
-        ' in neither result.
+        ' >= against midnight lists every transfer from 00:00:00 on fechaDesde onward, including
+        ' one stamped exactly at midnight. With
+        ' traerCantidadProductosTransferenciasStock_HastaFecha on the same date, each row appears
+        ' in exactly one result.
         If fechaDesde <> "" Then
             fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") + " 00:00:00"
-            query += "AND (pts.fec_producto_transferencia_stock > '" + fechaDesde + "') "
+            query += "AND (pts.fec_producto_transferencia_stock >= '" + fechaDesde + "') "
         End If
 
         query += "ORDER BY pts.fec_producto_transferencia_stock"
