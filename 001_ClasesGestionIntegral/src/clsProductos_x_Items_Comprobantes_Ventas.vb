@@ -715,6 +715,7 @@ Public Class clsProductos_x_Items_Comprobantes_Ventas
         query &= "And cv.fk_id_cliente = c.id_cliente "
         query &= "And icv.fk_id_comprobante_venta = cv.id_comprobante_venta "
         query &= "And icv.id_item_comprobante_venta = picv.fk_id_item_comprobante_venta "
+        query &= "AND cv.estado_comprobante_venta = 'activo' "
         If esCtaCte <> "" Then
             query &= "AND tcv.es_ctacte = " & CBool(esCtaCte) & " "
         End If
