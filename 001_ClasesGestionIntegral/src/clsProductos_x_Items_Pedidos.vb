@@ -49,6 +49,7 @@ Public Class clsProductos_x_Items_Pedidos
                                                   , Optional ByVal nroSuc As Long = 0) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query += "p.id_producto AS ""ID"", "
         query += "p.cod_producto AS ""Código"", "
@@ -130,7 +131,9 @@ Public Class clsProductos_x_Items_Pedidos
         query += "p.costo_comparativa "
         query += "ORDER BY p.cod_producto "
         getProductosEnPedidos_DataSet = conPostgreSQL.consultas_DataSet(query)
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -140,6 +143,7 @@ Public Class clsProductos_x_Items_Pedidos
     Public Function traerCantidadPedidaPorProducto(ByVal fechaDesde As String, ByVal fechaHasta As String, ByVal IDProducto As Long, Optional ByVal IDCliente As Long = 0, Optional ByVal IDClienteDomicilio As Long = 0) As Double
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query += "SUM(ip.can_item_pedido) AS ""Cantidad"" "
         query += "FROM Productos_x_Items_Pedidos AS pip, "
@@ -171,7 +175,9 @@ Public Class clsProductos_x_Items_Pedidos
         Else
             traerCantidadPedidaPorProducto = 0
         End If
+        Finally
         conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_producto_x_item_pedido() As Long
