@@ -54,6 +54,7 @@ Public Class clsPromociones
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
+        Try
         query = "SELECT "
         query &= "p.id_promocion AS ""ID"", "
         query &= "p.ini_promocion AS ""Inicio"", "
@@ -63,11 +64,10 @@ Public Class clsPromociones
         query &= "SUM(pp.can_producto_x_promocion * pp.imp_neto_producto_x_promocion) AS ""$ Total"", "
         query &= "o.des_operario AS ""Usuario"", "
         query &= "p.obs_promocion AS ""Obs."" "
-        query &= "FROM promociones AS p, "
-        query &= "productos_x_promociones AS pp, "
+        query &= "FROM promociones AS p "
+        query &= "LEFT JOIN productos_x_promociones AS pp ON pp.fk_id_promocion = p.id_promocion, "
         query &= "operarios AS o "
         query &= "WHERE p.fk_id_operario = o.id_operario "
-        query &= "AND pp.fk_id_promocion = p.id_promocion "
 
         If strFiltro <> "" Then
             ' % on both sides matches the text anywhere. ILIKE ignores case, and a % or _ typed by
@@ -104,7 +104,9 @@ Public Class clsPromociones
 
         getPromociones_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
