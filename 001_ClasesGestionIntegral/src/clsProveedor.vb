@@ -1,4 +1,5 @@
 Imports ClasesConexionGestionIntegral
+Imports System.Globalization
 
 ''' <summary>
 ''' Clase de proveedores para el manejo de proveedores.
@@ -142,6 +143,7 @@ Public Class clsProveedor
         ' connection stays open between calls.
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "INSERT INTO proveedores "
         query &= "(cuit_proveedor, "
@@ -224,12 +226,12 @@ Public Class clsProveedor
         query &= "" & CBool(v_incluir_en_reportes_de_deudas) & ", "
         query &= "" & CBool(v_incluir_deuda_en_situacion) & ", "
         query &= "" & CBool(v_genera_retencion_ganancia) & ", "
-        query &= "" & CDbl(v_porcentaje_descuento_pago_termino) & ", "
-        query &= "" & CDbl(v_porc_bon_1_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_2_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_3_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_4_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_total_escalonado_proveedor) & ", "
+        query &= "" & CDbl(v_porcentaje_descuento_pago_termino).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_1_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_2_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_3_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_4_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_total_escalonado_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
         query &= "" & CLng(v_fk_id_tipo_comprobante_compra) & ", "
         query &= "" & CLng(v_fk_id_transporte) & ", "
         query &= "" & CLng(v_fk_id_plan_de_cuenta) & ", "
@@ -242,12 +244,15 @@ Public Class clsProveedor
 
         ' The connection is closed after insercion, whatever its result.
         guardarProveedor = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function guardarProveedorConID(IDProv As Long) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' This column list leaves out cbu_proveedor, cbu_tit_proveedor, cbu_doc_proveedor and
         ' incluir_deuda_en_situacion. A row inserted here does not take those fields from this
@@ -323,12 +328,12 @@ Public Class clsProveedor
         query &= "" & CBool(v_es_activo) & ", "
         query &= "" & CBool(v_incluir_en_reportes_de_deudas) & ", "
         query &= "" & CBool(v_genera_retencion_ganancia) & ", "
-        query &= "" & CDbl(v_porcentaje_descuento_pago_termino) & ", "
-        query &= "" & CDbl(v_porc_bon_1_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_2_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_3_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_4_proveedor) & ", "
-        query &= "" & CDbl(v_porc_bon_total_escalonado_proveedor) & ", "
+        query &= "" & CDbl(v_porcentaje_descuento_pago_termino).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_1_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_2_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_3_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_4_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "" & CDbl(v_porc_bon_total_escalonado_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
         query &= "" & CLng(v_fk_id_tipo_comprobante_compra) & ", "
         query &= "" & CLng(v_fk_id_transporte) & ", "
         query &= "" & CLng(v_fk_id_plan_de_cuenta) & ", "
@@ -341,7 +346,9 @@ Public Class clsProveedor
 
         ' The connection is closed after insercion, whatever its result.
         guardarProveedorConID = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
@@ -575,6 +582,7 @@ Public Class clsProveedor
     Public Sub actualizarProveedor(idProveedor As Long)
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "UPDATE proveedores "
         query &= "SET cuit_proveedor = '" & sqlTexto(v_cuit_proveedor) & "', "
@@ -600,12 +608,12 @@ Public Class clsProveedor
         query &= "incluir_en_reportes_de_deudas = " & CBool(v_incluir_en_reportes_de_deudas) & ", "
         query &= "incluir_deuda_en_situacion = " & CBool(v_incluir_deuda_en_situacion) & ", "
         query &= "genera_retencion_ganancia = " & CBool(v_genera_retencion_ganancia) & ", "
-        query &= "porcentaje_descuento_pago_termino = " & CDbl(v_porcentaje_descuento_pago_termino) & ", "
-        query &= "porc_bon_1_proveedor = " & CDbl(v_porc_bon_1_proveedor) & ", "
-        query &= "porc_bon_2_proveedor = " & CDbl(v_porc_bon_2_proveedor) & ", "
-        query &= "porc_bon_3_proveedor = " & CDbl(v_porc_bon_3_proveedor) & ", "
-        query &= "porc_bon_4_proveedor = " & CDbl(v_porc_bon_4_proveedor) & ", "
-        query &= "porc_bon_total_escalonado_proveedor = " & CDbl(v_porc_bon_total_escalonado_proveedor) & ", "
+        query &= "porcentaje_descuento_pago_termino = " & CDbl(v_porcentaje_descuento_pago_termino).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "porc_bon_1_proveedor = " & CDbl(v_porc_bon_1_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "porc_bon_2_proveedor = " & CDbl(v_porc_bon_2_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "porc_bon_3_proveedor = " & CDbl(v_porc_bon_3_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "porc_bon_4_proveedor = " & CDbl(v_porc_bon_4_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
+        query &= "porc_bon_total_escalonado_proveedor = " & CDbl(v_porc_bon_total_escalonado_proveedor).ToString(CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_transporte = " & CLng(v_fk_id_transporte) & ", "
         query &= "fk_id_tipo_documento = " & CLng(v_fk_id_tipo_documento) & ", "
         query &= "fk_id_proveedor_viajante = " & CLng(v_fk_id_proveedor_viajante) & ", "
@@ -628,20 +636,22 @@ Public Class clsProveedor
 
         ' The result of actualizacion is not returned by this Sub.
         conPostgreSQL.actualizacion(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Sub
 
     ''' <summary>
     ''' Updates only the stepped total discount and leaves every other column untouched. The Double
-    ''' is concatenated as it is.
+    ''' is written with a period as the decimal separator.
     ''' </summary>
     Public Function actualizarProveedorporc_bon_total_escalonado_proveedor(idProveedor As Long, porc_bon_total_escalonado_proveedor As Double) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
         query = "UPDATE proveedores "
-        query &= "SET porc_bon_total_escalonado_proveedor = " & porc_bon_total_escalonado_proveedor & " "
+        query &= "SET porc_bon_total_escalonado_proveedor = " & porc_bon_total_escalonado_proveedor.ToString(CultureInfo.InvariantCulture) & " "
         query &= "WHERE (id_proveedor = " & idProveedor & ")"
 
         ' Returns the result of actualizacion.
