@@ -37,6 +37,7 @@ Public Class clsProveedores
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
 
+        Try
         ' Quoted aliases keep their case, spaces, dots and accents, and they become the
         ' DataSet column names.
         query = "SELECT p.id_proveedor AS ""ID"", "
@@ -157,9 +158,10 @@ Public Class clsProveedores
         Dim DSProveedores As DataSet
         DSProveedores = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return DSProveedores
+        Finally
+        conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
