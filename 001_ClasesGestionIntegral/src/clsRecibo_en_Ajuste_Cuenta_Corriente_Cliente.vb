@@ -32,7 +32,6 @@ Public Class clsRecibo_en_Ajuste_Cuenta_Corriente_Cliente
     Public Function guardarRecibo_en_Ajuste_Cuenta_Corriente_Cliente() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         ' The id column is left out of the insert, so this object's id is not used when
         ' saving.
@@ -44,9 +43,10 @@ Public Class clsRecibo_en_Ajuste_Cuenta_Corriente_Cliente
         ' nuevoRecibo_en_Ajuste_Cuenta_Corriente_Cliente, throws InvalidCastException before
         ' the insert is sent.
         query = query & "VALUES (" & CLng(v_fk_id_recibo) & ", "
-        query = query & CDbl(v_imp_recibo_en_ajuste_cuenta_corriente_cliente) & ", "
+        query = query & CDbl(v_imp_recibo_en_ajuste_cuenta_corriente_cliente).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_ajuste_cuenta_corriente_cliente) & ") "
 
+        conPostgreSQL.openConection("")
         guardarRecibo_en_Ajuste_Cuenta_Corriente_Cliente = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
