@@ -35,15 +35,18 @@ Public Class clsRegimen_Especial_x_Comprobante_Compra
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
 
-        query = "INSERT INTO regimenes_especiales_x_comprobantes_compras "
-        query += "(imp_regimen_especial_x_comprobante_compra, "
-        query += "fk_id_comprobante_compra, "
-        query += "fk_id_regimen_especial) "
-        query += "VALUES (" & CDbl(v_imp_regimen_especial_x_comprobante_compra) & ", "
-        query += CLng(v_fk_id_comprobante_compra) & ", "
-        query += CLng(v_fk_id_regimen_especial) & ") "
-        guardarRegimen_Especial_x_Comprobante_Compra = conPostgreSQL.insercion(query)
-        conPostgreSQL.closeConection()
+        Try
+            query = "INSERT INTO regimenes_especiales_x_comprobantes_compras "
+            query += "(imp_regimen_especial_x_comprobante_compra, "
+            query += "fk_id_comprobante_compra, "
+            query += "fk_id_regimen_especial) "
+            query += "VALUES (" & CDbl(v_imp_regimen_especial_x_comprobante_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+            query += CLng(v_fk_id_comprobante_compra) & ", "
+            query += CLng(v_fk_id_regimen_especial) & ") "
+            guardarRegimen_Especial_x_Comprobante_Compra = conPostgreSQL.insercion(query)
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Function getMensajedeError() As String
