@@ -52,7 +52,6 @@ Public Class clsRemito_Compra
         Dim banRes As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         '---------------------------------------------------------------------------------------------
         ' Guardamos el Remito_Compra
@@ -83,6 +82,7 @@ Public Class clsRemito_Compra
         query = query & CLng(v_fk_id_proveedor) & ") "
         '---------------------------------------------------------------------------------------------
 
+        conPostgreSQL.openConection("")
         banRes = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -184,7 +184,6 @@ Public Class clsRemito_Compra
         Dim banRes As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         '--------------------------------------------------------------------------
         ' Actualizamos el Remito_Compra
@@ -199,6 +198,7 @@ Public Class clsRemito_Compra
         query = query & "WHERE (id_remito_compra = " & IDRemitoCompra & ")"
         '--------------------------------------------------------------------------
 
+        conPostgreSQL.openConection("")
         banRes = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
 
