@@ -78,7 +78,6 @@ Public Class clsRemito_Transito
     Public Function guardarRemito_Transito() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Remitos_Transito "
         query = query & "(fec_remito_transito, "
@@ -127,13 +126,14 @@ Public Class clsRemito_Transito
             query = query & "null, "
         End If
 
-        query = query & CDbl(v_valor_declarado) & ", "
-        query = query & CDbl(v_cantidad_bultos) & ", "
+        query = query & CDbl(v_valor_declarado).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_cantidad_bultos).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CBool(v_es_ingreso) & ", "
         query = query & CLng(v_fk_id_operario) & ") "
 
         ' The returned Boolean is what insercion reports for the statement. The connection is
         ' closed afterwards in either case.
+        conPostgreSQL.openConection("")
         guardarRemito_Transito = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -218,7 +218,6 @@ Public Class clsRemito_Transito
     Public Function actualizarRemitoTransito(ByVal idRV As Long) As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         ' Every listed column is overwritten. Load or set all fields first, or blanks and
         ' conversion errors replace the stored values.
@@ -248,13 +247,14 @@ Public Class clsRemito_Transito
 
         query = query & "stock = " & CBool(v_stock) & ", "
 
-        query = query & "valor_declarado = " & CDbl(v_valor_declarado) & ", "
-        query = query & "cantidad_bultos = " & CDbl(v_cantidad_bultos) & " "
+        query = query & "valor_declarado = " & CDbl(v_valor_declarado).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & "cantidad_bultos = " & CDbl(v_cantidad_bultos).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
 
         ' Only the row with id idRV is touched. The note's own v_id_remito_transito is not used
         ' here.
         query = query & "WHERE (id_remito_transito = " & idRV & ")"
 
+        conPostgreSQL.openConection("")
         actualizarRemitoTransito = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
 
