@@ -95,7 +95,6 @@ Public Class clsRemito_Venta
         ' Each method replaces conPostgreSQL with a new connection object and closes it before
         ' returning.
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Remitos_Ventas "
         query += "(fec_remito_venta, "
@@ -149,14 +148,15 @@ Public Class clsRemito_Venta
             query += "null, "
         End If
 
-        query += "" & CDbl(v_valor_declarado) & ", "
-        query += "" & CDbl(v_cantidad_bultos) & ", "
+        query += "" & CDbl(v_valor_declarado).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += "" & CDbl(v_cantidad_bultos).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
 
         query += "" & cLng(v_fk_id_operario) & ", "
         query += "" & cLng(v_fk_id_cliente_domicilio) & ", "
 
         query += "" & cLng(v_fk_id_cliente) & ") "
 
+        conPostgreSQL.openConection("")
         ok = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -252,12 +252,15 @@ Public Class clsRemito_Venta
         Dim ok As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Remitos_Ventas "
-        ' Unlike the insert, a zero number is written here as 0, not NULL, so after this update
-        ' the note no longer matches existeRemitoNoImpreso.
-        query += "SET nro_remito_venta = " & CLng(Me.v_nro_remito_venta) & ", "
+        ' As in the insert, a zero number is written as NULL, so after this update the note
+        ' still matches existeRemitoNoImpreso.
+        If CLng(Me.v_nro_remito_venta) = 0 Then
+            query += "SET nro_remito_venta = Null, "
+        Else
+            query += "SET nro_remito_venta = " & CLng(Me.v_nro_remito_venta) & ", "
+        End If
         query += "nro_suc_remito_venta = " & CLng(Me.v_nro_suc_remito_venta) & ", "
         query += "fec_remito_venta = '" & Me.v_fec_remito_venta & "', "
         query += "obs_remito_venta = '" & Replace(Me.v_obs_remito_venta, "'", "''") & "', "
@@ -276,13 +279,14 @@ Public Class clsRemito_Venta
         End If
         query += "descuenta_stock = " & CBool(v_descuenta_stock) & ", "
 
-        query += "valor_declarado = " & cDbl(v_valor_declarado) & ", "
-        query += "cantidad_bultos = " & cDbl(v_cantidad_bultos) & " "
+        query += "valor_declarado = " & cDbl(v_valor_declarado).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query += "cantidad_bultos = " & cDbl(v_cantidad_bultos).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
 
         ' The row is chosen by idRV, not by v_id_remito_venta, so loading one note and updating
         ' another is possible.
         query += "WHERE (id_remito_venta = " & idRV & ")"
 
+        conPostgreSQL.openConection("")
         ok = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
