@@ -89,8 +89,13 @@ Public Class clsRemitos_Compras
         ' Both bounds are needed; with only one, no date filter applies. CDate parses with the
         ' current culture. The end bound runs to 23:59:59 so the whole last day is included.
         If fechaDesde <> "" And fechaHasta <> "" Then
-            fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
-            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Try
+                fechaDesde = Format(CDate(fechaDesde), "yyyy-MM-dd") & " 00:00:00"
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 23:59:59"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
             query = query + "AND (rc.fec_remito_compra BETWEEN '" & fechaDesde & "' AND '" & fechaHasta & "') "
         End If
 
