@@ -51,6 +51,7 @@ Public Class clsRemitos_Compras
     Public Function getRemitos_Compras_DataSet(Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroNroRemitoCompra As String = "", Optional ByVal FiltroProveedor As String = "", Optional ByVal idDeposito As Long = 0) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "rc.id_remito_compra AS ""ID"", "
@@ -97,9 +98,10 @@ Public Class clsRemitos_Compras
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return ds
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_remito_compra() As Long
