@@ -42,6 +42,7 @@ Public Class clsRemitos_Transito
     Public Function getRemitos_Transito_DataSet(Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroNroRemitoTransito As String = "", Optional ByVal FiltroDestinatario As String = "", Optional ByVal idDeposito As Long = 0) As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
         query = "SELECT "
         query &= "rt.id_remito_transito AS ""ID"", "
         query &= "rt.fec_remito_transito AS ""Fecha"", "
@@ -104,8 +105,10 @@ Public Class clsRemitos_Transito
         End If
         query &= "ORDER BY rt.fec_remito_transito"
         Dim devolver As DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
         Return devolver
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_remito_transito() As Long
