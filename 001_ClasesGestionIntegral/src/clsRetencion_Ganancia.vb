@@ -60,9 +60,6 @@ Public Class clsRetencion_Ganancia
     ''' The id is not part of the column list.
     ''' </summary>
     Public Function guardarRetencionGanancia() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
-
         query = "INSERT INTO Retenciones_Ganancias "
         query = query & "(fec_retencion_ganancia, "
         query = query & "imp_retencion, "
@@ -80,22 +77,25 @@ Public Class clsRetencion_Ganancia
         ' The date goes in as a quoted literal. setfec_retencion_ganancia has already put it in
         ' yyyy-MM-dd HH:mm:ss form.
         query = query & "VALUES ('" & v_fec_retencion_ganancia & "', "
-        ' Concatenating a Double formats it with the current culture. The value list therefore
-        ' depends on a decimal separator that is a point, not a comma.
-        query = query & CDbl(v_imp_retencion) & ", "
-        query = query & CDbl(v_imp_presente_pago) & ", "
-        query = query & CDbl(v_imp_neto_presente_pago) & ", "
-        query = query & CDbl(v_imp_pagos_anteriores) & ", "
-        query = query & CDbl(v_imp_minimo_imponible) & ", "
-        query = query & CDbl(v_imp_base_calculo) & ", "
-        query = query & CDbl(v_porc_retencion_ganancia) & ", "
-        query = query & CDbl(v_imp_retenciones_anteriores) & ", "
-        query = query & CDbl(v_imp_a_retener) & ", "
+        ' Each Double is formatted with the invariant culture, so the value list always uses a
+        ' point as decimal separator.
+        query = query & CDbl(v_imp_retencion).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_presente_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_neto_presente_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_pagos_anteriores).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_minimo_imponible).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_base_calculo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_porc_retencion_ganancia).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_retenciones_anteriores).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_imp_a_retener).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         ' Non-numeric text throws InvalidCastException here. CLng rounds text with decimals to a
         ' whole number.
         query = query & CLng(v_nro_retencion_ganancia) & ", "
         query = query & CLng(v_fk_id_pago) & ", "
         query = query & CLng(v_fk_id_proveedor) & ") "
+
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
 
         Dim resultado As Boolean
         resultado = conPostgreSQL.insercion(query)
@@ -127,20 +127,22 @@ Public Class clsRetencion_Ganancia
         query = query & "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11)"
 
         Dim resultado As Boolean
-        resultado = conPostgreSQL.insercion(query, CDate(v_fec_retencion_ganancia), CDbl(v_imp_retencion), _
-            CDbl(v_imp_presente_pago), CDbl(v_imp_neto_presente_pago), CDbl(v_imp_pagos_anteriores), _
-            CDbl(v_imp_minimo_imponible), CDbl(v_imp_base_calculo), CDbl(v_porc_retencion_ganancia), _
-            CDbl(v_imp_retenciones_anteriores), CDbl(v_imp_a_retener), CLng(v_nro_retencion_ganancia), _
-            CLng(v_fk_id_proveedor))
-
-        conPostgreSQL.closeConection()
+        Try
+            resultado = conPostgreSQL.insercion(query, CDate(v_fec_retencion_ganancia), CDbl(v_imp_retencion), _
+                CDbl(v_imp_presente_pago), CDbl(v_imp_neto_presente_pago), CDbl(v_imp_pagos_anteriores), _
+                CDbl(v_imp_minimo_imponible), CDbl(v_imp_base_calculo), CDbl(v_porc_retencion_ganancia), _
+                CDbl(v_imp_retenciones_anteriores), CDbl(v_imp_a_retener), CLng(v_nro_retencion_ganancia), _
+                CLng(v_fk_id_proveedor))
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         Return resultado
     End Function
     Public Function actualizarRetencion_Ganancia(ByVal idRG As Long, ByVal impPago As Double, ByVal impRetencion As Double, ByVal Numero As Long, ByVal strFecha As String) As Boolean
+        strFecha = Format(CDate(strFecha), "yyyy-MM-dd HH:mm:ss")
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        strFecha = Format(CDate(strFecha), "yyyy-MM-dd HH:mm:ss")
         query = "UPDATE Retenciones_Ganancias SET imp_presente_pago = @p0, imp_retencion = @p1, "
         query = query & "nro_retencion_ganancia = @p2, fec_retencion_ganancia = @p3 WHERE id_retencion_ganancia = @p4"
 
