@@ -82,6 +82,7 @@ Public Class clsRetenciones_Ganancias
         ' Abrimos con conexión
         conPostgreSQL.openConection("")
 
+        Try
         query = "SELECT "
         query &= "rg.id_retencion_ganancia AS ""ID"", "
         ' Constant False column, so every row comes back unselected with a boolean column the
@@ -144,8 +145,10 @@ Public Class clsRetenciones_Ganancias
         ' Ejecutamos la consulta
         getComprobantes_Retenciones_Ganancias_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        ' Cerramos la conexión.
-        conPostgreSQL.closeConection()
+        Finally
+            ' Cerramos la conexión.
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     ''' <summary>
