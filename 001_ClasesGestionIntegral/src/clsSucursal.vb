@@ -51,7 +51,6 @@ Public Class clsSucursal
     Public Function guardarSucursal() As Boolean
         ' Each operation opens its own connection and closes it before returning.
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Sucursales "
         query = query + "(nro_sucursal, "
@@ -88,6 +87,7 @@ Public Class clsSucursal
         ' accepts for a boolean column.
         query = query + "" & CBool(v_es_fiscal) & ") "
 
+        conPostgreSQL.openConection("")
         guardarSucursal = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -144,7 +144,6 @@ Public Class clsSucursal
     ''' </summary>
     Public Function actualizarSucursal(idSuc As Long) As Boolean
         conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "UPDATE Sucursales "
         query = query + "SET obs_sucursal = '" & Replace(v_obs_sucursal, "'", "''") & "', "
@@ -164,6 +163,7 @@ Public Class clsSucursal
         query = query + "es_bono_fiscal = " & CBool(v_es_bono_fiscal) & " "
         query = query + "WHERE (id_sucursal = " & idSuc & ")"
 
+        conPostgreSQL.openConection("")
         actualizarSucursal = conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
