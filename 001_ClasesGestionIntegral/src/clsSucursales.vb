@@ -19,6 +19,8 @@ Public Class clsSucursales
                                           Optional ByVal esFactWebServices As String = "", Optional ByVal esBonoElectronico As String = "", Optional ByVal esNoElectronicos As String = "") As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Dim dset As DataSet
+        Try
 
         query = "SELECT s.id_sucursal AS ""ID"", "
         query = query & "s.nro_sucursal AS ""Número"", "
@@ -57,10 +59,11 @@ Public Class clsSucursales
 
         query = query & "ORDER BY s.nro_sucursal "
 
-        Dim dset As DataSet
         dset = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
         Return dset
     End Function
     ''' <summary>
