@@ -141,8 +141,9 @@ Public Class clsTarjeta_Credito_Propia
         v_id_tarjeta_credito_propia = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("id_tarjeta_credito_propia"))
         v_des_tarjeta_credito_propia = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_tarjeta_credito_propia"))
         v_obs_tarjeta_credito_propia = util.obtenerValorNoNulo(conPostgreSQL.getCampo("obs_tarjeta_credito_propia"))
-        ' This is the text read from the database, not passed through the setter's formatting.
+        ' The text read from the database is passed through the setter's formatting when present.
         v_fec_venc_tarjeta_credito_propia = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_venc_tarjeta_credito_propia"))
+        If v_fec_venc_tarjeta_credito_propia <> "" Then setfec_venc_tarjeta_credito_propia(v_fec_venc_tarjeta_credito_propia)
         v_es_activa = util.obtenerValorNoNulo(conPostgreSQL.getCampo("es_activa"))
         v_fk_id_plan_de_cuenta = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("fk_id_plan_de_cuenta"))
         v_des_plan_de_cuenta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_plan_de_cuenta"))
