@@ -54,7 +54,7 @@ Public Class clsTarjeta_Credito_Propia_en_Movimiento_Fondo
         ' literal instead of ending it.
         query &= "'" & Replace(v_cbte_tarjeta_credito_propia_en_movimiento_fondo, "'", "''") & "', "
         query &= "'" & Replace(v_obs_tarjeta_credito_propia_en_movimiento_fondo, "'", "''") & "', "
-        query &= CDbl(v_imp_tarjeta_credito_propia_en_movimiento_fondo) & ", "
+        query &= CDbl(v_imp_tarjeta_credito_propia_en_movimiento_fondo).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_tarjeta_credito_propia) & ") "
         guardarTarjeta_Credito_Propia_en_Movimiento_Fondo = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
