@@ -55,7 +55,7 @@ Public Class clsTarjeta_Credito_Propia_en_Pago
         query &= "'" & Replace(v_cbte_tarjeta_credito_propia_en_pago, "'", "''") & "', "
         query &= "'" & Replace(v_obs_tarjeta_credito_propia_en_pago, "'", "''") & "', "
         ' CDbl reads the amount with the current culture's decimal separator.
-        query &= CDbl(v_imp_tarjeta_credito_propia_en_pago) & ", "
+        query &= CDbl(v_imp_tarjeta_credito_propia_en_pago).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_tarjeta_credito_propia) & ") "
         guardarTarjeta_Credito_Propia_en_Pago = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
