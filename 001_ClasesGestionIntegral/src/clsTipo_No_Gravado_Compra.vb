@@ -26,7 +26,6 @@ Public Class clsTipo_No_Gravado_Compra
     Public Sub guardarTipo_No_Gravado_Compra()
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO tipos_no_gravados_compras "
         query += "(des_tipo_no_gravado_compra, "
@@ -38,6 +37,7 @@ Public Class clsTipo_No_Gravado_Compra
         ' insert is sent.
         query += CLng(v_fk_id_plan_de_cuenta) & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
@@ -47,7 +47,6 @@ Public Class clsTipo_No_Gravado_Compra
     Public Sub actualizarTipo_No_Gravado_Compra(ByVal id_tipo_no_gravado_compra As Long)
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE tipos_no_gravados_compras "
         query += "SET des_tipo_no_gravado_compra = '" & Replace(v_des_tipo_no_gravado_compra, "'", "''") & "', "
@@ -55,6 +54,7 @@ Public Class clsTipo_No_Gravado_Compra
 
         query += "WHERE (id_tipo_no_gravado_compra = " & id_tipo_no_gravado_compra & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
