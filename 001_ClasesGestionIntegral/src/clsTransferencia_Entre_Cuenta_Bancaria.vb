@@ -49,8 +49,6 @@ Public Class clsTransferencia_Entre_Cuenta_Bancaria
     ''' closes it before returning.
     ''' </summary>
     Public Function guardarTransferencia_Entre_Cuenta_Bancaria() As Boolean
-        conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO transferencias_entre_cuentas_bancarias "
         query += "(nro_transferencia_entre_cuenta_bancaria, "
         query += "obs_transferencia_entre_cuenta_bancaria, "
@@ -70,8 +68,10 @@ Public Class clsTransferencia_Entre_Cuenta_Bancaria
         query += CLng(v_fk_id_cuenta_bancaria_origen) & ", "
         query += CLng(v_fk_id_cuenta_bancaria_destino) & ", "
         query += CLng(v_fk_id_operario) & ", "
-        query += CDbl(v_imp_transferencia_entre_cuenta_bancaria) & ") "
+        query += CDbl(v_imp_transferencia_entre_cuenta_bancaria).ToString(System.Globalization.CultureInfo.InvariantCulture) & ") "
         ' The visado date is never written on insert, so a new transfer starts out not approved.
+        conPostgreSQL = New clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarTransferencia_Entre_Cuenta_Bancaria = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
@@ -236,6 +236,7 @@ Public Class clsTransferencia_Entre_Cuenta_Bancaria
         v_nro_transferencia_entre_cuenta_bancaria = util.obtenerValorNoNulo(conPostgreSQL.getCampo("nro_transferencia_entre_cuenta_bancaria"))
         v_obs_transferencia_entre_cuenta_bancaria = util.obtenerValorNoNulo(conPostgreSQL.getCampo("obs_transferencia_entre_cuenta_bancaria"))
         v_fec_transferencia_entre_cuenta_bancaria = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_transferencia_entre_cuenta_bancaria"))
+        If v_fec_transferencia_entre_cuenta_bancaria <> "" Then setfec_transferencia_entre_cuenta_bancaria(v_fec_transferencia_entre_cuenta_bancaria)
         v_fk_id_cuenta_bancaria_origen = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_cuenta_bancaria_origen"))
         v_fk_id_cuenta_bancaria_destino = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_cuenta_bancaria_destino"))
         v_des_cuenta_origen = util.obtenerValorNoNulo(conPostgreSQL.getCampo("CuentaOrigen"))
