@@ -105,7 +105,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_NoVisadosHastaFecha_DataSet(Optional ByVal idCuentaBancariaOrigen As Long = 0, Optional ByVal fechaHasta As String = "", Optional ByVal FiltroNro As String = "") As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -158,6 +157,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria "
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -172,7 +172,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_Completo_DataSet(Optional ByVal idCuentaBancariaOrigen As Long = 0, Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroTipoFecha As String = "", Optional ByVal FiltroNro As String = "", Optional ByVal FiltroVisado As String = "") As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -244,6 +243,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria "
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -258,7 +258,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_x_idCuentaBancariaOrigen_DesdeFecha_DataSet(ByVal idCuentaBancariaOrigen As Long, ByVal fechaDesde As String, ByVal strVisado As String) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -309,6 +308,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria"
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -323,7 +323,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_x_idCuentaBancariaDestino_DesdeFecha_DataSet(ByVal idCuentaBancariaDestino As Long, ByVal fechaDesde As String, ByVal strVisado As String) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -370,6 +369,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria"
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -384,7 +384,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_EntreFecha_DataSet(ByVal fechaDesde As String, ByVal fechaHasta As String, ByVal strVisado As String, Optional ByVal IDCuentaBancariaOrigen As Long = 0) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -441,6 +440,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
         query += "ORDER BY "
         query += "tecb.fec_transferencia_entre_cuenta_bancaria "
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -455,7 +455,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_x_idCuentaBancariaOrigen_HastaFecha_DataSet(ByVal idCuentaBancariaOrigen As Long, ByVal fechaHasta As String, ByVal strVisado As String) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -503,6 +502,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria"
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -516,7 +516,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_x_idCuentaBancariaDestino_HastaFecha_DataSet(ByVal idCuentaBancariaDestino As Long, ByVal fechaHasta As String, ByVal strVisado As String) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -563,6 +562,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria"
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -581,7 +581,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function getTransferencias_Entre_Cuentas_Bancarias_x_idCuentaBancaria_EntreFecha_DataSet(ByVal idCuentaBancariaOrigen As Long, ByVal fechaDesde As String, ByVal fechaHasta As String, ByVal strVisado As String) As DataSet
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "tecb.id_transferencia_entre_cuenta_bancaria AS ""ID"", "
@@ -628,6 +627,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
 
         query += "ORDER BY tecb.fec_transferencia_entre_cuenta_bancaria"
 
+        conPostgreSQL.openConection("")
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
 
@@ -642,7 +642,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function traerImporteTransferenciasOrigen_HastaFecha(Optional ByVal idCuentaBancariaOrigen As Long = 0, Optional ByVal fechaHasta As String = "", Optional ByVal strVisado As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "SUM(tecb.imp_transferencia_entre_cuenta_bancaria) "
@@ -671,6 +670,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
             query += "AND (tecb.fec_transferencia_entre_cuenta_bancaria < '" & fechaHasta & "') "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         Dim retorno As Double
@@ -695,7 +695,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function traerImporteTransferenciasDestino_HastaFecha(Optional ByVal idCuentaBancariaDestino As Long = 0, Optional ByVal fechaHasta As String = "", Optional ByVal strVisado As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
 
         query = "SELECT "
         query += "SUM(tecb.imp_transferencia_entre_cuenta_bancaria) "
@@ -723,6 +722,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
             query += "AND (tecb.fec_transferencia_entre_cuenta_bancaria < '" & fechaHasta & "') "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         Dim retorno As Double
@@ -745,7 +745,6 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
     Public Function traerImporteTransferencias_HastaFechaConciliacionBancaria(ByVal idCuentaBancaria As Long, Optional ByVal fechaHasta As String = "") As Double
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
         query = "SELECT "
         query += "SUM(tecb.imp_transferencia_entre_cuenta_bancaria) "
         query += "AS Importe "
@@ -763,6 +762,7 @@ Public Class clsTransferencias_Entre_Cuentas_Bancarias
             query += "AND (tecb.fec_transferencia_entre_cuenta_bancaria <= '" & fechaHasta & "') "
         End If
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
 
         Dim retorno As Double
