@@ -375,15 +375,19 @@ Public Class clsUtilidades
     Function EnviarMail(ByVal strDestinatario As String, ByVal strConCopia As String, ByVal strCopiaOculta As String, ByVal strAsunto As String, ByVal strMsg As String, Optional strPathArchivo1 As String = "", Optional strPathArchivo2 As String = "", Optional strPathArchivo3 As String = "", Optional strPathArchivo4 As String = "", Optional strPathArchivo5 As String = "", Optional strPathArchivo6 As String = "", Optional strPathArchivo7 As String = "", Optional strPathArchivo8 As String = "", Optional strPathArchivo9 As String = "", Optional strPathArchivo10 As String = "") As Boolean
         ' Any failure, such as a bad address, an unreadable attachment or an SMTP error, is logged
         ' and the function returns False instead of throwing.
+        Dim objMailMessage As MailMessage = Nothing
+        Dim objMailClient As SmtpClient = Nothing
         Try
             Dim strServidorSMTP As String
             Dim strNombreFrom As String
             EnviarMail = False
             Dim objConfig As New clsConfiguracionSistema
 
-            Dim objMailMessage As New MailMessage()
+            objMailMessage = New MailMessage()
             strServidorSMTP = objConfig.getservidor_smtp()
-            Dim objMailClient As New SmtpClient(strServidorSMTP)
+            objMailClient = New SmtpClient(strServidorSMTP)
+            ' The send waits up to 120000 ms unless the configured timeout replaces it below.
+            objMailClient.Timeout = 120000
             ' Credentials, port, SSL and delivery method are set only when authentication is
             ' required. Otherwise the SmtpClient defaults apply.
             If objConfig.getautentificacion_requerida_smtp() Then
@@ -455,14 +459,14 @@ Public Class clsUtilidades
             End If
 
             objMailMessage.IsBodyHtml = False
-            ' This overwrites the timeout set from configuration, so the send always waits up to
-            ' 120000 ms.
-            objMailClient.Timeout = 120000
             objMailClient.Send(objMailMessage)
             EnviarMail = True
 
         Catch exError As Exception
             TXTAccess.escribirLineaError(exError.Message() & Space(1) & "mdlEnviarMail" & Space(1) & "EnviarMail")
+        Finally
+            If objMailMessage IsNot Nothing Then objMailMessage.Dispose()
+            If objMailClient IsNot Nothing Then objMailClient.Dispose()
         End Try
         Return EnviarMail
     End Function
