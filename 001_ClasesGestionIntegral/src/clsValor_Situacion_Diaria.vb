@@ -51,8 +51,6 @@ Public Class clsValor_Situacion_Diaria
     ''' snapshot on the same day.
     ''' </summary>
     Public Function guardarVSD() As Boolean
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO valores_situacion_diaria "
         query += "(fec_valor_situacion_diaria, "
         query += "dolar, "
@@ -70,21 +68,23 @@ Public Class clsValor_Situacion_Diaria
         ' The date is placed in quotes unescaped. It relies on setfec_valor_situacion_diaria
         ' having stored it as yyyy-MM-dd HH:mm:ss.
         query = query & "VALUES ('" & v_fec_valor_situacion_diaria & "', "
-        ' "0.00" rounds to two decimals with no grouping, so 1234.567 becomes 1234.57. Format and
-        ' CDbl follow the current culture, and the SQL needs a dot as the decimal separator, so a
-        ' culture with a decimal comma would add extra values to the list.
-        query = query & Format(CDbl(v_dolar), "0.00") & ", "
-        query = query & Format(CDbl(v_disponibilidad_pesos), "0.00") & ", "
-        query = query & Format(CDbl(v_disponibilidad_cheques), "0.00") & ", "
-        query = query & Format(CDbl(v_disponibilidad_banco), "0.00") & ", "
-        query = query & Format(CDbl(v_disponibilidad_dolares), "0.00") & ", "
-        query = query & Format(CDbl(v_disponibilidad), "0.00") & ", "
-        query = query & Format(CDbl(v_creditos), "0.00") & ", "
-        query = query & Format(CDbl(v_creditos_clientes), "0.00") & ", "
-        query = query & Format(CDbl(v_stock), "0.00") & ", "
-        query = query & Format(CDbl(v_cheques_emitidos), "0.00") & ", "
-        query = query & Format(CDbl(v_deudas_proveedores), "0.00") & ", "
-        query = query & Format(CDbl(v_situacion), "0.00") & ") "
+        ' "0.00" rounds to two decimals with no grouping, so 1234.567 becomes 1234.57. CDbl
+        ' follows the current culture, and the amounts are written with the invariant culture so
+        ' the SQL always gets a dot as the decimal separator.
+        query = query & CDbl(v_dolar).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_disponibilidad_pesos).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_disponibilidad_cheques).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_disponibilidad_banco).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_disponibilidad_dolares).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_disponibilidad).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_creditos).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_creditos_clientes).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_stock).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_cheques_emitidos).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_deudas_proveedores).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ", "
+        query = query & CDbl(v_situacion).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture) & ") "
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
+        conPostgreSQL.openConection("")
         guardarVSD = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
     End Function
