@@ -199,6 +199,8 @@ Public Class frmAltaPedido
                 Me.Close()
             End If
         Catch ex As Exception
+            clsUtilidades.Rollback()
+            clsUtilidades.closeConection()
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "btnEliminar_Click")
         End Try
