@@ -24,6 +24,7 @@ Public Class frmMenuPrincipal
     ''' Counted in Reloj ticks. The designer sets Interval to 1000 ms, so 120 is about two minutes.
     ''' </summary>
     Dim tiempoCheckeoSegundos As Int32 = 120
+    Dim fontPrecios As Drawing.Font
 
 
     'Funciones
@@ -69,8 +70,9 @@ CheckConexion:
                 If MessageBox.Show("Existe algun problema con la conexión. " & "Server: " & GetServerConexionDatos() & ".", "Error", MessageBoxButtons.RetryCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Retry Then
                     GoTo CheckConexion
                 Else
-                    ' Close does not leave Load, so the steps below still run.
+                    ' Close does not leave Load by itself, so Load is left here.
                     Me.Close()
+                    Exit Sub
                 End If
 
             End If
@@ -431,6 +433,9 @@ CheckConexion:
             Me.Grilla.Columns("Costo Final").Width = 90
             Me.Grilla.Columns("Costo Final").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
             Me.Grilla.Columns("Costo Final").DefaultCellStyle.Format = Global_FormatoDecimalesConSeparadorDeMilesConDecimales
+            If btnOcultarCostos.Text = "Mostrar Costos" Then
+                Me.Grilla.Columns("Costo Final").Visible = False
+            End If
 
 
             ' Grid widths depend on whether the image panel takes space.
@@ -457,7 +462,8 @@ CheckConexion:
 
 
             ' One bold font is shared by both price columns.
-            Dim font As New Drawing.Font(Grilla.Font, Drawing.FontStyle.Bold)
+            If fontPrecios Is Nothing Then fontPrecios = New Drawing.Font(Grilla.Font, Drawing.FontStyle.Bold)
+            Dim font As Drawing.Font = fontPrecios
             Me.Grilla.Columns("Precio Con IVA").DefaultCellStyle.Font = font
 
 
@@ -683,10 +689,13 @@ CheckConexion:
                     MenuCambiarContraseña.Visible = True
                     MenuCambiarGanancia.Visible = True
                     sepCambiarContrasena.Visible = True
+                    btnInicio.Visible = True
                     btnLoguin.Visible = False
 
                     Me.Text = Me.Text & " - Cliente: " & Global_strRazonSocial
                     Me.Text = Me.Text & " - CUIT: " & Global_strCUIT
+
+                    actualizarCarrito()
                 Else
                     btnLoguin.Visible = True
                 End If
@@ -934,6 +943,8 @@ CheckConexion:
 
     Private Sub exportarExcel()
 
+        Dim objApp As Object = Nothing
+
         Try
 
 
@@ -953,7 +964,6 @@ CheckConexion:
             BarraDeProgreso.Value = 0
             BarraDeProgreso.Visible = True
 
-            Dim objApp As Object
             Dim objBook As Object
             Dim objHoja As Object
             Dim strSaveAs As String
@@ -1017,6 +1027,15 @@ CheckConexion:
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             escribirLineaError(ex.Message & Space(1) & Me.Name & Space(1) & "btnExcel_Click")
+            If objApp IsNot Nothing Then
+                Try
+                    objApp.DisplayAlerts = False
+                    objApp.Quit()
+                Catch
+                End Try
+                objApp = Nothing
+            End If
+            BarraDeProgreso.Visible = False
 
         End Try
 
@@ -1076,10 +1095,9 @@ CheckConexion:
                     actualizarCarrito()
                     Reloj.Enabled = True
                 Else
-                    ' On failure it retries at once and keeps retrying until the server answers,
-                    ' and the form does not respond meanwhile. The timer and the counter restart
-                    ' only after a success.
-                    GoTo CheckConexion
+                    ' On failure the timer restarts and the check runs again after the next
+                    ' interval.
+                    Reloj.Enabled = True
                 End If
 
                 contadorSegundos = 0
