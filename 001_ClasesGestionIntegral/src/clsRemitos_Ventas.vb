@@ -50,6 +50,7 @@ Public Class clsRemitos_Ventas
     Public Function getRemitos_Ventas_DataSet(Optional ByVal fechaDesde As String = "", Optional ByVal fechaHasta As String = "", Optional ByVal FiltroNroRemitoVenta As String = "", Optional ByVal FiltroCliente As String = "", Optional ByVal MostrarSoloAnulados As Boolean = False, Optional ByVal idDeposito As Long = 0, Optional ByVal incluirEnStock As String = "", Optional ByVal FiltroTexto As String = "", Optional ByVal strEstado As String = "") As DataSet
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query &= "rv.id_remito_venta AS ""ID"", "
@@ -207,9 +208,10 @@ Public Class clsRemitos_Ventas
 
         Dim ds As DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
-
         Return ds
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getid_remito_venta() As Long
