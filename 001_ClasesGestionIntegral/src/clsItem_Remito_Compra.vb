@@ -43,7 +43,7 @@ Public Class clsItem_Remito_Compra
         query = "INSERT INTO Items_Remitos_Compras "
         query = query & "(can_item_remito_compra, "
         query = query & "fk_id_remito_compra) "
-        query = query & "VALUES (" & CDbl(v_can_item_remito_compra) & ", "
+        query = query & "VALUES (" & CDbl(v_can_item_remito_compra).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query = query & CLng(v_fk_id_remito_compra) & ") "
 
         guardarItem_Remito_Compra = conPostgreSQL.insercion(query)
