@@ -563,6 +563,11 @@ Public Class AreaB_ClientesTests
         Assert.True(rv.guardarRemito_Venta())
         Dim idRV As Long = CLng(New clsRemitos_Ventas().MaximoValor())
         Assert.Equal("", Valor("SELECT nro_remito_venta AS valor FROM remitos_ventas WHERE id_remito_venta = @p0", idRV))
+        ' Loaded and saved again before it is numbered, the note still has no number.
+        rv.getRemito_Venta(idRV)
+        Assert.True(rv.actualizarRemitoVenta(idRV))
+        Assert.Equal("", Valor("SELECT nro_remito_venta AS valor FROM remitos_ventas WHERE id_remito_venta = @p0", idRV))
+        Assert.True(rv.existeRemitoNoImpreso(3))
         rv.actualizarNumero_Remito_Venta(idRV, 3, 125)
         Dim itemsRV As New clsItems_Remitos_Ventas
         For Each cant As String In {"4", "1"}
