@@ -26,7 +26,6 @@ Public Class clsProducto_x_Item_Remito_Venta
 
     Function guardarProducto_x_Item_Remito_Venta() As Boolean
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Productos_x_Items_Remitos_Ventas "
         query += "(fk_id_producto, "
         query += "fk_id_pedido, "
@@ -41,6 +40,7 @@ Public Class clsProducto_x_Item_Remito_Venta
             query += CLng(v_fk_id_pedido) & ", "
         End If
         query += CLng(v_fk_id_item_remito_venta) & ") "
+        conPostgreSQL.openConection("")
         ' Only the insercion result is returned; the new row's id is not read back, so
         ' v_id_producto_x_item_remito_venta keeps its old value.
         guardarProducto_x_Item_Remito_Venta = conPostgreSQL.insercion(query)
@@ -88,7 +88,7 @@ Public Class clsProducto_x_Item_Remito_Venta
         v_fk_id_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_producto"))
         v_fk_id_item_remito_venta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_item_remito_venta"))
         v_des_producto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("des_producto"))
-        v_fk_id_pedido = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fk_id_pedido"))
+        v_fk_id_pedido = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("fk_id_pedido"))
     End Sub
 
     Function getdes_producto_y_cod_producto_x_Item_Remito_Venta(ByVal id_item_remito_venta As Long) As String
