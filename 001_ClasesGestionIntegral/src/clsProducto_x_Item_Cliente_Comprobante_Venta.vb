@@ -31,12 +31,12 @@ Public Class clsProducto_x_Item_Cliente_Comprobante_Venta
         ' The setters have already passed both ids through CLng, so here the stored digits are
         ' parsed again.
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         query = "INSERT INTO Productos_x_Items_Clientes_Comprobantes_Ventas "
         query &= "(fk_id_producto, "
         query &= "fk_id_item_cliente_comprobante_venta) "
         query &= "VALUES (" & CLng(v_fk_id_producto) & ", "
         query &= "" & CLng(v_fk_id_item_cliente_comprobante_venta) & ") "
+        conPostgreSQL.openConection("")
         Dim blnResultado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
         Return blnResultado
