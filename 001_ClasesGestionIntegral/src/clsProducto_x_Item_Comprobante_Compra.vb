@@ -27,7 +27,6 @@ Public Class clsProducto_x_Item_Comprobante_Compra
     Function guardarProducto_x_Item_Comprobante_Compra() As Boolean
         'Guardamos los datos del Producto_x_Item_Comprobante_Compra
         conPostgreSQL = New clsConectarPostgreSQL
-        Call conPostgreSQL.openConection("")
 
         query = "INSERT INTO Productos_x_Items_Comprobantes_Compras "
         query = query & "(fk_id_producto, "
@@ -37,6 +36,7 @@ Public Class clsProducto_x_Item_Comprobante_Compra
         query = query & "VALUES (" & CLng(v_fk_id_producto) & ", "
         query = query & CLng(v_fk_id_item_comprobante_compra) & ") "
 
+        Call conPostgreSQL.openConection("")
         guardarProducto_x_Item_Comprobante_Compra = conPostgreSQL.insercion(query)
 
         Call conPostgreSQL.closeConection()
