@@ -35,7 +35,6 @@ Public Class clsProducto_x_Item_Presupuesto
     Public Function guardarProducto_x_Item_Presupuesto() As Boolean
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO Productos_x_Items_Presupuestos "
         query = query & "(fk_id_producto, "
@@ -47,6 +46,7 @@ Public Class clsProducto_x_Item_Presupuesto
         query = query & CLng(v_fk_id_item_presupuesto) & ") "
 
 
+        conPostgreSQL.openConection("")
         guardarProducto_x_Item_Presupuesto = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
