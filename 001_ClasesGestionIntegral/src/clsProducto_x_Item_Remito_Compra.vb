@@ -22,7 +22,6 @@ Public Class clsProducto_x_Item_Remito_Compra
         ' Every method replaces the shared connection object with a new one and closes it
         ' before returning.
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        mdlClasesSistema.conPostgreSQL.openConection("")
 
         query = "INSERT INTO Productos_x_Items_Remitos_Compras "
         query = query + "(fk_id_producto, "
@@ -32,6 +31,7 @@ Public Class clsProducto_x_Item_Remito_Compra
         query = query + "VALUES (" & CLng(v_fk_id_producto) & ", "
         query = query & CLng(v_fk_id_item_remito_compra) & ") "
 
+        mdlClasesSistema.conPostgreSQL.openConection("")
         Dim resultado As Boolean = conPostgreSQL.insercion(query)
 
         conPostgreSQL.closeConection()
