@@ -43,7 +43,6 @@ Public Class clsProducto_x_Item_Remito_Transito
     End Sub
     Public Function guardarProducto_x_Item_Remito_Transito() As Boolean
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
         Me.query = "INSERT INTO Productos_x_Items_Remitos_Transito "
         Me.query += "(fk_id_producto, "
         Me.query += "fk_id_item_remito_transito) "
@@ -51,6 +50,7 @@ Public Class clsProducto_x_Item_Remito_Transito
         ' is left to the table default.
         Me.query += "VALUES (" & CType(Me.v_fk_id_producto, Long) & ", "
         Me.query += CType(Me.v_fk_id_item_remito_transito, Long) & ") "
+        conPostgreSQL.openConection("")
         guardarProducto_x_Item_Remito_Transito = conPostgreSQL.insercion(Me.query)
         conPostgreSQL.closeConection()
     End Function
