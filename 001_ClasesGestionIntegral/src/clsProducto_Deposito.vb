@@ -35,7 +35,6 @@ Public Class clsProducto_Deposito
     Public Function guardarDepositoProducto() As Boolean
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "INSERT INTO productos_depositos "
         query = query & "(des_producto_deposito, "
@@ -50,6 +49,7 @@ Public Class clsProducto_Deposito
         query = query & CBool(v_es_predeterminado_produccion) & ", "
         query = query & CBool(v_es_predeterminado_materia_prima) & ") "
 
+        conPostgreSQL.openConection("")
         guardarDepositoProducto = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
@@ -77,7 +77,6 @@ Public Class clsProducto_Deposito
     Public Sub actualizarDepositoProducto(ByVal idDepositoProducto As Long)
 
         conPostgreSQL = New clsConectarPostgreSQL
-        conPostgreSQL.openConection("")
 
         query = "UPDATE productos_depositos "
         query = query & "SET des_producto_deposito = '" & Replace(v_des_producto_deposito, "'", "''") & "', "
@@ -85,6 +84,7 @@ Public Class clsProducto_Deposito
         query = query & "es_predeterminado_materia_prima = " & CBool(v_es_predeterminado_materia_prima) & " "
         query = query & "WHERE (id_producto_deposito = " & idDepositoProducto & ")"
 
+        conPostgreSQL.openConection("")
         conPostgreSQL.actualizacion(query)
 
         conPostgreSQL.closeConection()
