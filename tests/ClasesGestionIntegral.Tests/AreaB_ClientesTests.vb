@@ -701,6 +701,8 @@ Public Class AreaB_ClientesTests
         pxi.nuevoProducto_x_Item_Pedido() : pxi.setfk_id_producto("9002") : pxi.setfk_id_item_pedido(idItem)
         Assert.True(pxi.guardarProducto_x_Item_Pedido())
         Assert.True(pxi.existeProducto_en_Item_Pedido(9002))
+        ' A product without presentation keeps its description when the presentation is shown.
+        Assert.Equal("P2 - TUERCA ", pxi.getcod_producto_y_des_producto_x_Item_Pedido(idItem, True))
         Dim ppp As New clsProductos_x_Items_Pedidos
         Assert.Equal(6.0, ppp.traerCantidadPedidaPorProducto("2024-09-01", "2024-09-30", 9002))
         Assert.Equal(0.0, ppp.traerCantidadPedidaPorProducto("2024-10-01", "2024-10-31", 9002))

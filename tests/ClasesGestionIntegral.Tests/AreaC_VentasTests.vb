@@ -121,6 +121,10 @@ Public Class AreaC_VentasTests
         pxi.setfk_id_item_comprobante_venta(CStr(item1))
         Assert.True(pxi.guardarProducto_x_Item_Comprobante_Venta())
         Assert.Equal("", Valor("SELECT fk_id_pedido AS valor FROM productos_x_items_comprobantes_ventas"))
+        ' Read back, the link without an order gives order 0.
+        Dim leido As New clsProducto_x_Item_Comprobante_Venta
+        leido.getProducto_x_Item_Comprobante_Venta(CLng(Valor("SELECT id_producto_x_item_comprobante_venta AS valor FROM productos_x_items_comprobantes_ventas")))
+        Assert.Equal(0L, leido.getfk_id_pedido())
         Assert.Equal("PC1 - TORNILLO C CAJA", pxi.getcod_producto_y_des_producto_x_Item_Comprobante_Venta(item1, True))
         Dim con As New clsConcepto_Venta
         con.nuevoConcepto_Venta()
@@ -169,6 +173,25 @@ Public Class AreaC_VentasTests
         Assert.True(cv.eliminarComprobante_Venta(idCV))
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM items_comprobantes_ventas"))
         Assert.True(con.eliminarConcepto_Venta(idCon))
+        Limpiar() : Quitar()
+    End Sub
+
+    <Fact>
+    Public Sub UltimaVentaDelProductoAlClienteDaSuPrecioUnitario()
+        Base() : Limpiar()
+        ' The last invoice has the product on two equal lines of 1 x 100 with VAT 21 %.
+        Dim idCV As Long = NuevoComprobante("121")
+        For Each idItem As Long In {NuevoItem(idCV, "1", "100"), NuevoItem(idCV, "1", "100")}
+            Dim pxi As New clsProducto_x_Item_Comprobante_Venta
+            pxi.nuevoProducto_x_Item_Comprobante_Venta()
+            pxi.setfk_id_producto("9001")
+            pxi.setfk_id_item_comprobante_venta(CStr(idItem))
+            Assert.True(pxi.guardarProducto_x_Item_Comprobante_Venta())
+        Next
+        Dim ultima As New clsProducto_x_Item_Comprobante_Venta
+        Assert.True(ultima.existeUltima_Venta_x_Cliente_x_Producto(9001, 9001))
+        Assert.Equal(100.0, CDbl(ultima.getUnitarioNeto()), 6)
+        Assert.Equal(121.0, CDbl(ultima.getUnitarioTotal()), 6)
         Limpiar() : Quitar()
     End Sub
 
