@@ -581,6 +581,9 @@ Public Class AreaB_ClientesTests
         Dim pxrv As New clsProducto_x_Item_Remito_Venta
         pxrv.nuevoProducto_x_Item_Remito_Venta() : pxrv.setfk_id_producto("9001") : pxrv.setfk_id_item_remito_venta(idItemRV) : pxrv.setfk_id_pedido("0")
         Assert.True(pxrv.guardarProducto_x_Item_Remito_Venta())
+        ' Order 0 is stored as NULL and read back as 0.
+        pxrv.getProducto_x_Item_Remito_Venta(CLng(Valor("SELECT id_producto_x_item_remito_venta AS valor FROM productos_x_items_remitos_ventas WHERE fk_id_item_remito_venta = @p0", idItemRV)))
+        Assert.Equal(0L, pxrv.getfk_id_pedido())
         Dim cxrv As New clsConcepto_x_Item_Remito_Venta
         cxrv.nuevoConcepto_x_Item_Remito_Venta() : cxrv.setfk_id_concepto_venta("9001") : cxrv.setfk_id_item_remito_venta(idItemRV + 1)
         Assert.True(cxrv.guardarConcepto_x_Item_Remito_Venta())
