@@ -115,8 +115,8 @@ Public Class clsMovimientos_Tarjeta_Credito_en_Recibos
     End Function
 
     ''' <summary>
-    ''' Unlike the ranged total, this counts only movements in state 'Listo'. fechaHasta must hold a
-    ''' date, because CDate is applied to it unconditionally.
+    ''' Unlike the ranged total, this counts only movements in state 'Listo'. An empty fechaHasta
+    ''' applies no upper date bound.
     ''' </summary>
     Public Function traerImporte_Movimientos_Tarjeta_Credito_en_Recibos_HastaFecha(Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
 
@@ -134,8 +134,15 @@ Public Class clsMovimientos_Tarjeta_Credito_en_Recibos
         End If
         ' Exclusive bound at midnight starting fechaHasta, so receipts dated on that day are left
         ' out.
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
-        query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        If fechaHasta <> "" Then
+            Try
+                fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+            Catch
+                conPostgreSQL.closeConection()
+                Throw
+            End Try
+            query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        End If
         ' Receipts before this fixed instant are never counted.
         query &= "AND (r.fec_recibo >= '2009-07-29 23:24:43') "
         conPostgreSQL.consultas(query)
