@@ -40,13 +40,14 @@ Public Class clsCheques_en_Recibos
 
 
     ''' <summary>
-    ''' fechaHasta must be a date CDate can parse. The empty default makes CDate throw. Only cheques
-    ''' still 'Activo' are summed.
+    ''' An empty fechaHasta applies no date bound. Only cheques still 'Activo' are summed.
     ''' </summary>
     Public Function traerImporte_Cheques_en_Recibos_HastaFecha(ByVal esCtaCte As String, Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
         ' Midnight at the start of fechaHasta with a strict <, so receipts dated on fechaHasta
         ' itself are excluded.
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+        If fechaHasta <> "" Then
+            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+        End If
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -65,7 +66,9 @@ Public Class clsCheques_en_Recibos
         If FiltroIDCaja <> 0 Then
             query &= "AND cr.fk_id_caja = " & FiltroIDCaja & " "
         End If
-        query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        If fechaHasta <> "" Then
+            query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        End If
 
         conPostgreSQL.consultas(query)
 
@@ -79,10 +82,12 @@ Public Class clsCheques_en_Recibos
 
     ''' <summary>
     ''' Same as traerImporte_Cheques_en_Recibos_HastaFecha with no account-type filter, so
-    ''' Tipos_Recibos is not joined. fechaHasta has the same parse requirement.
+    ''' Tipos_Recibos is not joined. An empty fechaHasta applies no date bound there too.
     ''' </summary>
     Public Function traerImporte_Cheques_en_Recibos_Activos_HastaFecha(Optional ByVal fechaHasta As String = "", Optional ByVal FiltroIDCaja As Long = 0) As Double
-        fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+        If fechaHasta <> "" Then
+            fechaHasta = Format(CDate(fechaHasta), "yyyy-MM-dd") & " 00:00:00"
+        End If
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
@@ -96,7 +101,9 @@ Public Class clsCheques_en_Recibos
         If FiltroIDCaja <> 0 Then
             query &= "AND cr.fk_id_caja = " & FiltroIDCaja & " "
         End If
-        query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        If fechaHasta <> "" Then
+            query &= "AND (r.fec_recibo < '" & fechaHasta & "') "
+        End If
 
         conPostgreSQL.consultas(query)
 
