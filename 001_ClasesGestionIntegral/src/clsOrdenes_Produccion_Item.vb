@@ -75,6 +75,7 @@ Public Class clsOrdenes_Produccion_Item
     Public Function traerMateriaPrima_en_OP_HastaFecha(ByVal esCtaCte As String, ByVal idProducto As Long, ByVal idDeposito As Long, Optional ByVal fechaHasta As String = "") As Double
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         ' Same scaling as the listings: item quantity per unit times order quantity. For example,
@@ -117,13 +118,16 @@ Public Class clsOrdenes_Produccion_Item
             traerMateriaPrima_en_OP_HastaFecha = 0
         End If
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
     End Function
 
     Public Function getMateriaPrima_en_OP_idProducto_DesdeFecha_DataSet(ByVal esCtaCte As String, ByVal idProducto As Long, ByVal idDeposito As Long, ByVal fechaDesde As String) As DataSet
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "op.id_orden_produccion AS ""ID"", "
@@ -170,7 +174,9 @@ Public Class clsOrdenes_Produccion_Item
         query += "ORDER BY op.fec_orden_produccion "
 
         getMateriaPrima_en_OP_idProducto_DesdeFecha_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
@@ -181,6 +187,7 @@ Public Class clsOrdenes_Produccion_Item
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         query = "SELECT "
         query += "op.id_orden_produccion AS ""ID"", "
@@ -275,7 +282,9 @@ Public Class clsOrdenes_Produccion_Item
         query += "ORDER BY op.fec_orden_produccion "
 
         getOrdenes_Produccion_Items_DataSet = conPostgreSQL.consultas_DataSet(query)
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
