@@ -171,6 +171,9 @@ Public Class AreaE_CobranzasTests
         Assert.Equal(110.0, New clsEfectivos_Medio_De_Pago_en_Recibos().traerImporte_Efectivo_enRecibos(Desde, Hasta, 0, 9501), 6)
         Assert.Equal(3600.0, Celda(New clsEfectivos_Medio_De_Pago_en_Recibos().getEfectivo_Medio_de_Pago_en_Recibos_Dataset("True", Desde, Hasta), "ID", 9501, "Pesos"), 6)
         Assert.Equal(300.0, New clsCheques_en_Recibos().traerImporte_Cheques_en_Recibos_HastaFecha("True", "2026-03-16", 9501), 6)
+        ' With no day given, the totals up to a day take every receipt.
+        Assert.Equal(300.0, New clsCheques_en_Recibos().traerImporte_Cheques_en_Recibos_HastaFecha("True", FiltroIDCaja:=9501), 6)
+        Assert.Equal(50.0, New clsOtros_Medio_De_Pago_en_Recibos().traerImporte_Otros_en_Recibos_HastaFecha(FiltroIDCaja:=9501), 6)
         Assert.Equal(200.0, New clsMovimientos_Cuenta_Bancaria_en_Recibos().traerImporte_Movimientos_Cuenta_Bancaria_en_Recibos("", Desde, Hasta, 9501), 6)
         Assert.Equal(400.0, New clsMovimientos_Tarjeta_Credito_en_Recibos().traerImporte_Movimientos_Tarjeta_Credito_en_Recibos("", Desde, Hasta, 9501), 6)
         Assert.Equal(50.0, New clsOtros_Medio_De_Pago_en_Recibos().traerImporte_Otro_Medio_de_Pago_en_Recibos("True", Desde, Hasta, 9501), 6)

@@ -449,7 +449,7 @@ Public Class AreaF_TesoreriaTests
 
         Dim id1 As Long = NuevoCupon(idVisa, "501", "120", "2026-08-01")
         Dim id2 As Long = NuevoCupon(idVisa, "502", "80", "2026-08-03")
-        NuevoCupon(idMaster, "601", "999", "2026-08-01")
+        Dim idCuponMaster As Long = NuevoCupon(idMaster, "601", "999", "2026-08-01")
         Dim cupon As New clsMovimiento_Tarjeta_Credito
         cupon.getMovimiento_Tarjeta_Credito(id2)
         Assert.Equal(80.0, cupon.getimp_movimiento_tarjeta_credito())
@@ -484,6 +484,17 @@ Public Class AreaF_TesoreriaTests
         Assert.Equal(120.0, cupones.traerImporteCuponesDepositados_x_idCuentaBancaria_HastaFecha(idCuenta, "2026-08-20"))
         Assert.True(cupon.actualizarEstado_MovimientoTarjetaCredito_a_LISTO(id2))
         Assert.Equal("Listo", Valor("SELECT estado_movimiento_tarjeta_credito AS valor FROM movimientos_tarjeta_credito WHERE id_movimiento_tarjeta_credito = @p0", id2))
+
+        ' With no day given, the box's total of coupons taken in through fund movements takes them all.
+        Dim idCaja As Long = NuevaCaja("Caja Cupones F")
+        Dim idMf As Long = NuevoMovimientoFondo(idCaja, NuevoTipoMovimiento("Cobro con tarjeta F", True), True, "2026-08-05")
+        With New clsMovimiento_Tarjeta_Credito_en_Movimiento_Fondo
+            .nuevoMovimiento_Tarjeta_Credito_en_MovimientoFondo()
+            .setfk_id_movimiento_fondo(CStr(idMf)) : .setfk_id_caja(CStr(idCaja)) : .setfk_id_movimiento_tarjeta_credito(CStr(idCuponMaster))
+            Assert.True(.guardarMovimiento_Tarjeta_Credito_en_MovimientoFondo())
+        End With
+        Dim enFondos As New clsMovimientos_Tarjeta_Credito_en_Movimientos_Fondos
+        Assert.Equal(999.0, enFondos.traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos_HastaFecha(FiltroIDCaja:=idCaja))
     End Sub
 
     <Fact>

@@ -387,6 +387,8 @@ Public Class AreaG_ContabilidadTests
         Assert.True(op.esNombreUsuarioRepetido("beto"))
         Assert.False(op.esOperarioRepetidoActualizar("Ana", idAna))
         Assert.True(op.esNombreUsuarioRepetidoActualizar("ana", idBeto))
+        Assert.True(op.existeOperario(idAna))
+        Assert.False(op.existeOperario(idBeto + 1000))
 
         Assert.True(op.validarOperario("ana", "clave"))
         Assert.Equal(CStr(idAna), op.getid_operario())
