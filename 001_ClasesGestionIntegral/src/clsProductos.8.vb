@@ -28,9 +28,13 @@ Partial Public Class clsProductos
         "0.0 AS ""Precio Público"", " &
         "0.0 AS ""Precio Con IVA"", "
 
-        ' The CEIL( and CAST( opened here are closed only by a matching Case below. So when
-        ' boolRedondea is True, strTipoRedondeo must be one of the six listed texts, or the SQL is
-        ' left unbalanced and the query fails.
+        ' The CEIL( and CAST( opened here are closed only by a matching Case below, so a
+        ' strTipoRedondeo other than the six listed texts turns rounding off.
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+            Case Else
+                boolRedondea = False
+        End Select
         If boolRedondea = True Then
             query = query & "CEIL("
         End If
