@@ -82,8 +82,13 @@ Public Class clsListas_Precios
         End If
 
         ' Rounding wraps the whole price, with any tribute included, in CEIL(CAST(. Those two
-        ' brackets are closed only by one of the strTipoRedondeo cases further down. So when
-        ' boolRedondea is True, strTipoRedondeo must be one of the listed names.
+        ' brackets are closed only by one of the strTipoRedondeo cases further down, so any other
+        ' name turns rounding off.
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+            Case Else
+                boolRedondea = False
+        End Select
         If boolRedondea Then query += "CEIL("
         If boolRedondea Then query += "CAST("
         ' A manual price is the amount stored for this product and list, or 0 when there is no
