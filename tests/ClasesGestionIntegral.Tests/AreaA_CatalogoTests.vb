@@ -100,6 +100,14 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(1, productos.getProductosRemotoTORRATIA_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
             Assert.Equal(1, productos.getProductosRemotoPribenor_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
             Assert.Equal(1, productos.getProductosRemotoSelberex_DataSet("ZA TORNILLO").Tables(0).Rows.Count)
+            ' Rounding on with no rounding type chosen leaves the price unrounded.
+            ds = productos.getProductosRemotoIxmerel_DataSet("ZA TORNILLO", 0, idMarca, False, True, "")
+            Assert.Equal(115.5D, CDec(ds.Tables(0).Rows(0)("Precio Sin IVA")))
+            Assert.Equal(1, productos.getProductosRemotoObtaLio_DataSet("ZA TORNILLO", 0, 0, False, True, "").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoEvsaVan_DataSet("ZA TORNILLO", 0, 0, False, True, "").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoTORRATIA_DataSet("ZA TORNILLO", 0, 0, False, True, "").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoPribenor_DataSet("ZA TORNILLO", 0, 0, False, True, "").Tables(0).Rows.Count)
+            Assert.Equal(1, productos.getProductosRemotoSelberex_DataSet("ZA TORNILLO", 0, 0, False, True, "").Tables(0).Rows.Count)
             ' Both words must match; a discontinued product is left out.
             Assert.Equal(2, productos.getProductosRemotoIxmerel_DataSet("ZA RUBRO", idRubro).Tables(0).Rows.Count)
             Assert.True(New clsProducto().actualizarProductoDiscontinuadoTRUE(idDos))
@@ -188,6 +196,10 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(1, New clsProductos_Rubros().getRubros_Productos_DataSet(idMarca).Tables(0).Rows.Count)
             Dim lista As DataTable = New clsProductos().getProductos_DataSet("ZA", 0, "False", idMarca).Tables(0)
             Assert.Equal(2, lista.Rows.Count)
+            ' Rounding on with no rounding type, and a second search text without the first, list
+            ' the brand's products as well.
+            Assert.Equal(2, New clsProductos().getProductos_DataSet("ZA", 0, "False", idMarca, boolRedondea:=True).Tables(0).Rows.Count)
+            Assert.Equal(2, New clsProductos().getProductos_DataSet("", 0, "False", idMarca, Filtro1:="ZA PINZA").Tables(0).Rows.Count)
 
             ' A brand in use is reported; deleting the product removes it.
             Assert.True(New clsProducto_Marca().existeProducto_en_MarcaProducto(idMarca))
@@ -226,6 +238,11 @@ Public Class AreaA_CatalogoTests
             ' Net: 264 x 1.05 = 277.2; with the product's 50 % first: 300 x 1.1 x 1.2 x 1.05 = 415.8.
             Assert.Equal(277.2, lista.getPrecioNetoProducto(idLista, idProducto, False, False, "", False), 6)
             Assert.Equal(415.8, lista.getPrecioNetoProducto(idLista, idProducto, True, False, "", False), 6)
+            ' Rounding on with no rounding type leaves the price unrounded.
+            Assert.Equal(335.412, lista.getPrecioProducto(idLista, idProducto, False, True, "", True, False, False), 6)
+            Assert.Equal(277.2, lista.getPrecioNetoProducto(idLista, idProducto, False, True, "", False), 6)
+            Assert.Equal(1, New clsListas_Precios().getPrecios_x_Lista_DataSet(idLista, 0, idMarca, 0, False, "", True, "", True, False, "", False, False, False).Tables(0).Rows.Count)
+            Assert.Equal(1, New clsProductos_Costos().getProductosCostosUltimaVariacion_DataSet(0, idMarca, "", True, IDListaPrecio:=idLista).Tables(0).Rows.Count)
 
             ' A manual amount in the list replaces the chain; VAT goes on top. No amount gives 0.
             Assert.Equal(0.0, lista.getPrecioProducto(idLista, idProducto, False, False, "", True, False, True))
@@ -378,6 +395,23 @@ Public Class AreaA_CatalogoTests
             demanda.setfk_id_producto(idProducto.ToString())
             Assert.True(demanda.guardarProductoDemandaNoSatisfecha())
             Assert.True(demanda.existeProducto_enProductoDemandaNoSatisfecha(idProducto, 1))
+
+            ' A transfer saved with its date only is stamped at midnight: it is listed from that
+            ' date on and left out of the total up to that date, so it counts once.
+            Dim medianoche As New clsProducto_Transferencia_Stock
+            medianoche.nuevoProductoTransferenciaStock()
+            medianoche.setfec_producto_transferencia_stock("2024-03-05")
+            medianoche.setcan_producto_transferencia_stock("2")
+            medianoche.setcosto_producto_transferencia_stock("5")
+            medianoche.setes_ctacte("True")
+            medianoche.setfk_id_operario(ID_AJENO.ToString())
+            medianoche.setfk_id_producto(idProducto.ToString())
+            medianoche.setfk_id_producto_deposito_origen(idCentral.ToString())
+            medianoche.setfk_id_producto_deposito_destino(idSucursal.ToString())
+            Assert.True(medianoche.guardarProductoTransferenciaStock())
+            Dim transferencias As New clsProductos_Transferencias_Stock
+            Assert.Equal(3.0, transferencias.traerCantidadProductosTransferenciasStock_HastaFecha("True", "2024-03-05", idProducto))
+            Assert.Equal(1, transferencias.getProductosTransferenciasStock_IDProducto_DesdeFecha_DataSet("True", "2024-03-05", idProducto).Tables(0).Rows.Count)
         Finally
             For Each tabla In {"productos_ajustes_stock", "productos_transferencias_stock", "productos_pendientes_clientes", "productos_demanda_no_satisfecha"}
                 Ejecutar("DELETE FROM " & tabla & " WHERE fk_id_producto = @p0", idProducto)
@@ -458,6 +492,11 @@ Public Class AreaA_CatalogoTests
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor(idHarina, idProveedor))
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor_x_Codigo("PRV-H", idProveedor))
             Assert.Equal(1, New clsProductos_Costos_Por_Proveedor().getProductos_Costos_Por_Proveedor_DataSet(idHarina).Tables(0).Rows.Count)
+            ' An active product of the supplier, included in the comparison, is listed under its code.
+            Ejecutar("UPDATE productos SET incluir_en_comparativa = True, cod_comparativa = 'ZA-CMP', fk_id_proveedor = @p0 WHERE id_producto = @p1", idProveedor, idHarina)
+            Dim comparativa As DataTable = New clsProductos().getProductosComparativa_DataSet("ZA-CMP").Tables(0)
+            Assert.Equal(1, comparativa.Rows.Count)
+            Assert.Equal("ZA PROVEEDOR", comparativa.Rows(0)("Proveedor"))
 
             ' Production order: the next number, saved, read back and counted in stock when done.
             Dim orden As New clsOrden_Produccion
@@ -524,6 +563,10 @@ Public Class AreaA_CatalogoTests
             promo.setobs_promocion("ZA")
             Assert.True(promo.guardarPromocion())
             idPromocion = CLng(New clsPromociones().MaximoValor())
+            ' Saved without products yet, it is listed with no items.
+            Dim sinItems As DataTable = New clsPromociones().getPromociones_DataSet("", "", "ZA 2X1").Tables(0)
+            Assert.Equal(1, sinItems.Rows.Count)
+            Assert.Equal(0L, CLng(sinItems.Rows(0)("Items")))
             Dim pxp As New clsProducto_x_Promocion
             pxp.nuevaProducto_x_Promocion()
             pxp.setcan_producto_x_promocion("2")
