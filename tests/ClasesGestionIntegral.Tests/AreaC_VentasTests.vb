@@ -686,6 +686,25 @@ Public Class AreaC_VentasTests
     End Sub
 
     <Fact>
+    Public Sub ProductosVendidosAlClienteSinLosComprobantesAnulados()
+        Base() : Limpiar()
+        ' Two invoices of 2 x 100 of the same product; the second one is cancelled.
+        For Each nro As String In {"81", "82"}
+            Dim idCV As Long = NuevoComprobante(nro)
+            Dim pxi As New clsProducto_x_Item_Comprobante_Venta
+            pxi.nuevoProducto_x_Item_Comprobante_Venta()
+            pxi.setfk_id_producto("9001")
+            pxi.setfk_id_item_comprobante_venta(CStr(NuevoItem(idCV, "2", "100")))
+            Assert.True(pxi.guardarProducto_x_Item_Comprobante_Venta())
+            If nro = "82" Then Assert.True(New clsComprobante_Venta().anularComprobante_Venta(idCV))
+        Next
+        Dim vendidos As DataTable = New clsProductos_x_Items_Comprobantes_Ventas().getProductosVendidosPorCliente_DataSet("True", "2024-03-01", "2024-03-31", 9001).Tables(0)
+        Assert.Equal(1, vendidos.Rows.Count)
+        Assert.Equal(2.0, CDbl(vendidos.Rows(0).Item("Cantidad")), 6)
+        Limpiar() : Quitar()
+    End Sub
+
+    <Fact>
     Public Sub InformesDeVentasSumanLasPercepcionesUnaVezPorComprobante()
         Base() : Limpiar()
         ' One invoice of two items of 1 x 100 (net 200, VAT 42) with two perception rows of 4 and 6.
