@@ -14,6 +14,7 @@ Partial Public Class clsProductos
 
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
+        Try
 
         ' CDate throws if the text is not a valid date.
         If strHastaFecha <> "" Then
@@ -187,7 +188,9 @@ Partial Public Class clsProductos
 
         getProductosConStock_DataSet = conPostgreSQL.consultas_DataSet(query)
 
-        conPostgreSQL.closeConection()
+        Finally
+            conPostgreSQL.closeConection()
+        End Try
 
     End Function
 
