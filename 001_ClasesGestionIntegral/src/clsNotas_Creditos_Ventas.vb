@@ -47,7 +47,7 @@ Public Class clsNotas_Creditos_Ventas
         query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
         query &= "),0) "
         query &= " + "
-        query &= "Coalesce(SUM( "
+        query &= "Coalesce(SUM(( "
         query &= "(icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) "
         query &= "+ "
         query &= "((icv.porc_iva_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
@@ -55,8 +55,9 @@ Public Class clsNotas_Creditos_Ventas
         query &= "((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
         query &= "+ "
         query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
-        query &= "),0) "
+        query &= ") "
         query &= "* cv.porc_desc_comprobante_venta /100 "
+        query &= "),0) "
         query &= "+ "
         ' The perception subquery sums all perception rows of the voucher and counts only on the
         ' voucher's first item row, so a voucher with 3 items and perception 50 adds 50.
@@ -74,11 +75,8 @@ Public Class clsNotas_Creditos_Ventas
         query &= "AND ncv.fk_id_comprobante_venta = " & idComprobante & " "
         query &= "AND icv.fk_id_comprobante_venta = cv.id_comprobante_venta "
         query &= "AND cv.estado_comprobante_venta = 'activo' "
-        ' There is one result row per distinct header discount across the matching notes, and only
-        ' the row getCampo reads is returned. With no matching items GROUP BY gives no row at all,
-        ' so Coalesce does not apply and the value is whatever obtenerNumeroNoNulo makes of the
-        ' missing field.
-        query &= "GROUP BY cv.porc_desc_comprobante_venta "
+        ' The header discount is applied per item row, so one row covers all matching notes, and
+        ' Coalesce gives 0 when there are none.
         conPostgreSQL.consultas(query)
         Dim valor As Double = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe"))
         conPostgreSQL.closeConection()
