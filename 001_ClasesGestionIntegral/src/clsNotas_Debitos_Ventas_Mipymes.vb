@@ -67,7 +67,7 @@ Public Class clsNotas_Debitos_Ventas_Mipymes
         query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
         query &= "),0) "
         query &= " + "
-        query &= "Coalesce(SUM( "
+        query &= "Coalesce(SUM(( "
         query &= "(icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta) "
         query &= "+ "
         query &= "((icv.porc_iva_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
@@ -75,8 +75,9 @@ Public Class clsNotas_Debitos_Ventas_Mipymes
         query &= "((icv.porc_desc_item_comprobante_venta * (icv.can_item_comprobante_venta * icv.imp_neto_item_comprobante_venta)) / 100) "
         query &= "+ "
         query &= "(icv.can_item_comprobante_venta * icv.imp_int_item_comprobante_venta) "
-        query &= "),0) "
+        query &= ") "
         query &= "* cv.porc_desc_comprobante_venta /100 "
+        query &= "),0) "
         query &= "+ "
         ' The perception rows of the voucher are summed and taken only on its first item row, so a
         ' note with 2 items and a perception of 30 adds 30.
@@ -95,8 +96,6 @@ Public Class clsNotas_Debitos_Ventas_Mipymes
         query &= "AND icv.fk_id_comprobante_venta = cv.id_comprobante_venta "
         ' Matches the state 'activo' in lowercase.
         query &= "AND cv.estado_comprobante_venta = 'activo' "
-        ' Notes with different voucher discount percentages give separate result rows.
-        query &= "GROUP BY cv.porc_desc_comprobante_venta "
 
         conPostgreSQL.consultas(query)
 
