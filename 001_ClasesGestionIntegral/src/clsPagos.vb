@@ -686,6 +686,12 @@ Public Class clsPagos
             query = query + "AND (pro.raz_soc_proveedor ILIKE '" & FiltroProveedor & "') "
         End If
 
+        If FiltroNroPago <> "" Then
+            If util.esNumero(FiltroNroPago) Then
+                query = query + "AND (p.nro_pago = " & FiltroNroPago & ") "
+            End If
+        End If
+
         'agrego la fecha desde y hasta exacta de la consulta
         If fechaDesde <> "" And fechaHasta <> "" Then
             ' CDate parses with the current culture. Both dates must be given; with only one, no
@@ -2483,8 +2489,8 @@ Public Class clsPagos
 
         query = query + ")"
 
-        ' CStr writes the tolerance into the SQL as text. Balances equal to or below it are
-        ' hidden.
+        ' The tolerance is written into the SQL as invariant-culture text. Balances equal to or
+        ' below it are hidden.
         query = query + " > " & Global_dblRedondeo.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
 
         If fechaDesde <> "" Then
