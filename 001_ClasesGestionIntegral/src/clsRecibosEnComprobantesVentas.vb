@@ -123,9 +123,6 @@ Public Class clsRecibos_en_Comprobantes_Ventas
                                                                                    Optional FiltroCliente As String = "", _
                                                                                    Optional FiltroIDOperario As Long = 0) As DataSet
 
-        conPostgreSQL = New clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
-
         query = "SELECT "
         query += "r.id_recibo AS ""ID"", "
         query += "r.fec_recibo AS ""Fecha"", "
@@ -213,6 +210,8 @@ Public Class clsRecibos_en_Comprobantes_Ventas
         query = query & "|| '-') || "
         query = query & "repeat('0', 8 - length(text(r.nro_recibo)))) || r.nro_recibo "
 
+        conPostgreSQL = New clsConectarPostgreSQL()
+        conPostgreSQL.openConection("")
         Dim consulta As DataSet = conPostgreSQL.consultas_DataSet(query)
         conPostgreSQL.closeConection()
         Return consulta
@@ -435,18 +434,18 @@ Public Class clsRecibo_en_Comprobante_Venta
 
     Public Function guardarRecibo_en_Comprobante_Venta() As Boolean
 
-        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
-        conPostgreSQL.openConection("")
         ' The id column is left out of the list and takes the table's default.
         query = "INSERT INTO Recibos_en_Comprobantes_Ventas "
         query &= "(fk_id_recibo, "
         query &= "imp_recibo_en_comprobante_venta, "
         query &= "fk_id_comprobante_venta) "
         ' CLng and CDbl throw on empty or non-numeric fields before anything is sent. The numbers
-        ' are concatenated as text using the current culture.
+        ' are concatenated as text, the amount using the invariant culture.
         query &= "VALUES (" & CLng(v_fk_id_recibo) & ", "
-        query &= CDbl(v_imp_recibo_en_comprobante_venta) & ", "
+        query &= CDbl(v_imp_recibo_en_comprobante_venta).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_comprobante_venta) & ") "
+        conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
+        conPostgreSQL.openConection("")
         guardarRecibo_en_Comprobante_Venta = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
 
