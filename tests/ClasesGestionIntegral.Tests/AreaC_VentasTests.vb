@@ -461,6 +461,33 @@ Public Class AreaC_VentasTests
     End Sub
 
     <Fact>
+    Public Sub NotasDeCreditoYDebitoConDistintoDescuentoSeSuman()
+        Base() : Limpiar()
+        Dim idFac As Long = NuevoComprobante("49")
+        NuevoItem(idFac, "1", "1000")
+        ' Two notes of each kind, without and with a voucher discount of 10 %: 121 + 133.1.
+        For Each porcDesc As String In {"0", "10"}
+            Dim idNC As Long = NuevoComprobante("5" & porcDesc, tipo:="9002", porcDesc:=porcDesc)
+            NuevoItem(idNC, "1", "100")
+            Dim nc As New clsNota_Credito_Venta
+            nc.nuevaNota_Credito_Venta()
+            nc.setfk_id_comprobante_venta(CStr(idFac))
+            nc.setfk_id_comprobante_nota_credito_venta(CStr(idNC))
+            Assert.True(nc.guardarNota_Credito_Venta())
+            Dim idND As Long = NuevoComprobante("6" & porcDesc, tipo:="9003", porcDesc:=porcDesc)
+            NuevoItem(idND, "1", "100")
+            Dim nd As New clsNota_Debito_Venta_Mipyme
+            nd.nuevaNota_Debito_Venta_Mipyme()
+            nd.setfk_id_comprobante_venta(CStr(idFac))
+            nd.setfk_id_comprobante_nota_debito_venta(CStr(idND))
+            Assert.True(nd.guardarNota_Debito_Venta_Mipyme())
+        Next
+        Assert.Equal(254.1, New clsNotas_Creditos_Ventas().getSumaImporte_Notas_Creditos_Ventas_x_ComprobanteVenta(idFac), 6)
+        Assert.Equal(254.1, New clsNotas_Debitos_Ventas_Mipymes().getSumaImporte_Notas_Debitos_Ventas_Mipymes_x_ComprobanteVenta(idFac), 6)
+        Limpiar() : Quitar()
+    End Sub
+
+    <Fact>
     Public Sub LibroIVAVentasDelPeriodo()
         Base() : Limpiar()
         Dim libro As New clsLibroIVAVenta

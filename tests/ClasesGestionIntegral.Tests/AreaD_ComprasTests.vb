@@ -689,6 +689,10 @@ Public Class AreaD_ComprasTests
         Assert.Equal(1, listado.Rows.Count)
         Assert.Equal(30.0, CDbl(listado.Rows(0).Item("Importe")), 6)
         Assert.Equal("CORPORATIVA D C-2", listado.Rows(0).Item("Detalle"))
+        ' The box listing by payment number shows only that payment.
+        Dim pagosCaja = New clsPagos().getPagosCaja_DataSet("", FiltroNroPago:="31").Tables(0)
+        Assert.Equal(1, pagosCaja.Rows.Count)
+        Assert.Equal(idContado, CLng(pagosCaja.Rows(0).Item("ID")))
     End Sub
 
     <Fact>
