@@ -458,6 +458,17 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(32.0, items.traerImporteProductosFormulasItems(idFormula))
             Assert.Equal(2, items.getProductosFormulasItems_DataSet(idFormula).Tables(0).Rows.Count)
             Assert.True(New clsProducto_Formula_Item().existeProducto_en_Formula(idHarina))
+            ' Editing the formula as loaded keeps its operator, so it is still found afterwards.
+            Dim editada As New clsProducto_Formula
+            editada.getProductoFormula(idPan)
+            editada.setobs_producto_formula("ZA EDITADA")
+            editada.setfec_ult_act_producto_formula("2024-04-01 11:00:00")
+            Assert.True(editada.actualizarProductoFormula(idPan))
+            Dim releida As New clsProducto_Formula
+            releida.getProductoFormula(idPan)
+            Assert.Equal("ZA EDITADA", releida.getobs_producto_formula())
+            Assert.Equal(ID_AJENO.ToString(), releida.getfk_id_operario())
+            Assert.Equal("ZA OPERARIO", releida.getdes_operario())
 
             ' A new flour cost goes to the product, its history and the formula items, and the
             ' bread's cost becomes (3 x 12 + 1 x 2) / 2 = 19.
@@ -475,6 +486,11 @@ Public Class AreaA_CatalogoTests
             Assert.Equal(19.0, CDbl(p.getcosto_producto()))
             Assert.Equal("02/04/2024", costo.traerUltimoCambioCosto(idHarina))
             Assert.Equal(1, New clsProductos_Costos().getProductosCostos_DataSet(idPan).Tables(0).Rows.Count)
+            ' A cost row read back carries its operator.
+            Dim costoLeido As New clsProducto_Costo
+            costoLeido.getProductoCosto(CLng(Valor("SELECT MAX(id_producto_costo) AS valor FROM productos_costos WHERE fk_id_producto = @p0", idHarina)))
+            Assert.Equal(ID_AJENO.ToString(), costoLeido.getfk_id_operario())
+            Assert.Equal("ZA OPERARIO", costoLeido.getdes_operario())
 
             ' Costs by supplier: one active cost per product and supplier.
             Dim cpp As New clsProducto_Costo_Por_Proveedor
@@ -491,6 +507,13 @@ Public Class AreaA_CatalogoTests
             Assert.True(cpp.guardarProductoCostoPorProveedor())
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor(idHarina, idProveedor))
             Assert.True(cpp.existeProducto_enProductoCostoPorProveedor_x_Codigo("PRV-H", idProveedor))
+            ' Loaded by id or by product and supplier, the record names its supplier.
+            Dim cppLeido As New clsProducto_Costo_Por_Proveedor
+            cppLeido.getProductoCostoPorProveedor(idHarina, idProveedor)
+            Assert.Equal("ZA PROVEEDOR", cppLeido.getraz_soc_proveedor())
+            Dim cppPorId As New clsProducto_Costo_Por_Proveedor
+            cppPorId.getProductoCostoPorProveedor(CLng(cppLeido.getid_producto_costo_por_proveedor()))
+            Assert.Equal("ZA PROVEEDOR", cppPorId.getraz_soc_proveedor())
             Assert.Equal(1, New clsProductos_Costos_Por_Proveedor().getProductos_Costos_Por_Proveedor_DataSet(idHarina).Tables(0).Rows.Count)
             ' An active product of the supplier, included in the comparison, is listed under its code.
             Ejecutar("UPDATE productos SET incluir_en_comparativa = True, cod_comparativa = 'ZA-CMP', fk_id_proveedor = @p0 WHERE id_producto = @p1", idProveedor, idHarina)
