@@ -138,7 +138,10 @@ Public Class AreaC_VentasTests
         Assert.True(cxi.guardarConcepto_x_Item_Comprobante_Venta())
         Assert.True(cxi.existeConcepto_x_Item_Comprobante_Venta(item2))
         Assert.Equal("FLETE C", cxi.getdes_concepto_venta())
+        ' Before the first perception the client has no first perception date.
+        Assert.Equal("", New clsPercepciones_x_Comprobantes_Ventas().traerFechaPrimerPercepcionPorCliente(9001))
         NuevaPercepcion(idCV, "30")
+        Assert.Equal(#3/10/2024#, CDate(New clsPercepciones_x_Comprobantes_Ventas().traerFechaPrimerPercepcionPorCliente(9001)))
 
         ' Lines: 200 and 40 (50 - 20 %), net 240 - 10 % = 216, VAT 45.36, internal tax 5, perception 30.
         Dim items As New clsItems_Comprobantes_Ventas

@@ -547,9 +547,10 @@ Public Class AreaD_ComprasTests
         Assert.True(ncp.guardarNotaCreditoCompra_en_Pago())
         Assert.True(GuardarRetencion(idPago, "501", "30"))
 
-        ' Withholding 30 + cash 50 x 2 + other 50 + transfer 400 + cheque 200 + own cheque 300 - credit note 20.
+        ' Withholding 30 + cash 50 x 2 + other 50 + transfer 400 + cheque 200 + own cheque 300
+        ' + bank deposit 60 + own card 70 - credit note 20.
         Dim pago As New clsPago
-        Assert.Equal(1060.0, pago.traerImportePago(idPago), 6)
+        Assert.Equal(1190.0, pago.traerImportePago(idPago), 6)
 
         Dim pcc As New clsPago_en_Comprobante_Compra
         pcc.nuevoPago_en_Comprobante_Compra()
@@ -571,8 +572,11 @@ Public Class AreaD_ComprasTests
         paj.setimp_pago_en_ajuste_cuenta_corriente_proveedor("100") : paj.setes_saldo_pago_anterior("False")
         Assert.True(paj.guardarPago_en_Ajuste_Cuenta_Corriente_Proveedor())
 
-        ' Unapplied: the amount plus bank deposit 60 and own card 70, less 500 and 100 applied.
+        ' Unapplied: the amount less 500 and 100 applied.
         Assert.Equal(590.0, pago.traerImportePagoSinImputar(idPago), 6)
+        ' The lists of a voucher's and an adjustment's payments show the same amount.
+        Assert.Equal(1190.0, CDbl(New clsPagos_en_Comprobantes_Compras().getPagos_en_Comprobantes_Compras_idCC_Dataset(idCC).Tables(0).Rows(0).Item("Importe")), 6)
+        Assert.Equal(1190.0, CDbl(New clsPagos_en_Ajustes_Cuentas_Corrientes_Proveedores().getPagos_en_Ajustes_Cuenta_Corriente_Proveedores_idACCP_Dataset(idAjuste).Tables(0).Rows(0).Item("Importe")), 6)
         Assert.True(pcc.existeImputaciones_en_Pago(idPago))
         Assert.True(paj.existeImputaciones_en_Ajuste(idAjuste))
         ' The voucher (1210) keeps 710 to pay.
@@ -592,6 +596,53 @@ Public Class AreaD_ComprasTests
         Assert.Equal(1190.0, pago.traerImportePagoSinImputar(idPago), 6)
         Assert.True(pago.eliminarPago(idPago))
         Assert.Equal("0", Valor("SELECT COUNT(*) AS valor FROM pagos"))
+    End Sub
+
+    <Fact>
+    Public Sub PagoConNotaDeVariosItemsYRegimenCuentaElRegimenUnaVez()
+        Ejecutar("INSERT INTO cajas (id_caja, des_caja) VALUES (4001, 'CAJA')")
+        Ejecutar("INSERT INTO efectivo_medio_de_pago (id_efectivo_medio_de_pago, imp_efectivo_medio_de_pago, imp_equivalente_peso) VALUES (4001, 50, 2)")
+        Dim idCuenta = GuardarCuentaImputacion("MERCADERIA")
+        Dim idCC = GuardarComprobante(4001, 95, "0")
+        GuardarItem(idCC, "1", "100", "0", "0", "0", idCuenta, "")
+        ' A credit note of two items of 20 and a regime of 30: 70 off cash of 100.
+        Dim idNC = GuardarComprobante(4002, 4, "0")
+        GuardarItem(idNC, "1", "20", "0", "0", "0", idCuenta, "")
+        GuardarItem(idNC, "1", "20", "0", "0", "0", idCuenta, "")
+        GuardarRegimen(idNC, "30")
+
+        Dim idPago = GuardarPago("17")
+        Dim e As New clsEfectivo_Medio_De_Pago_en_Pago
+        e.nuevoEfectivo_Medio_de_Pago_en_Pago() : e.setfk_id_pago(CStr(idPago)) : e.setfk_id_caja("4001") : e.setfk_id_efectivo_medio_de_pago("4001")
+        Assert.True(e.guardarEfectivo_Medio_de_Pago_en_Pago())
+        Dim ncp As New clsNota_Credito_Compra_en_Pago
+        ncp.nuevoNotaCreditoCompra_en_Pago() : ncp.setfk_id_pago(CStr(idPago)) : ncp.setfk_id_caja("4001") : ncp.setfk_id_comprobante_compra(CStr(idNC))
+        Assert.True(ncp.guardarNotaCreditoCompra_en_Pago())
+        Assert.Equal(30.0, New clsPago().traerImportePago(idPago), 6)
+
+        Dim pcc As New clsPago_en_Comprobante_Compra
+        pcc.nuevoPago_en_Comprobante_Compra()
+        pcc.setfk_id_pago(CStr(idPago)) : pcc.setfk_id_comprobante_compra(CStr(idCC))
+        pcc.setimp_pago_en_comprobante_compra("20") : pcc.setimp_neto_pago_en_comprobante_compra("20")
+        Assert.True(pcc.guardarPago_en_Comprobante_Compra())
+        Dim aj As New clsAjuste_Cuenta_Corriente_Proveedores
+        aj.nuevoAjuste_Cuenta_Corriente_Proveedor()
+        aj.setdes_ajuste_cuenta_corriente_proveedor("DIFERENCIA")
+        aj.setfec_ajuste_cuenta_corriente_proveedor("2024-06-01")
+        aj.setfk_id_proveedor("4001")
+        aj.setes_ctacte("True")
+        aj.setimp_ajuste_cuenta_corriente_proveedor("10")
+        Assert.True(aj.guardarAjuste_Cuenta_Corriente_Proveedor())
+        Dim idAjuste = CLng(Valor("SELECT MAX(id_ajuste_cuenta_corriente_proveedor) AS valor FROM ajustes_cuenta_corriente_proveedores"))
+        Dim paj As New clsPago_en_Ajuste_Cuenta_Corriente_Proveedor
+        paj.nuevoPago_en_Ajuste_Cuenta_Corriente_Proveedor()
+        paj.setfk_id_pago(CStr(idPago)) : paj.setfk_id_ajuste_cuenta_corriente_proveedor(CStr(idAjuste))
+        paj.setimp_pago_en_ajuste_cuenta_corriente_proveedor("10")
+        Assert.True(paj.guardarPago_en_Ajuste_Cuenta_Corriente_Proveedor())
+
+        ' The payment lists of the voucher and of the adjustment show the same 30.
+        Assert.Equal(30.0, CDbl(New clsPagos_en_Comprobantes_Compras().getPagos_en_Comprobantes_Compras_idCC_Dataset(idCC).Tables(0).Rows(0).Item("Importe")), 6)
+        Assert.Equal(30.0, CDbl(New clsPagos_en_Ajustes_Cuentas_Corrientes_Proveedores().getPagos_en_Ajustes_Cuenta_Corriente_Proveedores_idACCP_Dataset(idAjuste).Tables(0).Rows(0).Item("Importe")), 6)
     End Sub
 
     <Fact>
