@@ -871,8 +871,8 @@ Public Class clsPagos
     End Function
 
     ''' <summary>
-    ''' Payments of one supplier that are not fully applied. "Importe" is the payment total, which
-    ''' leaves out card amounts. "Ajustes" and "CC" are the parts applied to current-account
+    ''' Payments of one supplier that are not fully applied. "Importe" is the payment total, card
+    ''' amounts included. "Ajustes" and "CC" are the parts applied to current-account
     ''' adjustments and to purchase invoices, "TotalImputado" is their sum, and "SinImputar" is
     ''' Importe minus TotalImputado. Example: Importe 1000, Ajustes 200 and CC 799.99 give
     ''' SinImputar 0.01, and the row appears only if Global_dblRedondeo is below 0.01.
@@ -950,6 +950,15 @@ Public Class clsPagos
         query = query + "WHERE "
         query = query + "mcb.id_movimiento_cuenta_bancaria = mcbp.fk_id_movimiento_cuenta_bancaria "
         query = query + "AND mcbp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
         query = query + ",0)"
 
         query = query + " + "
@@ -1123,6 +1132,15 @@ Public Class clsPagos
         query = query + "WHERE "
         query = query + "mcb.id_movimiento_cuenta_bancaria = mcbp.fk_id_movimiento_cuenta_bancaria "
         query = query + "AND mcbp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
         query = query + ",0)"
 
         query = query + " + "
@@ -1305,6 +1323,15 @@ Public Class clsPagos
         query = query + " + "
 
         query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
         query = query + "(SELECT SUM(c.imp_cheque) "
         query = query + "FROM "
         query = query + "Cheques AS c, "
@@ -1411,7 +1438,7 @@ Public Class clsPagos
 
     ''' <summary>
     ''' Sum of one supplier's payment totals up to and including fechaHasta. An idProveedor of 0
-    ''' means all suppliers, and an empty fechaHasta means no date limit. Card amounts are not part
+    ''' means all suppliers, and an empty fechaHasta means no date limit. Card amounts are part
     ''' of this total. Both optional flags act only on the exact text "True". strSoloPagosSinEnlazar
     ''' keeps only payments with no row in pagos_en_comprobantes_compras.
     ''' strNoIncluirNCEnImporteFinal drops credit notes and their special-regime amounts.
@@ -1483,6 +1510,15 @@ Public Class clsPagos
         query = query + "WHERE "
         query = query + "mcb.id_movimiento_cuenta_bancaria = mcbp.fk_id_movimiento_cuenta_bancaria "
         query = query + "AND mcbp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
         query = query + ",0)"
 
         query = query + " + "
@@ -1605,8 +1641,8 @@ Public Class clsPagos
 
     ''' <summary>
     ''' Payments of one supplier made after fechaDesde, one row per payment. The total is built as
-    ''' in traerImportePagos_x_Proveedor_HastaFecha, with the same two "True" flags and no card
-    ''' amounts. The aliases are unquoted, so PostgreSQL folds them to lowercase: the DataSet
+    ''' in traerImportePagos_x_Proveedor_HastaFecha, card amounts included, with the same two
+    ''' "True" flags. The aliases are unquoted, so PostgreSQL folds them to lowercase: the DataSet
     ''' columns are id, fecha, salida, proveedor, importe and observaciones.
     ''' </summary>
     Public Function getPagos_x_idProveedor_DesdeFecha_DataSet(idProveedor As Int64, fechaDesde As String, esCtaCte As String, _
@@ -1684,6 +1720,15 @@ Public Class clsPagos
         query = query + "WHERE "
         query = query + "mcb.id_movimiento_cuenta_bancaria = mcbp.fk_id_movimiento_cuenta_bancaria "
         query = query + "AND mcbp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
         query = query + ",0)"
 
         query = query + " + "
@@ -1892,7 +1937,7 @@ Public Class clsPagos
         'TARJETA DE CREDITO
         query = query + " + "
 
-        ' Card amounts are part of this total, unlike in the per-supplier totals above.
+        ' Card amounts are part of this total, as in the per-supplier totals above.
         query = query + "Coalesce("
         query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
         query = query + "FROM "
@@ -2093,8 +2138,8 @@ Public Class clsPagos
     ''' <summary>
     ''' Unapplied balances of one supplier's payments after fechaDesde. Here "Importe" is the
     ''' balance, meaning the total minus the parts applied to adjustments and purchase invoices, and
-    ''' card amounts are included. getPagosConSaldo_x_Proveedor_DataSet leaves card amounts out of
-    ''' its balance, so the two can differ. Only balances above Global_dblRedondeo are returned.
+    ''' card amounts are included, as in the balance of getPagosConSaldo_x_Proveedor_DataSet. Only
+    ''' balances above Global_dblRedondeo are returned.
     ''' </summary>
     Public Function getSaldosPagos_x_idProveedor_DesdeFecha_DataSet(idProveedor As Int64, fechaDesde As String, esCtaCte As String) As DataSet
 
@@ -2513,8 +2558,8 @@ Public Class clsPagos
 
     ''' <summary>
     ''' Total of all payments in a date range, returned as a Double. Both dates must be given for a
-    ''' date filter; otherwise every payment is summed. Card amounts, credit notes and
-    ''' special-regime amounts are not included.
+    ''' date filter; otherwise every payment is summed. Card amounts are included; credit notes and
+    ''' special-regime amounts are not.
     ''' </summary>
     Public Function getEstadisticaEgresosPorDia(esCtaCte As String, fechaDesde As String, fechaHasta As String) As Double
 
@@ -2578,6 +2623,15 @@ Public Class clsPagos
         query = query + "WHERE "
         query = query + "mcb.id_movimiento_cuenta_bancaria = mcbp.fk_id_movimiento_cuenta_bancaria "
         query = query + "AND mcbp.fk_id_pago = p.id_pago) "
+        query = query + ",0)"
+
+        query = query + " + "
+
+        query = query + "Coalesce("
+        query = query + "(SELECT SUM(tcpp.imp_tarjeta_credito_propia_en_pago) "
+        query = query + "FROM "
+        query = query + "tarjetas_creditos_propias_en_pagos AS tcpp "
+        query = query + "WHERE tcpp.fk_id_pago = p.id_pago) "
         query = query + ",0)"
 
         query = query + " + "
