@@ -744,6 +744,18 @@ Public Class AreaD_ComprasTests
         Dim pagosCaja = New clsPagos().getPagosCaja_DataSet("", FiltroNroPago:="31").Tables(0)
         Assert.Equal(1, pagosCaja.Rows.Count)
         Assert.Equal(idContado, CLng(pagosCaja.Rows(0).Item("ID")))
+
+        ' The card amounts count in the supplier's payment totals, balances and the day's outgoings.
+        Dim pagos As New clsPagos
+        Dim conSaldo = pagos.getPagosConSaldo_x_Proveedor_DataSet(4001, "True").Tables(0)
+        Assert.Equal(1, conSaldo.Rows.Count)
+        Assert.Equal(70.0, CDbl(conSaldo.Rows(0).Item("Importe")), 6)
+        Assert.Equal(70.0, CDbl(conSaldo.Rows(0).Item("SinImputar")), 6)
+        Assert.Equal(70.0, pagos.traerImportePagos_x_Proveedor_HastaFecha(4001, "", "2024-06-15"), 6)
+        Dim desde = pagos.getPagos_x_idProveedor_DesdeFecha_DataSet(4001, "2024-06-01", "").Tables(0)
+        Assert.Equal(2, desde.Rows.Count)
+        Assert.Equal(30.0, CDbl(desde.Rows(1).Item("importe")), 6)
+        Assert.Equal(30.0, pagos.getEstadisticaEgresosPorDia("", "2024-06-20", "2024-06-20"), 6)
     End Sub
 
     <Fact>
