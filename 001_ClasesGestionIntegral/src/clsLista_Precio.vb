@@ -300,11 +300,7 @@ Public Class clsLista_Precio
         query += "p.porc_iva_producto, "
         ' The CEIL( and CAST( opened here are closed only by one of the six strTipoRedondeo cases
         ' below, so any other label turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea Then
             query += "CEIL("
         End If
@@ -520,12 +516,8 @@ Public Class clsLista_Precio
         conPostgreSQL.openConection("")
 
         query = "select "
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea Then
             query += "CEIL("
         End If

@@ -3,6 +3,7 @@ Imports ClasesConexionGestionIntegral
 Public Class clsListas_Precios
 
     Private query As String
+    Private util As New clsUtilidades
 
     ''' <summary>
     ''' Returns the highest list id, read back as text.
@@ -84,11 +85,7 @@ Public Class clsListas_Precios
         ' Rounding wraps the whole price, with any tribute included, in CEIL(CAST(. Those two
         ' brackets are closed only by one of the strTipoRedondeo cases further down, so any other
         ' name turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea Then query += "CEIL("
         If boolRedondea Then query += "CAST("
         ' A manual price is the amount stored for this product and list, or 0 when there is no

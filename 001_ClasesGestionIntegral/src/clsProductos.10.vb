@@ -26,11 +26,7 @@ Partial Public Class clsProductos
     query = query & "0.0 AS ""Precio Con IVA"", "
     ' CEIL( and CAST( stay open until the Select after the price expression closes them, so a
     ' strTipoRedondeo that matches none of the case strings there turns rounding off.
-    Select Case strTipoRedondeo
-      Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-      Case Else
-        boolRedondea = False
-    End Select
+    If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
     If boolRedondea Then
       query = query & "CEIL("
     End If

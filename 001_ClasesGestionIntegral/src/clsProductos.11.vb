@@ -16,12 +16,8 @@ Partial Public Class clsProductos
         query &= "p.des_producto AS ""Detalle"", "
         query &= "p.imagen_producto AS ""Imagen"", "
 
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         ' CEIL is opened before CAST here, and each rounding suffix below must close them in the
         ' reverse order, CAST first and then CEIL.
         If boolRedondea Then

@@ -23,13 +23,7 @@ Partial Public Class clsProductos
         query &= "p.cod_producto AS ""Código"", "
         query &= "p.des_producto AS ""Detalle"", "
         query &= "p.imagen_producto AS ""Imagen"", "
-        If boolRedondea = True Then
-            Select Case strTipoRedondeo
-                Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-                Case Else
-                    boolRedondea = False
-            End Select
-        End If
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         ' The CEIL( and CAST( opened here are closed only by the rounding suffix chosen from
         ' strTipoRedondeo below, so the two parts must stay in step.
         If boolRedondea = True Then

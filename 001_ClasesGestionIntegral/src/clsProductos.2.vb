@@ -69,12 +69,8 @@ Partial Public Class clsProductos
 
         query += "p.des_producto AS ""Detalle"", "
 
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         ' The CEIL( and CAST( opened here are closed by the text appended in the rounding Select
         ' Case below. Both blocks must stay in step, or the SQL will not parse.
         If boolRedondea = True Then

@@ -27,12 +27,8 @@ Partial Public Class clsProductos
         query += "p.imagen_producto AS ""Imagen"", "
         query += "0.0 AS ""Precio Público"", "
         query += "0.0 AS ""Precio Con IVA"", "
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         ' CEIL has to be opened before CAST. The closing text added after the price expression
         ' divides the numeric value inside CEIL and multiplies by the step outside it.
         If boolRedondea Then

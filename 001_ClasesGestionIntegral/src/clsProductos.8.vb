@@ -30,11 +30,7 @@ Partial Public Class clsProductos
 
         ' The CEIL( and CAST( opened here are closed only by a matching Case below, so a
         ' strTipoRedondeo other than the six listed texts turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea = True Then
             query = query & "CEIL("
         End If

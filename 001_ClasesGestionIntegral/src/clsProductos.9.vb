@@ -33,7 +33,7 @@ Partial Public Class clsProductos
 
         ' Both openings must be added together with the closing text in the Select below. Adding
         ' one without the other breaks the parentheses.
-        If boolRedondea AndAlso Array.IndexOf(New String() {"Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"}, strTipoRedondeo) < 0 Then boolRedondea = False
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea Then query &= "CEIL("
         If boolRedondea Then query &= "CAST("
 

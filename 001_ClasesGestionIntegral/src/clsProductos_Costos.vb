@@ -5,6 +5,7 @@ Public Class clsProductos_Costos
     ''' discarded.
     ''' </summary>
     Private query As String
+    Private util As New clsUtilidades
 
 
     Public Sub New()
@@ -71,12 +72,8 @@ Public Class clsProductos_Costos
         query &= "0.0 AS ""% Variación"", "
         query &= "0.0 AS ""Costo Nuevo"", "
         query &= "'' AS ""Fecha Costo Nuevo"", "
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         ' CEIL( and CAST( are opened here and only closed by the rounding cases below. So
         ' everything in between, p.imp_tributo included, is rounded as one amount.
         If boolRedondea Then
@@ -432,12 +429,8 @@ Public Class clsProductos_Costos
         query &= "0.0 AS ""% Variación"", "
         query &= "0.0 AS ""Costo Nuevo"", "
         query &= "'' AS ""Fecha Costo Nuevo"", "
-        ' A rounding type other than these six turns rounding off.
-        Select Case strTipoRedondeo
-            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
-            Case Else
-                boolRedondea = False
-        End Select
+        ' A rounding type that esTipoRedondeo does not know turns rounding off.
+        If Not util.esTipoRedondeo(strTipoRedondeo) Then boolRedondea = False
         If boolRedondea Then
             query &= "CEIL("
         End If

@@ -148,6 +148,18 @@ Public Class clsUtilidades
         Return logValidar
     End Function
 
+    ''' <summary>
+    ''' True for the six rounding types whose closing text the price queries write after their
+    ''' CEIL(CAST(. Any other text, "" included, turns their rounding off.
+    ''' </summary>
+    Function esTipoRedondeo(ByVal strTipoRedondeo As String) As Boolean
+        Select Case strTipoRedondeo
+            Case "Centecimal", "Decimal", "Enteros de 5 en 5", "Enteros de 10 en 10", "Enteros de 50 en 50", "Enteros de 100 en 100"
+                Return True
+        End Select
+        Return False
+    End Function
+
     Function esNumero(ByVal Numero As String) As Boolean
         Dim logValidar As Boolean = False
         Me.strMensajeError = "La número ingresado no es válido.!"
