@@ -88,7 +88,7 @@ Public Class clsProducto_Costo
 
             Dim ds As New DataSet
             ds = clsProductos_Formulas_Items.getProductosEnFormulas_DataSet(CLng(v_fk_id_producto))
-            Dim idPFI As Long
+            Dim idPF As Long
             Dim idPFI_PP As Long
             Dim impPF As Double
             Dim cantPF As Double
@@ -96,13 +96,13 @@ Public Class clsProducto_Costo
             Dim impPFITotal As Double
 
             For j = 0 To ds.Tables("TablaMultiple").Rows.Count - 1
-                idPFI = CLng(ds.Tables("TablaMultiple").Rows(j).Item("IDPF"))
+                idPF = CLng(ds.Tables("TablaMultiple").Rows(j).Item("IDPF"))
                 idPFI_PP = CLng(ds.Tables("TablaMultiple").Rows(j).Item("IDProductoProducido"))
 
                 impPF = CDbl(ds.Tables("TablaMultiple").Rows(j).Item("Costo"))
                 cantPF = CDbl(ds.Tables("TablaMultiple").Rows(j).Item("CantFormula"))
 
-                impPFITotal = clsProductos_Formulas_Items.traerImporteProductosFormulasItems(idPFI)
+                impPFITotal = clsProductos_Formulas_Items.traerImporteProductosFormulasItems(idPF)
                 ' Unit cost is the formula total divided by the formula quantity; for example, a
                 ' total of 150 over a quantity of 3 gives 50. A CantFormula of 0 gives Infinity or
                 ' NaN as a Double rather than raising an error.
@@ -288,22 +288,22 @@ Public Class clsProducto_Costo
 
         query += "limit 1"
 
-        Dim strFetchPrecioVenta As String
+        Dim strFechaCambioCosto As String
 
         conPostgreSQL.consultas(query)
 
         If conPostgreSQL.estaVacio() = False Then
 
-            strFetchPrecioVenta = Format(CDate(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))), "dd/MM/yyyy").ToString.Trim
+            strFechaCambioCosto = Format(CDate(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))), "dd/MM/yyyy").ToString.Trim
             v_imp_producto_costo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("imp_producto_costo"))
 
         Else
-            strFetchPrecioVenta = ""
+            strFechaCambioCosto = ""
         End If
 
         conPostgreSQL.closeConection()
 
-        Return strFetchPrecioVenta
+        Return strFechaCambioCosto
 
     End Function
 
@@ -316,7 +316,7 @@ Public Class clsProducto_Costo
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        Dim strFetchPrecioVenta As String
+        Dim strFechaCambioCosto As String
         Dim strHasta As String = Format(fecha, "yyyy-MM-dd") & " 23:59:59"
 
 
@@ -336,16 +336,16 @@ Public Class clsProducto_Costo
 
         If conPostgreSQL.estaVacio() = False Then
 
-            strFetchPrecioVenta = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))
+            strFechaCambioCosto = util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))
             v_imp_producto_costo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("imp_producto_costo"))
 
         Else
-            strFetchPrecioVenta = ""
+            strFechaCambioCosto = ""
         End If
 
         conPostgreSQL.closeConection()
 
-        Return strFetchPrecioVenta
+        Return strFechaCambioCosto
 
     End Function
 

@@ -157,11 +157,11 @@ Public Class clsProducto_Costo_Por_Proveedor
 
         ' The date is sent as year-month-day text so PostgreSQL reads it the same whatever its
         ' DateStyle setting.
-        Dim ahora As String = Format(dtVigencia, "yyyy-MM-dd")
+        Dim fechaVigencia As String = Format(dtVigencia, "yyyy-MM-dd")
 
         query = "UPDATE productos_costos_por_proveedor "
         query += "SET costo_unit_producto_costo_por_proveedor = " & costo.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
-        query += "fec_vig_producto_costo_por_proveedor = '" & ahora & "' "
+        query += "fec_vig_producto_costo_por_proveedor = '" & fechaVigencia & "' "
         query += "WHERE (cod_producto_costo_por_proveedor = '" & sqlTexto(strCodProductoCostoPorProveedor) & "') "
         query += "AND (fk_id_proveedor = " & IDProveedor & ") "
 
