@@ -93,9 +93,9 @@ Public Class clsProducto_Formula_Item
         query &= CLng(v_fk_id_producto_formula) & ") "
 
         ' The result of insercion is returned after the connection is closed.
-        Dim can As Boolean = conPostgreSQL.insercion(query)
+        Dim resultado As Boolean = conPostgreSQL.insercion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
@@ -117,9 +117,9 @@ Public Class clsProducto_Formula_Item
         query &= "fk_id_producto = " & CLng(v_fk_id_producto) & " "
         query &= "WHERE (id_producto_formula_item = " & idPFI & ")"
 
-        Dim can As Boolean = conPostgreSQL.actualizacion(query)
+        Dim resultado As Boolean = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
@@ -135,9 +135,9 @@ Public Class clsProducto_Formula_Item
         query &= "SET item_producto_formula_item = " & item & " "
         query &= "WHERE (id_producto_formula_item = " & idPFI & ")"
 
-        Dim can As Boolean = conPostgreSQL.actualizacion(query)
+        Dim resultado As Boolean = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
@@ -153,9 +153,9 @@ Public Class clsProducto_Formula_Item
         query &= "SET imp_neto_producto_formula_item = " & dblCosto.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         query &= "WHERE (fk_id_producto = " & idProducto & ")"
 
-        Dim can As Boolean = conPostgreSQL.actualizacion(query)
+        Dim resultado As Boolean = conPostgreSQL.actualizacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     Public Function getMensajedeError() As String
@@ -281,9 +281,9 @@ Public Class clsProducto_Formula_Item
         query &= "FROM productos_formulas_items "
         query &= "WHERE (id_producto_formula_item = " & idPFI & ") "
 
-        Dim can As Boolean = conPostgreSQL.eliminacion(query)
+        Dim resultado As Boolean = conPostgreSQL.eliminacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
@@ -298,9 +298,9 @@ Public Class clsProducto_Formula_Item
         query &= "FROM productos_formulas_items "
         query &= "WHERE (fk_id_producto_formula = " & idPF & ") "
 
-        Dim can As Boolean = conPostgreSQL.eliminacion(query)
+        Dim resultado As Boolean = conPostgreSQL.eliminacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
@@ -317,9 +317,9 @@ Public Class clsProducto_Formula_Item
         query &= "WHERE fk_id_producto_formula IN (SELECT id_producto_formula "
         query &= "FROM productos_formulas WHERE fk_id_producto = " & idProducto & ") "
 
-        Dim can As Boolean = conPostgreSQL.eliminacion(query)
+        Dim resultado As Boolean = conPostgreSQL.eliminacion(query)
         conPostgreSQL.closeConection()
-        Return can
+        Return resultado
     End Function
 
     ''' *************************************************************************************************************
