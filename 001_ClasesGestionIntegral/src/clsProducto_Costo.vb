@@ -294,7 +294,7 @@ Public Class clsProducto_Costo
 
         If conPostgreSQL.estaVacio() = False Then
 
-            strFechaCambioCosto = Format(CDate(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))), "dd/MM/yyyy").ToString.Trim
+            strFechaCambioCosto = Format(CDate(util.obtenerValorNoNulo(conPostgreSQL.getCampo("fec_producto_costo"))), "dd/MM/yyyy").Trim
             v_imp_producto_costo = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("imp_producto_costo"))
 
         Else
