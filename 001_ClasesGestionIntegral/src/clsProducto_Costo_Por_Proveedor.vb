@@ -128,9 +128,6 @@ Public Class clsProducto_Costo_Por_Proveedor
         conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL
         conPostgreSQL.openConection("")
 
-        Dim ahora As String = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
-
-
         query = "UPDATE productos_costos_por_proveedor "
         ' The raise is applied to the stored cost. For example, a cost of 200 with dblPorcentaje
         ' 10 becomes 200 + (10 * 200 / 100) = 220, and -10 gives 180. Only active rows of the
