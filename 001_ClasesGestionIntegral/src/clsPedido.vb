@@ -570,7 +570,7 @@ Public Class clsPedido
     End Function
 
     Public Function getfk_id_condicion_venta() As Long
-        getfk_id_condicion_venta = CStr(v_fk_id_condicion_venta)
+        getfk_id_condicion_venta = v_fk_id_condicion_venta
     End Function
 
     Public Function getdes_condicion_venta() As String
