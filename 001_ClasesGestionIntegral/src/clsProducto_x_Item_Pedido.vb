@@ -57,10 +57,10 @@ Public Class clsProducto_x_Item_Pedido
         mdlClasesSistema.conPostgreSQL = New ClasesConexionGestionIntegral.clsConectarPostgreSQL()
         mdlClasesSistema.conPostgreSQL.openConection("")
 
-        Dim i As Boolean = mdlClasesSistema.conPostgreSQL.insercion(query)
+        Dim resultado As Boolean = mdlClasesSistema.conPostgreSQL.insercion(query)
 
         mdlClasesSistema.conPostgreSQL.closeConection()
-        Return i
+        Return resultado
 
     End Function
 
@@ -203,11 +203,11 @@ Public Class clsProducto_x_Item_Pedido
         query += "FROM Productos_x_Items_Pedidos "
         query += "WHERE (fk_id_item_pedido = " & idItem_pedido & ") "
 
-        Dim i As Boolean = mdlClasesSistema.conPostgreSQL.eliminacion(query)
+        Dim resultado As Boolean = mdlClasesSistema.conPostgreSQL.eliminacion(query)
 
         mdlClasesSistema.conPostgreSQL.closeConection()
 
-        Return i
+        Return resultado
     End Function
 
     ''' <summary>
