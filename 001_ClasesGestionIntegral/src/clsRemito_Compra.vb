@@ -127,12 +127,9 @@ Public Class clsRemito_Compra
 
     Public Sub setfec_remito_compra(ByVal fec_remito_compra As String)
 
-        Dim FechayHoraOperacion As String
-
         ' The date is rewritten as yyyy-MM-dd HH:mm:ss so the SQL literal does not depend on the
         ' machine's regional date format. CDate throws if the text is not a date.
-        FechayHoraOperacion = Format(CDate(fec_remito_compra), "yyyy-MM-dd HH:mm:ss")
-        v_fec_remito_compra = FechayHoraOperacion
+        v_fec_remito_compra = Format(CDate(fec_remito_compra), "yyyy-MM-dd HH:mm:ss")
 
     End Sub
 
