@@ -497,16 +497,16 @@ Partial Public Class clsComprobantes_Ventas
 
         conPostgreSQL.openConection("")
         conPostgreSQL.consultas(query)
-        Dim totalNetoEnviado As Double
+        Dim totalIVA As Double
         If Not conPostgreSQL.estaVacio Then
-            totalNetoEnviado = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("I.V.A."))
+            totalIVA = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("I.V.A."))
         Else
-            totalNetoEnviado = 0
+            totalIVA = 0
         End If
 
         conPostgreSQL.closeConection()
 
-        Return totalNetoEnviado
+        Return totalIVA
 
     End Function
 
@@ -541,16 +541,16 @@ Partial Public Class clsComprobantes_Ventas
         query = query & "AND date_part('year', cv.fec_contab_comprobante_venta) = " & CStr(intAnio) & " "
 
         conPostgreSQL.consultas(query)
-        Dim totalNetoEnviado As Double
+        Dim totalIVA As Double
         If Not conPostgreSQL.estaVacio Then
-            totalNetoEnviado = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("I.V.A."))
+            totalIVA = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("I.V.A."))
         Else
-            totalNetoEnviado = 0
+            totalIVA = 0
         End If
 
         conPostgreSQL.closeConection()
 
-        Return totalNetoEnviado
+        Return totalIVA
 
     End Function
 
@@ -585,16 +585,16 @@ Partial Public Class clsComprobantes_Ventas
 
         conPostgreSQL.consultas(query)
         ' The total is held in an Integer, so fractional quantities do not survive in the result.
-        Dim totalNetoEnviado As Integer
+        Dim totalCantidad As Integer
         If Not conPostgreSQL.estaVacio Then
-            totalNetoEnviado = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Cantidad"))
+            totalCantidad = util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Cantidad"))
         Else
-            totalNetoEnviado = 0
+            totalCantidad = 0
         End If
 
         conPostgreSQL.closeConection()
 
-        Return totalNetoEnviado
+        Return totalCantidad
 
     End Function
 
