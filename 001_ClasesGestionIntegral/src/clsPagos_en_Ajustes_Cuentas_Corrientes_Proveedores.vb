@@ -319,7 +319,7 @@ Public Class clsPagos_en_Ajustes_Cuentas_Corrientes_Proveedores
         If Not conPostgreSQL.estaVacio Then
             traerPagosEnlazadosPorAjuste = CDbl(util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe")))
         Else
-            traerPagosEnlazadosPorAjuste = CDbl(0)
+            traerPagosEnlazadosPorAjuste = 0
         End If
 
         Call conPostgreSQL.closeConection()
