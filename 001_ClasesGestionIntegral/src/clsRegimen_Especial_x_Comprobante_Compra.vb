@@ -151,8 +151,6 @@ Public Class clsRegimen_Especial_x_Comprobante_Compra
     ''' <param name="idRegEsp">ID del Régimen Especial</param>
     ''' <returns>True si se encuentra, False si no se encuentra</returns>
     Function existeRegimenEspecial_en_Item(ByVal idRegEsp As Long) As Boolean
-        Dim boolVacio As Boolean
-
         conPostgreSQL = New clsConectarPostgreSQL()
         conPostgreSQL.openConection("")
 
@@ -163,9 +161,7 @@ Public Class clsRegimen_Especial_x_Comprobante_Compra
         conPostgreSQL.consultas(query)
 
         ' Any row that references the regime counts, whatever voucher it belongs to.
-        boolVacio = conPostgreSQL.estaVacio
-
-        If boolVacio Then
+        If conPostgreSQL.estaVacio Then
             existeRegimenEspecial_en_Item = False
         Else
             existeRegimenEspecial_en_Item = True
