@@ -153,10 +153,8 @@ Public Class clsOrden_de_Compra_Proveedor
     ''' are.
     ''' </summary>
     Public Function actualizarEstadoOrden_de_Compra_Proveedor(ByVal idOCP As Long, ByVal strEstado As String) As Boolean
-        Dim fecha_Ultimo_Estado As String
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
-        fecha_Ultimo_Estado = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
         query = "UPDATE Ordenes_de_Compras_Proveedores "
         query &= "SET estado_orden_de_compra_proveedor = '" & Replace(strEstado, "'", "''") & "' "
         query &= "WHERE (id_orden_de_compra_proveedor = " & idOCP & ")"
@@ -465,7 +463,6 @@ Public Class clsOrden_de_Compra_Proveedor
     ''' message stays until limpiarMensajedeError.
     ''' </summary>
     Public Function existeOCP(ByVal nro As Integer) As Boolean
-        Dim estado As String
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
         query = "SELECT id_orden_de_compra_proveedor "
