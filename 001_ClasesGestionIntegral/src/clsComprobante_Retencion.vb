@@ -195,8 +195,8 @@ Public Class clsComprobante_Retencion
         query = "SELECT * "
         query = query & "FROM Comprobantes_Retenciones "
         query = query & "WHERE (nro_comprobante_retencion = '" & Replace(Numero, "'", "''") & "') "
-        query = query & "AND (fk_id_cliente = " & CLng(IDCliente) & ") "
-        query = query & "AND (fk_id_tipo_comprobante_retencion = " & CLng(IDTipo) & ") "
+        query = query & "AND (fk_id_cliente = " & IDCliente & ") "
+        query = query & "AND (fk_id_tipo_comprobante_retencion = " & IDTipo & ") "
         conPostgreSQL.consultas(query)
 
         If conPostgreSQL.estaVacio() Then
@@ -219,8 +219,8 @@ Public Class clsComprobante_Retencion
         query = "SELECT * "
         query = query & "FROM Comprobantes_Retenciones "
         query = query & "WHERE (nro_comprobante_retencion = '" & Replace(Numero, "'", "''") & "') "
-        query = query & "AND (fk_id_tipo_comprobante_retencion = " & CLng(IDTipo) & ") "
-        query = query & "AND (fk_id_cliente = " & CLng(IDCliente) & ") "
+        query = query & "AND (fk_id_tipo_comprobante_retencion = " & IDTipo & ") "
+        query = query & "AND (fk_id_cliente = " & IDCliente & ") "
         query = query & "AND (id_comprobante_retencion <> " & CStr(idR) & ")"
 
         conPostgreSQL.consultas(query)
@@ -245,7 +245,7 @@ Public Class clsComprobante_Retencion
         conPostgreSQL.openConection("")
         query = "SELECT * "
         query = query & "FROM Comprobantes_Retenciones "
-        query = query & "WHERE (fk_id_cliente = " & CLng(idCliente) & ") "
+        query = query & "WHERE (fk_id_cliente = " & idCliente & ") "
         conPostgreSQL.consultas(query)
 
         If conPostgreSQL.estaVacio() Then

@@ -147,7 +147,7 @@ Public Class clsComprobante_Retencion_en_Recibo
         conPostgreSQL.openConection("")
         query = "SELECT * "
         query = query & "FROM Comprobantes_Retenciones_en_Recibos "
-        query = query & "WHERE (fk_id_comprobante_retencion = " & CLng(idCR) & ") "
+        query = query & "WHERE (fk_id_comprobante_retencion = " & idCR & ") "
         conPostgreSQL.consultas(query)
 
         If conPostgreSQL.estaVacio() Then
