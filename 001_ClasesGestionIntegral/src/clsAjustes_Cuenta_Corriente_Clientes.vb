@@ -61,7 +61,7 @@ Public Class clsAjustes_Cuenta_Corriente_Clientes
     ''' Trae el importe de ajustes en un año y mes para el <paramref name="idCliente"/> e  <paramref name="esCtaCte"/>
     ''' </summary>
     Public Function traerImporteAjustes_Cuenta_Corriente_Clientes_x_Cliente_PorMes(ByVal esCtaCte As String, ByVal idCliente As Long, ByVal Mes As Integer, ByVal Anio As Integer) As Double
-        Dim totalVendido_Cliente As Double
+        Dim totalAjustes_Cliente As Double
 
         conPostgreSQL = New clsConectarPostgreSQL
         conPostgreSQL.openConection("")
@@ -90,14 +90,14 @@ Public Class clsAjustes_Cuenta_Corriente_Clientes
         conPostgreSQL.consultas(query)
 
         If Not conPostgreSQL.estaVacio() Then
-            totalVendido_Cliente = CDbl(util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe")))
+            totalAjustes_Cliente = CDbl(util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe")))
         Else
-            totalVendido_Cliente = 0
+            totalAjustes_Cliente = 0
         End If
 
         conPostgreSQL.closeConection()
 
-        Return totalVendido_Cliente
+        Return totalAjustes_Cliente
     End Function
 
     ''' <summary>
