@@ -127,7 +127,7 @@ Public Class clsMovimientos_Tarjeta_Credito_en_Movimientos_Fondos
         If Not conPostgreSQL.estaVacio Then
             traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos = CDbl(util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe")))
         Else
-            traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos = CDbl(0)
+            traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos = 0
         End If
         conPostgreSQL.closeConection()
 
@@ -174,7 +174,7 @@ Public Class clsMovimientos_Tarjeta_Credito_en_Movimientos_Fondos
         If Not conPostgreSQL.estaVacio Then
             traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos_HastaFecha = CDbl(util.obtenerNumeroNoNulo(conPostgreSQL.getCampo("Importe")))
         Else
-            traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos_HastaFecha = CDbl(0)
+            traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos_HastaFecha = 0
         End If
         conPostgreSQL.closeConection()
 
