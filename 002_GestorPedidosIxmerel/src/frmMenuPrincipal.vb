@@ -463,14 +463,13 @@ CheckConexion:
 
             ' One bold font is shared by both price columns.
             If fontPrecios Is Nothing Then fontPrecios = New Drawing.Font(Grilla.Font, Drawing.FontStyle.Bold)
-            Dim font As Drawing.Font = fontPrecios
-            Me.Grilla.Columns("Precio Con IVA").DefaultCellStyle.Font = font
+            Me.Grilla.Columns("Precio Con IVA").DefaultCellStyle.Font = fontPrecios
 
 
             Me.Grilla.Columns("Precio Público").Width = 90
             Me.Grilla.Columns("Precio Público").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
             Me.Grilla.Columns("Precio Público").DefaultCellStyle.Format = Global_FormatoDecimalesConSeparadorDeMilesConDecimales
-            Me.Grilla.Columns("Precio Público").DefaultCellStyle.Font = font
+            Me.Grilla.Columns("Precio Público").DefaultCellStyle.Font = fontPrecios
 
             Me.Grilla.Columns("Costo Final Sin IVA").Visible = False
 
