@@ -300,7 +300,7 @@ Public Class AreaA_CatalogoTests
             Dim moneda As New clsMoneda
             Assert.True(moneda.esMonedaRepetida("ZA EURO"))
             Assert.False(moneda.esMonedaRepetidaActualizar("ZA EURO", idMoneda))
-            Assert.Equal(900.0, CDbl(moneda.getImporteMoneda("ZA EURO")))
+            Assert.Equal(900.0, moneda.getImporteMoneda("ZA EURO"))
             moneda.getMoneda(idMoneda)
             moneda.setimp_moneda("950")
             moneda.setimp_moneda_precio("960")
