@@ -109,7 +109,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P2_Login_rechaza_vacio_y_clave_erronea_y_guarda_el_cliente_y_el_CUIT()
+    Public Sub Login_rechaza_vacio_y_clave_erronea_y_guarda_el_cliente_y_el_CUIT()
         Dim cuit As String = NuevoCliente()
         Dim idCliente As Long = Global_idCliente
         Global_idCliente = 0
@@ -149,7 +149,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P5_Agregar_al_carrito_rechaza_cero_y_suma_a_un_producto_ya_cargado()
+    Public Sub Agregar_al_carrito_rechaza_cero_y_suma_a_un_producto_ya_cargado()
         NuevoCliente()
         Dim idProducto As Long = NuevoProducto()
         For Each cantidad As Decimal In {2D, 3D}
@@ -170,7 +170,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P6_Carrito_edita_y_borra_lineas_y_confirma_en_pedidos_de_cant_items_factura()
+    Public Sub Carrito_edita_y_borra_lineas_y_confirma_en_pedidos_de_cant_items_factura()
         NuevoCliente()
         For i As Integer = 1 To 26
             AlCarrito(NuevoProducto())
@@ -220,7 +220,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P7_Pedidos_anteriores_abre_un_pedido_y_vuelve_a_cargar_un_item_al_carrito()
+    Public Sub Pedidos_anteriores_abre_un_pedido_y_vuelve_a_cargar_un_item_al_carrito()
         NuevoCliente()
         Dim idProducto As Long = NuevoProducto()
         Dim idPedido As String = Sql("INSERT INTO pedidos (fec_pedido, nro_pedido, nro_suc_pedido, obs_pedido, es_remoto, fk_id_tipo_pedido, fk_id_operario, fk_id_producto_deposito, fk_id_cliente, fk_id_condicion_venta) VALUES (now(), 1, 1, 'OBS P7', TRUE, 1, 1, 1, @p0, 1) RETURNING id_pedido AS valor", Global_idCliente)
@@ -247,7 +247,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P8_Cambiar_contrasena_pide_la_nueva_dos_veces_iguales()
+    Public Sub Cambiar_contrasena_pide_la_nueva_dos_veces_iguales()
         Dim cuit As String = NuevoCliente()
         Dim r As New Respuestas
         r.Cuando(Of frmCambiarContrasena)(Sub(f)
@@ -265,7 +265,7 @@ Public Class PedidosTests
     End Sub
 
     <Fact>
-    Public Sub P9_Cambiar_ganancia_parte_de_la_actual_y_la_guarda_para_el_cliente()
+    Public Sub Cambiar_ganancia_parte_de_la_actual_y_la_guarda_para_el_cliente()
         NuevoCliente()
         Global_PorcGanancia = 30
         Dim inicial As Decimal
