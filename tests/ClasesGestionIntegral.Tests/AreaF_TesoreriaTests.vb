@@ -714,7 +714,7 @@ Public Class AreaF_TesoreriaTests
         Assert.False(New clsValor_Situacion_Diaria().existeVSD(New Date(2026, 12, 31)))
     End Sub
 
-    ' ---------------------------------------------------------------- 7. Mends: bank movements
+    ' ---------------------------------------------------------------- 7. Bank movements
 
     <Fact>
     Public Sub MovimientosDeCuentaBancaria_EntreFechaOrdenaPorSemanaIsoEnElCambioDeAno()
