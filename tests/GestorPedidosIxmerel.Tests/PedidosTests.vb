@@ -189,13 +189,13 @@ Public Class PedidosTests
                                        f.btnEliminarItem.PerformClick()
                                    End Sub).Mensaje("Confirmar", DialogResult.Yes)
         r.Cuando(Of frmAltaPedido)(Sub(f)
-                                       f.txtObs.Text = "OBS P6"
+                                       f.txtObs.Text = "OBS CONFIRMADO"
                                        f.btnAceptar.PerformClick()
                                    End Sub).Mensaje("Confirmar", DialogResult.Yes).Mensaje("Confirmación")
         r.Mostrar(New frmAltaPedido)
 
         ' 25 lines with a limit of 10: three orders of 10, 10 and 5 lines, each with its product.
-        Assert.Equal("10,10,5 31 OBS P6", Sql("SELECT string_agg(n::text, ',' ORDER BY id_pedido) || ' ' || SUM(c) || ' ' || MIN(obs_pedido) AS valor FROM (SELECT p.id_pedido, p.obs_pedido, COUNT(*) AS n, SUM(i.can_item_pedido) AS c FROM pedidos AS p JOIN items_pedidos AS i ON i.fk_id_pedido = p.id_pedido JOIN productos_x_items_pedidos AS x ON x.fk_id_item_pedido = i.id_item_pedido WHERE p.fk_id_cliente = @p0 AND p.es_remoto GROUP BY p.id_pedido, p.obs_pedido) AS t", Global_idCliente))
+        Assert.Equal("10,10,5 31 OBS CONFIRMADO", Sql("SELECT string_agg(n::text, ',' ORDER BY id_pedido) || ' ' || SUM(c) || ' ' || MIN(obs_pedido) AS valor FROM (SELECT p.id_pedido, p.obs_pedido, COUNT(*) AS n, SUM(i.can_item_pedido) AS c FROM pedidos AS p JOIN items_pedidos AS i ON i.fk_id_pedido = p.id_pedido JOIN productos_x_items_pedidos AS x ON x.fk_id_item_pedido = i.id_item_pedido WHERE p.fk_id_cliente = @p0 AND p.es_remoto GROUP BY p.id_pedido, p.obs_pedido) AS t", Global_idCliente))
         Assert.Equal("3", Sql("SELECT COUNT(*) AS valor FROM log_pedidos_remotos WHERE fk_id_cliente = @p0 AND tipo_log = 'ALTA PEDIDO'", Global_idCliente))
         Assert.Equal(0, clsPedidos_Carrito.getCantidadPedidos(Global_idCliente))
     End Sub
@@ -207,13 +207,13 @@ Public Class PedidosTests
             AlCarrito(NuevoProducto(), If(i = 12, 5000, 1))
         Next
         ' The 12th line, in the second order, breaks this rule after the first order is written.
-        Sql("ALTER TABLE items_pedidos ADD CONSTRAINT prueba_p2 CHECK (can_item_pedido < 1000)")
+        Sql("ALTER TABLE items_pedidos ADD CONSTRAINT prueba_segundo_pedido CHECK (can_item_pedido < 1000)")
         Try
             Dim r As New Respuestas
             r.Cuando(Of frmAltaPedido)(Sub(f) f.btnAceptar.PerformClick()).Mensaje("Confirmar", DialogResult.Yes).Mensaje("Error")
             r.Cuando(Of frmAltaPedido)(Sub(f) f.Close()).Mostrar(New frmAltaPedido)
         Finally
-            Sql("ALTER TABLE items_pedidos DROP CONSTRAINT prueba_p2")
+            Sql("ALTER TABLE items_pedidos DROP CONSTRAINT prueba_segundo_pedido")
         End Try
         Assert.Equal("0 0", Sql("SELECT (SELECT COUNT(*) FROM pedidos WHERE fk_id_cliente = @p0) || ' ' || (SELECT COUNT(*) FROM log_pedidos_remotos WHERE fk_id_cliente = @p0) AS valor", Global_idCliente))
         Assert.Equal(12, clsPedidos_Carrito.getCantidadPedidos(Global_idCliente))
@@ -223,7 +223,7 @@ Public Class PedidosTests
     Public Sub Pedidos_anteriores_abre_un_pedido_y_vuelve_a_cargar_un_item_al_carrito()
         NuevoCliente()
         Dim idProducto As Long = NuevoProducto()
-        Dim idPedido As String = Sql("INSERT INTO pedidos (fec_pedido, nro_pedido, nro_suc_pedido, obs_pedido, es_remoto, fk_id_tipo_pedido, fk_id_operario, fk_id_producto_deposito, fk_id_cliente, fk_id_condicion_venta) VALUES (now(), 1, 1, 'OBS P7', TRUE, 1, 1, 1, @p0, 1) RETURNING id_pedido AS valor", Global_idCliente)
+        Dim idPedido As String = Sql("INSERT INTO pedidos (fec_pedido, nro_pedido, nro_suc_pedido, obs_pedido, es_remoto, fk_id_tipo_pedido, fk_id_operario, fk_id_producto_deposito, fk_id_cliente, fk_id_condicion_venta) VALUES (now(), 1, 1, 'OBS ANTERIOR', TRUE, 1, 1, 1, @p0, 1) RETURNING id_pedido AS valor", Global_idCliente)
         Sql("WITH i AS (INSERT INTO items_pedidos (can_item_pedido, porc_iva_item_pedido, fk_id_pedido) VALUES (4, 21, @p1) RETURNING id_item_pedido) INSERT INTO productos_x_items_pedidos (fk_id_producto, fk_id_item_pedido) SELECT @p0, id_item_pedido FROM i", idProducto, CLng(idPedido))
         Dim listado As String = "", items As Integer
         Dim r As New Respuestas
@@ -241,7 +241,7 @@ Public Class PedidosTests
         r.Cuando(Of frmInfoPedido)(Sub(f) f.Close()).Cuando(Of frmListadoPedidos)(Sub(f) f.Close())
         r.Mostrar(New frmListadoPedidos)
 
-        Assert.Equal("OBS P7 1", listado)
+        Assert.Equal("OBS ANTERIOR 1", listado)
         Assert.Equal(1, items)
         Assert.Equal(idProducto & " 4", Sql("SELECT fk_id_producto || ' ' || can_pedido AS valor FROM pedidos_carrito WHERE fk_id_cliente = @p0", Global_idCliente))
     End Sub
