@@ -57,10 +57,6 @@ Public Class AreaD_ComprasTests
         Ejecutar("DELETE FROM tarjetas_creditos_propias WHERE des_tarjeta_credito_propia = 'CORPORATIVA D'")
     End Sub
 
-    Private Shared Function Num(ByVal sql As String) As Double
-        Return CDbl(Valor(sql))
-    End Function
-
     ''' <summary>Saves a voucher of the type given with its number and returns its id.</summary>
     Private Function GuardarComprobante(ByVal idTipo As Long, ByVal nro As Long, ByVal porcDesc As String) As Long
         Dim cc As New clsComprobante_Compra
