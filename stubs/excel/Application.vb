@@ -1,6 +1,7 @@
 ' Stand-in for the "Excel.Application" automation object of the spreadsheet host program, which is
 ' not on this machine. It has only what frmMenuPrincipal.exportarExcel calls: Workbooks.Add,
-' Worksheets.Add, Cells(fila, columna).Value, UserControl, SaveAs, Application and Quit.
+' Worksheets.Add, Cells(fila, columna).Value, UserControl, DisplayAlerts, SaveAs, Application and
+' Quit.
 ' CreateObject("Excel.Application") finds it by its ProgId among the assemblies beside the program.
 ' SaveAs writes the cells that were set to a real .xls workbook (BIFF8) through NPOI.
 Imports System.Runtime.InteropServices
@@ -9,6 +10,7 @@ Imports NPOI.HSSF.UserModel
 <ProgId("Excel.Application")>
 Public Class Application
     Public Property UserControl As Boolean
+    Public Property DisplayAlerts As Boolean
     Public ReadOnly Property Workbooks As Workbooks
 
     Public Sub New()
