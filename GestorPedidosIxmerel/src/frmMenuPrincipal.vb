@@ -35,8 +35,7 @@ Public Class frmMenuPrincipal
 
     Private Sub TxtBuscar_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TxtBuscar.KeyDown
         Try
-            ' 13 is the Enter key.
-            If e.KeyValue = 13 Then
+            If e.KeyValue = Keys.Enter Then
                 llenarGrilla()
             End If
 

@@ -191,7 +191,7 @@ Module mdlSistema
         Select Case ex.KeyChar
             Case "0"c To "9"c
                 ex.Handled = False
-            Case ChrW(8)
+            Case ControlChars.Back
                 ex.Handled = False
             Case "."c
                 ex.Handled = False
