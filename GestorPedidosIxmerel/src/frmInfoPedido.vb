@@ -130,7 +130,7 @@ Public Class frmInfoPedido
 
     End Sub
 
-    Private Sub frmAltaPedido_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmInfoPedido_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' The getters below take no ID, so getPedido must run first to load the order for
             ' IDPedido.
