@@ -41,7 +41,7 @@ Public Class clsCliente_Descuento_x_Rubro
         ' after nuevoClienteDescuento_x_Rubro every field is "", so all four keys and the
         ' percentage must be set before saving.
         query &= "VALUES (" & CLng(v_fk_id_cliente) & ", "
-        query &= CDbl(v_porcentaje) & ", "
+        query &= CDbl(v_porcentaje).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= CLng(v_fk_id_producto_marca) & ", "
         query &= CLng(v_fk_id_producto_tipo) & ", "
         query &= CLng(v_fk_id_producto_rubro) & ") "
@@ -85,7 +85,7 @@ Public Class clsCliente_Descuento_x_Rubro
         query = "UPDATE clientes_descuentos_x_rubros "
         ' fk_id_cliente is not written here, so an update never moves a discount to another
         ' customer.
-        query &= "SET porcentaje = " & CDbl(v_porcentaje) & ", "
+        query &= "SET porcentaje = " & CDbl(v_porcentaje).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
         query &= "fk_id_producto_marca = " & CLng(v_fk_id_producto_marca) & ", "
         query &= "fk_id_producto_tipo = " & CLng(v_fk_id_producto_tipo) & ", "
         query &= "fk_id_producto_rubro = " & CLng(v_fk_id_producto_rubro) & " "

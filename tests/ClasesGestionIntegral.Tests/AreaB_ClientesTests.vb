@@ -293,6 +293,20 @@ Public Class AreaB_ClientesTests
         Assert.Equal(10.0, descuentos.getPorcentaje(idCliente, 9001))
         Assert.True(desc.eliminarClienteDescuento_x_Rubro_x_idCliente(idCliente))
         Assert.Equal(0.0, descuentos.getPorcentaje(idCliente, 9001))
+        ' Under a comma-decimal culture a fractional percentage is saved and updated as typed.
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-AR")
+        Try
+            desc.setporcentaje("3,5")
+            Assert.True(desc.guardarClienteDescuento_x_Rubro())
+            Assert.Equal(3.5, descuentos.getPorcentaje(idCliente, 9001))
+            desc.setporcentaje("4,25")
+            Assert.True(desc.actualizarClienteDescuento_x_Rubro(CLng(New clsClientes_Descuentos_x_Rubros().MaximoValor())))
+            Assert.Equal(4.25, descuentos.getPorcentaje(idCliente, 9001))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.True(desc.eliminarClienteDescuento_x_Rubro_x_idCliente(idCliente))
         Limpiar()
     End Sub
 
