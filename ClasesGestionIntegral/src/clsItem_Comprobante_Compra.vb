@@ -145,8 +145,9 @@ Public Class clsItem_Comprobante_Compra
     End Sub
 
     ''' <summary>
-    ''' Loads one line item by its id into this object, replacing the current values. Each foreign
-    ''' key must match a row in its joined table for the item to be returned.
+    ''' Loads one line item by its id into this object, replacing the current values. The account
+    ''' and plan keys must match a row in their joined tables for the item to be returned; an item
+    ''' with no non-taxed type is loaded with that type and its description left blank.
     ''' </summary>
     Public Sub getItem_Comprobante_Compra(ByVal id_item_comprobante_compra As Long)
 
@@ -167,13 +168,13 @@ Public Class clsItem_Comprobante_Compra
         query &= "ciic.des_cuenta_imputacion_item_compra, "
         query &= "pc.des_plan_de_cuenta, "
         query &= "pc.cod_plan_de_cuenta "
-        query &= "FROM Items_Comprobantes_Compras AS icc, "
+        query &= "FROM Items_Comprobantes_Compras AS icc "
+        query &= "LEFT JOIN Tipos_No_Gravados_Compras AS tngc "
+        query &= "ON icc.fk_id_tipo_no_gravado_compra = tngc.id_tipo_no_gravado_compra, "
         query &= "planes_de_cuentas AS pc, "
-        query &= "Cuentas_Imputacion_Items_Compras AS ciic, "
-        query &= "Tipos_No_Gravados_Compras AS tngc "
+        query &= "Cuentas_Imputacion_Items_Compras AS ciic "
         query &= "WHERE icc.fk_id_cuenta_imputacion_item_compra = ciic.id_cuenta_imputacion_item_compra "
         query &= "AND icc.fk_id_plan_de_cuenta = pc.id_plan_de_cuenta "
-        query &= "AND icc.fk_id_tipo_no_gravado_compra = tngc.id_tipo_no_gravado_compra "
         query &= "AND icc.id_item_comprobante_compra = " & id_item_comprobante_compra & " "
 
         conPostgreSQL.consultas(query)

@@ -70,7 +70,7 @@ Public Class clsRegimen_Especial_x_Comprobante_Compra
     End Sub
 
     ''' <summary>
-    ''' The argument is compared with re.id_regimen_especial, the regime's id. Inner joins drop
+    ''' The argument is the link's own id, not the regime's. Inner joins drop
     ''' any row whose regime lacks a matching tax or regime type.
     ''' </summary>
     Sub getregimen_especial_x_comprobante_compra(ByVal idregimen_especial_x_comprobante_compra As Long)
@@ -96,7 +96,7 @@ Public Class clsRegimen_Especial_x_Comprobante_Compra
         query += "WHERE rexcc.fk_id_regimen_especial = re.id_regimen_especial "
         query += "AND re.fk_id_impuesto_compra = ic.id_impuesto_compra "
         query += "AND re.fk_id_tipo_regimen_compra = trc.id_tipo_regimen_compra "
-        query += "AND re.id_regimen_especial = " & CStr(idregimen_especial_x_comprobante_compra) & " "
+        query += "AND rexcc.id_regimen_especial_x_comprobante_compra = " & CStr(idregimen_especial_x_comprobante_compra) & " "
 
         conPostgreSQL.consultas(query)
         conPostgreSQL.closeConection()

@@ -177,6 +177,15 @@ Public Class AreaD_ComprasTests
         Dim items As New clsItems_Comprobantes_Compras
         Assert.Equal(302.7025, items.getImporteTotalComprobante(idCC), 4)
         Assert.Equal(2, items.getItems_Comprobantes_Compras_DataSet(idCC).Tables("TablaMultiple").Rows.Count)
+        ' A second link of 4 on the same regime; each link is loaded by its own id.
+        Dim idRxc1 = CLng(Valor("SELECT MAX(id_regimen_especial_x_comprobante_compra) AS valor FROM regimenes_especiales_x_comprobantes_compras"))
+        rxc.setimp_regimen_especial_x_comprobante_compra("4")
+        rxc.guardarRegimen_Especial_x_Comprobante_Compra()
+        Dim idRxc2 = CLng(Valor("SELECT MAX(id_regimen_especial_x_comprobante_compra) AS valor FROM regimenes_especiales_x_comprobantes_compras"))
+        rxc.getregimen_especial_x_comprobante_compra(idRxc1)
+        Assert.Equal(idRxc1 & "|10", rxc.getid_regimen_especial_x_comprobante_compra() & "|" & rxc.getimp_regimen_especial_x_comprobante_compra())
+        rxc.getregimen_especial_x_comprobante_compra(idRxc2)
+        Assert.Equal(idRxc2 & "|4", rxc.getid_regimen_especial_x_comprobante_compra() & "|" & rxc.getimp_regimen_especial_x_comprobante_compra())
 
         Dim cc As New clsComprobante_Compra
         cc.getComprobante_Compra(idCC)
@@ -190,6 +199,10 @@ Public Class AreaD_ComprasTests
         Assert.Equal(2.0, item.getcan_item_comprobante_compra())
         Assert.Equal("MERCADERIA", item.getdes_cuenta_imputacion_item_compra())
         Assert.Equal("COMPRAS", item.getdes_plan_de_cuenta())
+        ' The second item has no non-taxed type and still loads.
+        item.getItem_Comprobante_Compra(idItem2)
+        Assert.Equal(idItem2, item.getid_item_comprobante_compra())
+        Assert.Equal(50.0, item.getimp_neto_item_comprobante_compra())
         Assert.True(item.existeCuentaImputacion_en_Item(idCuenta))
 
         ' The voucher is listed for its supplier, updated, then voided: a voided voucher has no total.
