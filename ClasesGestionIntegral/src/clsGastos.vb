@@ -227,13 +227,13 @@ Public Class clsGastos
 
     End Function
 
-    Public Function getimp_gasto() As Long
+    Public Function getimp_gasto() As Double
 
         getimp_gasto = conPostgreSQL.getCampo("imp_gasto")
 
     End Function
 
-    Public Function getdes_gasto() As Long
+    Public Function getdes_gasto() As String
 
         getdes_gasto = conPostgreSQL.getCampo("des_gasto")
 

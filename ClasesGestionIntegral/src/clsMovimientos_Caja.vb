@@ -226,12 +226,12 @@ Public Class clsMovimientos_Caja
         Return CLng(conPostgreSQL.getCampo("id_movimiento_caja"))
     End Function
 
-    Public Function getimp_movimiento_caja() As Long
-        Return CLng(conPostgreSQL.getCampo("imp_movimiento_caja"))
+    Public Function getimp_movimiento_caja() As Double
+        Return CDbl(conPostgreSQL.getCampo("imp_movimiento_caja"))
     End Function
 
-    Public Function getdes_movimiento_caja() As Long
-        Return CLng(conPostgreSQL.getCampo("des_movimiento_caja"))
+    Public Function getdes_movimiento_caja() As String
+        Return conPostgreSQL.getCampo("des_movimiento_caja")
     End Function
 
     Public Function siguiente() As Boolean

@@ -555,6 +555,10 @@ Public Class AreaF_TesoreriaTests
         mov.getMovimiento_Caja(idMc)
         Assert.True(mov.eliminarMovimiento_Caja(idMc))
         Assert.Equal(20500.0, movimientos.traerImporteMovimientos_Caja("", "2026-10-01 00:00:00", "2026-10-02 23:59:59", idPrincipal))
+        ' The list's row getters read the row getMovimiento_Caja leaves on the shared connection.
+        mov.getMovimiento_Caja(NuevoMovimientoCaja(idChica, "12.34", "1", "2026-10-01", "False"))
+        Assert.Equal(12.34, movimientos.getimp_movimiento_caja())
+        Assert.Equal("Movimiento caja F", movimientos.getdes_movimiento_caja())
 
         ' Cash moved from the main box to the small one.
         Dim te As New clsCaja_Transferencia_Efectivo
@@ -673,7 +677,7 @@ Public Class AreaF_TesoreriaTests
         Assert.True(New clsGasto_Rubro().esGastoRubro_RepetidoActualizar("Limpieza F", idPapeleria))
 
         Dim idCaja As Long = NuevaCaja("Caja Gastos F")
-        For Each d In {({"2026-12-01", "30", "1", idLimpieza}), ({"2026-12-15", "5", "100", idPapeleria}), ({"2027-01-10", "20", "1", idLimpieza})}
+        For Each d In {({"2026-12-01", "30", "1", idLimpieza}), ({"2026-12-15", "5", "100", idPapeleria}), ({"2027-01-10", "20.5", "1", idLimpieza})}
             With New clsGasto
                 .setfec_gasto(d(0)) : .setimp_gasto(d(1)) : .setimp_equivalente_peso(d(2)) : .setfk_id_gasto_rubro(d(3))
                 .setdes_gasto("Gasto F") : .setobs_gasto("") : .setfk_id_moneda(MONEDA) : .setfk_id_caja(idCaja) : .setfk_id_operario(OPERARIO)
@@ -684,6 +688,9 @@ Public Class AreaF_TesoreriaTests
         Dim gasto As New clsGasto
         gasto.getGasto(idUltimo)
         Assert.Equal("Limpieza F", gasto.getdes_gasto_rubro())
+        ' The list's row getters read the row getGasto leaves on the shared connection.
+        Assert.Equal(20.5, New clsGastos().getimp_gasto())
+        Assert.Equal("Gasto F", New clsGastos().getdes_gasto())
 
         ' Whole months, across the year change.
         Dim gastos As New clsGastos
