@@ -140,7 +140,7 @@ Public Class clsItem_Cliente_Comprobante_Venta
     End Sub
 
     ''' <summary>
-    ''' These getters convert on every call. Right after nuevoItemClienteComprobanteVenta the fields
+    ''' The number getters convert on every call. Right after nuevoItemClienteComprobanteVenta the fields
     ''' are empty, so they throw.
     ''' </summary>
     Public Function getid_item_cliente_comprobante_venta() As Int64
@@ -158,8 +158,8 @@ Public Class clsItem_Cliente_Comprobante_Venta
     Public Function getfk_id_cliente() As Int64
         getfk_id_cliente = CLng(v_fk_id_cliente)
     End Function
-    Public Function getfec_caducidad_item_cliente_comprobante_venta() As Int64
-        getfec_caducidad_item_cliente_comprobante_venta = CLng(v_fec_caducidad_item_cliente_comprobante_venta.Trim)
+    Public Function getfec_caducidad_item_cliente_comprobante_venta() As String
+        getfec_caducidad_item_cliente_comprobante_venta = v_fec_caducidad_item_cliente_comprobante_venta.Trim
     End Function
 
     ''' <summary>

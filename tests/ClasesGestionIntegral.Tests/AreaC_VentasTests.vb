@@ -588,8 +588,12 @@ Public Class AreaC_VentasTests
         ic.setporc_iva_item_cliente_comprobante_venta("21")
         ic.setimp_neto_item_cliente_comprobante_venta("150")
         ic.setfk_id_cliente("9001")
+        ic.setfec_caducidad_item_cliente_comprobante_venta("2030-01-31")
+        Assert.Equal("2030-01-31", ic.getfec_caducidad_item_cliente_comprobante_venta())
         Assert.True(ic.guardarItemClienteComprobanteVenta())
         Dim idIC As Long = CLng(New clsItems_Clientes_Comprobantes_Ventas().MaximoValor())
+        ic.getItemClienteComprobanteVenta(idIC)
+        Assert.Equal(New Date(2030, 1, 31), CDate(ic.getfec_caducidad_item_cliente_comprobante_venta()))
         Assert.True(ic.actualizarImporte(idIC, 175))
         Dim cvx As New clsConcepto_Variable_x_Item_Cliente_Comprobante_Venta
         cvx.nuevoConcepto_Variable_x_Item_Comprobante_Venta()
