@@ -89,12 +89,14 @@ Public Class clsMovimientos_Tarjeta_Credito
         Me.query &= ", '') "
         Me.query &= "|| "
         Me.query &= "Coalesce("
-        ' Unlike Origen, this lookup has no es_ingreso filter. More than one fund-movement link of
-        ' any kind makes it return several rows and fail.
+        ' As in Origen, only the income fund movement gives the box the coupon came in to.
         Me.query &= "(SELECT c.des_caja "
         Me.query &= "FROM movimientos_tarjeta_credito_en_movimientos_fondos AS mtcmf, "
+        Me.query &= "Movimientos_Fondos AS mf, "
         Me.query &= "Cajas AS c "
         Me.query &= "WHERE mtcmf.fk_id_movimiento_tarjeta_credito = mtc.id_movimiento_tarjeta_credito "
+        Me.query &= "AND mtcmf.fk_id_movimiento_fondo = mf.id_movimiento_fondo "
+        Me.query &= "AND mf.es_ingreso = True "
         Me.query &= "AND mtcmf.fk_id_caja = c.id_caja) "
         Me.query &= ", '') "
         Me.query &= "AS ""Caja"", "

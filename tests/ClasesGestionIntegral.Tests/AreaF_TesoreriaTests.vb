@@ -495,6 +495,19 @@ Public Class AreaF_TesoreriaTests
         End With
         Dim enFondos As New clsMovimientos_Tarjeta_Credito_en_Movimientos_Fondos
         Assert.Equal(999.0, enFondos.traerImporte_Movimientos_Tarjeta_Credito_en_MovimientosFondos_HastaFecha(FiltroIDCaja:=idCaja))
+
+        ' The same coupon leaves through an outgoing fund movement of another box; the listing
+        ' still shows it once, with the box it came in to.
+        Dim idCajaSalida As Long = NuevaCaja("Caja Salida Cupones F")
+        Dim idMfSalida As Long = NuevoMovimientoFondo(idCajaSalida, NuevoTipoMovimiento("Pago con cupón F", False), False, "2026-08-06")
+        With New clsMovimiento_Tarjeta_Credito_en_Movimiento_Fondo
+            .nuevoMovimiento_Tarjeta_Credito_en_MovimientoFondo()
+            .setfk_id_movimiento_fondo(CStr(idMfSalida)) : .setfk_id_caja(CStr(idCajaSalida)) : .setfk_id_movimiento_tarjeta_credito(CStr(idCuponMaster))
+            Assert.True(.guardarMovimiento_Tarjeta_Credito_en_MovimientoFondo())
+        End With
+        Dim listado = Filas(cupones.getMovimientosTarjetaCredito_DataSet(idTarjeta:=idMaster))
+        Assert.Equal(1, listado.Count)
+        Assert.Equal("Caja Cupones F", listado(0)("Caja"))
     End Sub
 
     <Fact>
